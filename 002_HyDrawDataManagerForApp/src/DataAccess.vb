@@ -1,0 +1,91 @@
+Imports System.Data.Odbc
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' Opens the data manager's SQLite database files through ODBC (driver SQLite3) and runs
+''' parameterised SQL on them. A database file that is missing is made from its schema script,
+''' which ships inside this assembly (folder Schema).
+''' </summary>
+Friend Module DataAccess
+
+    ''' <summary>
+    ''' An open connection to the database file; when the file is missing it is created and the
+    ''' named script (e.g. "HyDrawData.sql") is run on it first.
+    ''' </summary>
+    Friend Function OpenDatabase(ByVal databaseFile As String, ByVal scriptName As String) As OdbcConnection
+        Dim bNew As Boolean = Not File.Exists(databaseFile)
+        If bNew Then Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(databaseFile)))
+        Dim oConn As New OdbcConnection("Driver=SQLite3;Database=" & databaseFile & ";FKSupport=1;")
+        oConn.Open()
+        If bNew Then RunScript(oConn, scriptName)
+        Return oConn
+    End Function
+
+    ''' <summary>
+    ''' Runs each statement of an embedded schema script (statements end with ";" at a line end).
+    ''' </summary>
+    Friend Sub RunScript(ByVal oConn As OdbcConnection, ByVal scriptName As String)
+        Dim sScript As String
+        Using oStream As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream("HyDrawDataManagerForApp." & scriptName)
+            Using oReader As New StreamReader(oStream)
+                sScript = oReader.ReadToEnd()
+            End Using
+        End Using
+        Dim oStatement As New System.Text.StringBuilder
+        For Each sLine As String In sScript.Split({vbLf}, StringSplitOptions.None)
+            If sLine.Trim().StartsWith("--") Then Continue For
+            oStatement.AppendLine(sLine)
+            If sLine.TrimEnd().EndsWith(";") Then
+                Execute(oConn, oStatement.ToString())
+                oStatement.Clear()
+            End If
+        Next
+    End Sub
+
+    Private Function NewCommand(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal values() As Object) As OdbcCommand
+        Dim oCommand As New OdbcCommand(sql, oConn)
+        For Each value As Object In values
+            oCommand.Parameters.AddWithValue("?", If(value, DBNull.Value))
+        Next
+        Return oCommand
+    End Function
+
+    ''' <summary>
+    ''' The rows that the query returns; values fill its "?" placeholders in order.
+    ''' </summary>
+    Friend Function GetTable(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
+        Dim oTable As New DataTable
+        Using oAdapter As New OdbcDataAdapter(NewCommand(oConn, sql, values))
+            oAdapter.Fill(oTable)
+        End Using
+        Return oTable
+    End Function
+
+    ''' <summary>
+    ''' The first column of the first row, or Nothing when the query returns no row.
+    ''' </summary>
+    Friend Function GetValue(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using oCommand As OdbcCommand = NewCommand(oConn, sql, values)
+            Dim oValue As Object = oCommand.ExecuteScalar()
+            Return If(oValue Is DBNull.Value, Nothing, oValue)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Runs an insert, update, delete or schema statement; returns the rows it touched.
+    ''' </summary>
+    Friend Function Execute(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Using oCommand As OdbcCommand = NewCommand(oConn, sql, values)
+            Return oCommand.ExecuteNonQuery()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The id that the last insert on this connection gave its row.
+    ''' </summary>
+    Friend Function LastInsertId(ByVal oConn As OdbcConnection) As Integer
+        Return CInt(GetValue(oConn, "SELECT last_insert_rowid()"))
+    End Function
+
+End Module
