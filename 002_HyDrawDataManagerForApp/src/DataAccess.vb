@@ -10,15 +10,22 @@ Imports System.Reflection
 Friend Module DataAccess
 
     ''' <summary>
-    ''' An open connection to the database file; when the file is missing it is created and the
-    ''' named script (e.g. "HyDrawData.sql") is run on it first.
+    ''' An open connection to the database file; when the file is missing it is created and every
+    ''' embedded script whose name starts with scriptPrefix (e.g. "HyDrawData" runs HyDrawData.1.Core.sql,
+    ''' then HyDrawData.2.Connections.sql) is run on it first, in name order.
     ''' </summary>
-    Friend Function OpenDatabase(ByVal databaseFile As String, ByVal scriptName As String) As OdbcConnection
+    Friend Function OpenDatabase(ByVal databaseFile As String, ByVal scriptPrefix As String) As OdbcConnection
         Dim bNew As Boolean = Not File.Exists(databaseFile)
         If bNew Then Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(databaseFile)))
         Dim oConn As New OdbcConnection("Driver=SQLite3;Database=" & databaseFile & ";FKSupport=1;")
         oConn.Open()
-        If bNew Then RunScript(oConn, scriptName)
+        If bNew Then
+            Dim sPrefix As String = "HyDrawDataManagerForApp." & scriptPrefix
+            Dim oScripts = Assembly.GetExecutingAssembly().GetManifestResourceNames().Where(Function(n) n.StartsWith(sPrefix) AndAlso n.EndsWith(".sql"))
+            For Each sScript As String In oScripts.OrderBy(Function(n) n, StringComparer.Ordinal)
+                RunScript(oConn, sScript.Substring("HyDrawDataManagerForApp.".Length))
+            Next
+        End If
         Return oConn
     End Function
 
