@@ -1,0 +1,33 @@
+''' <summary>
+''' One property of a schematic object (a component's model or design data, an accessory's model
+''' data): its internal name, the name shown, its value and how it is shown and edited.
+''' </summary>
+Public Class PropertySpec
+
+    ''' <summary>
+    ''' Data type of a property; the values are the data database's PropertyDataType IDs. The
+    ''' files spell the numeric type three ways (Real, RealNumber, eNumber).
+    ''' </summary>
+    Public Enum EnumDataType
+        Text = 1
+        Real = 2
+        RealNumber = 2
+        eNumber = 2
+        YesNo = 3
+        [Integer] = 4
+        Currency = 5
+        eFeet_Inch_Fraction_Length = 6
+    End Enum
+
+    Public Property InternalName As String = String.Empty
+    Public Property Name As String = String.Empty
+    Public Property Value As String = String.Empty
+    Public Property InitalValue As String = String.Empty
+    Public Property SortKey As Integer
+    Public Property Datatype As EnumDataType = EnumDataType.Text
+    Public Property UnitCategory As Integer
+    Public Property DesignProperty As Boolean
+    Public Property Displayable As Boolean = True
+    Public Property Visible As Boolean = True
+
+End Class
