@@ -44,11 +44,11 @@ Public Class LibrariesData
     End Function
 
     Private Function ComponentTypeID(ByVal compType As String) As Object
-        Return GetValue(oConn, "SELECT ComponentTypeID FROM HyData.ComponentType WHERE InternalName = ? OR DisplayName = ?", compType, compType)
+        Return GetValue(oConn, "SELECT ComponentTypeID FROM HyData.ComponentType WHERE ComponentType = ?", compType)
     End Function
 
     Private Function ApplicationID(ByVal application As String) As Object
-        Return GetValue(oConn, "SELECT ApplicationID FROM HyData.Application WHERE InternalName = ? OR ApplicationName = ?", application, application)
+        Return GetValue(oConn, "SELECT ApplicationID FROM HyData.Application WHERE ApplicationName = ?", application)
     End Function
 
     ''' <summary>
@@ -82,7 +82,7 @@ Public Class LibrariesData
     ''' application names.
     ''' </summary>
     Public Function GetPageDataNew(ByVal NodeID As Integer) As DataTable
-        Return GetTable(oConn, "SELECT s.SymbolID, s.DrawingName, s.Path, s.ApplicationID, a.ApplicationName, s.ComponentTypeID, c.DisplayName AS ComponentType, s.IsStackable, s.DisplayOrder " &
+        Return GetTable(oConn, "SELECT s.SymbolID, s.DrawingName, s.Path, s.ApplicationID, a.ApplicationName, s.ComponentTypeID, c.ComponentType, s.IsStackable, s.DisplayOrder " &
                         "FROM SymbolData s LEFT JOIN HyData.Application a ON a.ApplicationID = s.ApplicationID LEFT JOIN HyData.ComponentType c ON c.ComponentTypeID = s.ComponentTypeID " &
                         "WHERE s.NodeID = ? ORDER BY s.DisplayOrder, s.SymbolID", NodeID)
     End Function

@@ -1,6 +1,7 @@
 Imports System.Data.Odbc
 Imports System.IO
 Imports HyDrawCAD2022_Utility
+Imports HyDrawSystem
 
 ''' <summary>
 ''' The sub-systems catalogue (SubSystems.db in SubSystemDataPath): sub-systems with their
@@ -61,7 +62,7 @@ Public Class SubSystemsData
     End Function
 
     Private Function ApplicationIDOf(ByVal Application As String) As Object
-        Return GetValue(oConn, "SELECT ApplicationID FROM HyData.Application WHERE ApplicationName = ? OR InternalName = ?", Application, Application)
+        Return GetValue(oConn, "SELECT ApplicationID FROM HyData.Application WHERE ApplicationName = ?", Application)
     End Function
 
     ''' <summary>
@@ -79,29 +80,22 @@ Public Class SubSystemsData
     End Function
 
     ''' <summary>
-    ''' The unit of a unit category for a unit system (1 imperial, else metric).
-    ''' </summary>
-    Private Function CategoryUnitID(ByVal UnitCategoryID As Integer, ByVal UnitType As Integer) As Integer
-        Return Number("SELECT CASE WHEN ? = 1 THEN UnitIDImperial ELSE UnitIDMetric END FROM HyData.UnitCategory WHERE UnitCategoryID = ?", UnitType, UnitCategoryID)
-    End Function
-
-    ''' <summary>
-    ''' A number given in one unit system's unit of the category, in the other's; text that is no
-    ''' number, or a category without units, is given back as it is.
+    ''' A number given in one unit system's unit of the category, in the other's (temperatures by
+    ''' their scales' formula, other units by the factor of UnitConversion); text that is no number,
+    ''' or a category without units, is given back as it is.
     ''' </summary>
     Private Function ConvertValue(ByVal sValue As String, ByVal UnitCategoryID As Integer, ByVal FromUnitType As Integer, ByVal ToUnitType As Integer) As String
         Dim dValue As Double
         If FromUnitType = ToUnitType OrElse UnitCategoryID <= 0 OrElse Not Double.TryParse(sValue, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dValue) Then Return sValue
-        Dim oValue As Object = GetValue(oConn, "SELECT " & HyDataConversion & " FROM HyData.UnitConversion WHERE FromUnitID = ? AND ToUnitID = ?",
-                                        dValue, CategoryUnitID(UnitCategoryID, FromUnitType), CategoryUnitID(UnitCategoryID, ToUnitType))
+        Dim oValue As Object = GetValue(oConn, "SELECT CASE WHEN f.UnitID = t.UnitID THEN ? " &
+            "WHEN c.InternalName = 'Temperature' THEN (CASE f.InternalName WHEN 'degreefahrenheit' THEN (? - 32) * 5.0 / 9 WHEN 'kelvin' THEN ? - 273.15 ELSE ? END) * (CASE t.InternalName WHEN 'degreefahrenheit' THEN 9.0 / 5 ELSE 1 END) + (CASE t.InternalName WHEN 'degreefahrenheit' THEN 32 WHEN 'kelvin' THEN 273.15 ELSE 0 END) " &
+            "ELSE ? * (SELECT MultiplicationFactor FROM HyData.UnitConversion WHERE FromUnitID = f.UnitID AND ToUnitID = t.UnitID) END " &
+            "FROM HyData.UnitCategory c JOIN HyData.Unit f ON f.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END " &
+            "JOIN HyData.Unit t ON t.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END WHERE c.UnitCategoryID = ?",
+            dValue, dValue, dValue, dValue, dValue, FromUnitType, ToUnitType, UnitCategoryID)
         If oValue Is Nothing Then Return sValue
         Return Math.Round(CDbl(oValue), 6).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
-
-    ''' <summary>
-    ''' The SQL term (over a "?" value and a UnitConversion row) that converts the value.
-    ''' </summary>
-    Private Const HyDataConversion As String = "? * MultiplicationFactor"
 
     Public Function GetCategoryID(ByVal CategoryName As String) As Integer
         Return CInt(If(CategoryIDOf(CategoryName), 0))
@@ -516,11 +510,108 @@ Public Class SubSystemsData
     End Function
 
     Public Function IsNumericProperty(ByVal PropertyDataTypeID As Integer) As Boolean
-        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE DataTypeID = ? AND IsNumeric = 1", PropertyDataTypeID)
+        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND IsNumeric = 1", PropertyDataTypeID)
     End Function
 
     Public Function IsYesNoProperty(ByVal PropertyDataTypeID As Integer) As Boolean
-        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE DataTypeID = ? AND InternalName = 'YesNo'", PropertyDataTypeID)
+        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND InternalName = 'YesNo'", PropertyDataTypeID)
+    End Function
+
+    ''' <summary>
+    ''' A PropertySpec for a SubSystemProperty row with the value given.
+    ''' </summary>
+    Private Shared Function NewSpec(ByVal oRow As DataRow, ByVal sValue As String) As PropertySpec
+        Dim oSpec As New PropertySpec
+        oSpec.InternalName = oRow("InternalName").ToString()
+        oSpec.Name = oRow("DisplayName").ToString()
+        oSpec.SortKey = CInt(oRow("SortKey"))
+        oSpec.Datatype = CType(CInt(If(IsDBNull(oRow("DataTypeID")), 1, oRow("DataTypeID"))), PropertySpec.EnumDataType)
+        oSpec.UnitCategory = CInt(oRow("UnitCategoryID"))
+        oSpec.Value = sValue
+        oSpec.InitalValue = sValue
+        Return oSpec
+    End Function
+
+    ''' <summary>
+    ''' The properties of the sub-system with the model code, values in the database's units: the
+    ''' type properties (Application, Category; made when Nothing is given, their values set from the
+    ''' sub-system) first, then the other mandatory properties and the optional ones it has.
+    ''' </summary>
+    Public Function GetSubSystemProperties(ByVal CompleteModelcode As String, ByVal unitType As Integer, Optional ByRef SubsystemTypeProp As Properties = Nothing) As Properties
+        Dim oTable As DataTable = GetSubSystemProperties(GetSubsystemID(CompleteModelcode))
+        Dim oProperties As New Properties
+        If oTable.Rows.Count = 0 Then Return oProperties
+        Dim oSubSystem As DataRow = oTable.Rows(0)
+        If SubsystemTypeProp Is Nothing Then
+            SubsystemTypeProp = New Properties
+            For Each sName As String In {"Application", "Category"}
+                SubsystemTypeProp.AddProperty(New PropertySpec With {.InternalName = sName, .Name = sName})
+            Next
+        End If
+        For Each oSpec As PropertySpec In SubsystemTypeProp
+            If oTable.Columns.Contains(oSpec.InternalName) Then oSpec.Value = oSubSystem(oSpec.InternalName).ToString() : oSpec.InitalValue = oSpec.Value
+            oProperties.AddProperty(oSpec)
+        Next
+        For Each oRow As DataRow In GetTable(oConn, "SELECT * FROM SubSystemProperty ORDER BY SortKey, PropertyID").Rows
+            Dim sName As String = oRow("InternalName").ToString()
+            If SubsystemTypeProp(sName) IsNot Nothing OrElse Not oTable.Columns.Contains(sName) Then Continue For
+            If CInt(oRow("IsMandatory")) = 0 AndAlso IsDBNull(oSubSystem(sName)) Then Continue For
+            oProperties.AddProperty(NewSpec(oRow, oSubSystem(sName).ToString()))
+        Next
+        Return oProperties
+    End Function
+
+    ''' <summary>
+    ''' The empty properties of a new sub-system of the application: the type properties, then every
+    ''' property used with the application.
+    ''' </summary>
+    Public Function GetHyDrawSubSystemProperties(ByVal Application As String, ByRef SubsystemTypeProp As Properties, ByVal unitType As Integer) As Properties
+        Dim oProperties As New Properties
+        If SubsystemTypeProp IsNot Nothing Then
+            For Each oSpec As PropertySpec In SubsystemTypeProp
+                oProperties.AddProperty(oSpec)
+            Next
+        End If
+        For Each oRow As DataRow In GetProperties(Application).Rows
+            If oProperties(oRow("InternalName").ToString()) Is Nothing Then oProperties.AddProperty(NewSpec(oRow, String.Empty))
+        Next
+        Return oProperties
+    End Function
+
+    ''' <summary>
+    ''' Adds a sub-system from its properties (values in the database's units): the mandatory ones
+    ''' go into its row, the optional ones with a value into its property values.
+    ''' </summary>
+    Public Function AddSubSystem(ByVal subsystemData As Properties, ByVal DrawingName As String, ByVal Application As String, ByVal Category As String, ByVal UnitType As Integer) As Boolean
+        Dim sModelCode As String = If(subsystemData("ModelCode") Is Nothing, String.Empty, subsystemData("ModelCode").Value)
+        If Not AddSubSystem(DrawingName, Category, sModelCode, If(subsystemData("Description") Is Nothing, String.Empty, subsystemData("Description").Value),
+                            If(subsystemData("Manufacturer") Is Nothing, String.Empty, subsystemData("Manufacturer").Value), Application) Then Return False
+        Dim sID As String = LastInsertId(oConn).ToString()
+        For Each oSpec As PropertySpec In subsystemData
+            If oSpec.Value <> String.Empty AndAlso Not IsMandatoryProperty(oSpec.InternalName) Then UpdateOptionalProperty(oSpec.InternalName, sID, oSpec.Value)
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Saves a sub-system's edited properties, given in the unit system UnitType (numbers with units
+    ''' are stored in the database's); an optional property made empty loses its value.
+    ''' </summary>
+    Public Function UpdatesubSystem(ByVal subsystemData As Properties, ByVal IDModelCode As Integer, ByVal Category As String, ByVal UnitType As Integer) As Boolean
+        If Not Bool("SELECT 1 FROM SubSystem WHERE SubSystemID = ?", IDModelCode) Then Return False
+        Dim iDataUnit As Integer = GetCurrentDataUnitType()
+        UpdateMandatoryProperty("Category", IDModelCode.ToString(), Category)
+        For Each oSpec As PropertySpec In subsystemData
+            If oSpec.InternalName = "Category" OrElse Not (IsSubSysPropertyExist(oSpec.InternalName) OrElse oSpec.InternalName = "Application") Then Continue For
+            If oSpec.InternalName = "Application" OrElse IsMandatoryProperty(oSpec.InternalName) Then
+                UpdateMandatoryProperty(oSpec.InternalName, IDModelCode.ToString(), oSpec.Value)
+            ElseIf oSpec.Value = String.Empty Then
+                DeleteOptionalProperty(oSpec.InternalName, IDModelCode.ToString())
+            Else
+                UpdateOptionalProperty(oSpec.InternalName, IDModelCode.ToString(), ConvertValue(oSpec.Value, GetPropertyUnitCategoryID(oSpec.InternalName), UnitType, iDataUnit))
+            End If
+        Next
+        Return True
     End Function
 
     Private disposedValue As Boolean = False

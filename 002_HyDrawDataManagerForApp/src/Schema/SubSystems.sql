@@ -51,3 +51,9 @@ CREATE TABLE SubSystemSetting (
     CurrentUnitType INTEGER NOT NULL
 );
 INSERT INTO SubSystemSetting (CurrentUnitType) VALUES (0);
+-- The mandatory properties (held in SubSystem's columns and master tables), text (data type 1).
+INSERT INTO SubSystemProperty (InternalName, DisplayName, DataTypeID, SortKey, IsMandatory) VALUES
+('ModelCode', 'Model Code', 1, 1, 1),
+('Description', 'Description', 1, 2, 1),
+('Manufacturer', 'Manufacturer', 1, 3, 1),
+('Category', 'Category', 1, 4, 1);
