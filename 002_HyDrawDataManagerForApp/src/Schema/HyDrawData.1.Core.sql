@@ -49,8 +49,8 @@ CREATE TABLE Library (
     ApplicationID INTEGER REFERENCES Application (ApplicationID),
     DatabaseName TEXT NOT NULL DEFAULT '',
     SymbolLibraryPath TEXT NOT NULL DEFAULT '',
-    IsSubSystem INTEGER NOT NULL DEFAULT 0,
-    IsEval INTEGER NOT NULL DEFAULT 0
+    IsSubSystem BOOLEAN NOT NULL DEFAULT 0,
+    IsEval BOOLEAN NOT NULL DEFAULT 0
 );
 
 CREATE TABLE ComponentTypeGroup (
@@ -58,8 +58,8 @@ CREATE TABLE ComponentTypeGroup (
     InternalName TEXT NOT NULL UNIQUE,
     GroupName TEXT NOT NULL,
     ApplicationID INTEGER REFERENCES Application (ApplicationID),
-    IsAccessory INTEGER NOT NULL DEFAULT 0,
-    IsSubSystem INTEGER NOT NULL DEFAULT 0,
+    IsAccessory BOOLEAN NOT NULL DEFAULT 0,
+    IsSubSystem BOOLEAN NOT NULL DEFAULT 0,
     MediumCode TEXT NOT NULL DEFAULT ''
 );
 
@@ -70,8 +70,8 @@ CREATE TABLE ComponentType (
     Category TEXT NOT NULL DEFAULT '',
     ComponentTypeGroupID INTEGER REFERENCES ComponentTypeGroup (ComponentTypeGroupID),
     ApplicationID INTEGER REFERENCES Application (ApplicationID),
-    IsAccessory INTEGER NOT NULL DEFAULT 0,
-    IsSubSystem INTEGER NOT NULL DEFAULT 0,
+    IsAccessory BOOLEAN NOT NULL DEFAULT 0,
+    IsSubSystem BOOLEAN NOT NULL DEFAULT 0,
     UNIQUE (ComponentType, ApplicationID)
 );
 
@@ -79,7 +79,7 @@ CREATE TABLE ComponentType (
 CREATE TABLE PropertyDataType (
     PropertyDataTypeID INTEGER PRIMARY KEY,
     InternalName TEXT NOT NULL UNIQUE,
-    IsNumeric INTEGER NOT NULL DEFAULT 0
+    IsNumeric BOOLEAN NOT NULL DEFAULT 0
 );
 
 -- Model properties (IsDesignProperty 0) and design properties (1) of components, connections and
@@ -88,14 +88,14 @@ CREATE TABLE PropertyDataType (
 CREATE TABLE Property (
     PropertyID INTEGER PRIMARY KEY,
     ObjectKind TEXT NOT NULL DEFAULT 'Component',
-    IsDesignProperty INTEGER NOT NULL DEFAULT 0,
+    IsDesignProperty BOOLEAN NOT NULL DEFAULT 0,
     InternalName TEXT NOT NULL,
     DisplayName TEXT NOT NULL,
     PropertyDataType INTEGER NOT NULL DEFAULT 1 REFERENCES PropertyDataType (PropertyDataTypeID),
     UnitCategory INTEGER NOT NULL DEFAULT 0,
     SortKey INTEGER NOT NULL DEFAULT 0,
-    Displayable INTEGER NOT NULL DEFAULT 1,
-    IsPermanent INTEGER NOT NULL DEFAULT 0,
+    Displayable BOOLEAN NOT NULL DEFAULT 1,
+    IsPermanent BOOLEAN NOT NULL DEFAULT 0,
     SearchOperator TEXT NOT NULL DEFAULT '=',
     SearchDeviation REAL NOT NULL DEFAULT 0,
     LinkedModelPropertyID INTEGER NOT NULL DEFAULT 0,
@@ -124,17 +124,17 @@ CREATE TABLE DisplayPropertyInfo (
     DisplayPropertyID INTEGER NOT NULL REFERENCES DisplayProperty (DisplayPropertyID) ON DELETE CASCADE,
     PropertyIndex INTEGER NOT NULL,
     PropertyID INTEGER NOT NULL REFERENCES Property (PropertyID),
-    IsDesignProperty INTEGER NOT NULL DEFAULT 0,
+    IsDesignProperty BOOLEAN NOT NULL DEFAULT 0,
     Prefix TEXT NOT NULL DEFAULT '',
     Suffix TEXT NOT NULL DEFAULT '',
-    ShowUnit INTEGER NOT NULL DEFAULT 0,
+    ShowUnit BOOLEAN NOT NULL DEFAULT 0,
     PRIMARY KEY (DisplayPropertyID, PropertyIndex)
 );
 
 CREATE TABLE ComponentTypeDisplayProperty (
     ComponentTypeID INTEGER NOT NULL REFERENCES ComponentType (ComponentTypeID) ON DELETE CASCADE,
     DisplayPropertyID INTEGER NOT NULL REFERENCES DisplayProperty (DisplayPropertyID) ON DELETE CASCADE,
-    IsVisible INTEGER NOT NULL DEFAULT 1,
+    IsVisible BOOLEAN NOT NULL DEFAULT 1,
     PRIMARY KEY (ComponentTypeID, DisplayPropertyID)
 );
 
