@@ -273,7 +273,7 @@ Public Class LibrariesData
     ''' </summary>
     Public Sub CheckMissingColumnAndInsertNew()
         Dim oColumns As DataTable = GetTable(oConn, "PRAGMA table_info(SymbolData)")
-        For Each sColumn As String In {"DisplayOrder INTEGER", "VESTModified TEXT", "ModifiedBy TEXT", "DateCreated TEXT", "DateModified TEXT", "IsStackable INTEGER NOT NULL DEFAULT 0"}
+        For Each sColumn As String In {"DisplayOrder INTEGER", "VESTModified TEXT", "ModifiedBy TEXT", "DateCreated TEXT", "DateModified TEXT", "IsStackable BOOLEAN NOT NULL DEFAULT 0"}
             Dim sName As String = sColumn.Split(" "c)(0)
             If oColumns.Select("name = '" & sName & "'").Length = 0 Then Execute(oConn, "ALTER TABLE SymbolData ADD COLUMN " & sColumn)
         Next

@@ -79,22 +79,8 @@ Public Class SubSystemsData
         Throw New ArgumentException("No column " & ColumnName & " in " & TableName)
     End Function
 
-    ''' <summary>
-    ''' A number given in one unit system's unit of the category, in the other's (temperatures by
-    ''' their scales' formula, other units by the factor of UnitConversion); text that is no number,
-    ''' or a category without units, is given back as it is.
-    ''' </summary>
     Private Function ConvertValue(ByVal sValue As String, ByVal UnitCategoryID As Integer, ByVal FromUnitType As Integer, ByVal ToUnitType As Integer) As String
-        Dim dValue As Double
-        If FromUnitType = ToUnitType OrElse UnitCategoryID <= 0 OrElse Not Double.TryParse(sValue, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dValue) Then Return sValue
-        Dim oValue As Object = GetValue(oConn, "SELECT CASE WHEN f.UnitID = t.UnitID THEN ? " &
-            "WHEN c.InternalName = 'Temperature' THEN (CASE f.InternalName WHEN 'degreefahrenheit' THEN (? - 32) * 5.0 / 9 WHEN 'kelvin' THEN ? - 273.15 ELSE ? END) * (CASE t.InternalName WHEN 'degreefahrenheit' THEN 9.0 / 5 ELSE 1 END) + (CASE t.InternalName WHEN 'degreefahrenheit' THEN 32 WHEN 'kelvin' THEN 273.15 ELSE 0 END) " &
-            "ELSE ? * (SELECT MultiplicationFactor FROM HyData.UnitConversion WHERE FromUnitID = f.UnitID AND ToUnitID = t.UnitID) END " &
-            "FROM HyData.UnitCategory c JOIN HyData.Unit f ON f.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END " &
-            "JOIN HyData.Unit t ON t.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END WHERE c.UnitCategoryID = ?",
-            dValue, dValue, dValue, dValue, dValue, FromUnitType, ToUnitType, UnitCategoryID)
-        If oValue Is Nothing Then Return sValue
-        Return Math.Round(CDbl(oValue), 6).ToString(Globalization.CultureInfo.InvariantCulture)
+        Return UnitValues.ConvertValue(oConn, "HyData.", sValue, UnitCategoryID, FromUnitType, ToUnitType)
     End Function
 
     Public Function GetCategoryID(ByVal CategoryName As String) As Integer
@@ -555,7 +541,7 @@ Public Class SubSystemsData
         For Each oRow As DataRow In GetTable(oConn, "SELECT * FROM SubSystemProperty ORDER BY SortKey, PropertyID").Rows
             Dim sName As String = oRow("InternalName").ToString()
             If SubsystemTypeProp(sName) IsNot Nothing OrElse Not oTable.Columns.Contains(sName) Then Continue For
-            If CInt(oRow("IsMandatory")) = 0 AndAlso IsDBNull(oSubSystem(sName)) Then Continue For
+            If Not CBool(oRow("IsMandatory")) AndAlso IsDBNull(oSubSystem(sName)) Then Continue For
             oProperties.AddProperty(NewSpec(oRow, oSubSystem(sName).ToString()))
         Next
         Return oProperties

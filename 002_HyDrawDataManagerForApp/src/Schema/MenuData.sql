@@ -15,7 +15,7 @@ CREATE TABLE SymbolData (
     Path TEXT,
     ApplicationID INTEGER,
     ComponentTypeID INTEGER,
-    IsStackable INTEGER NOT NULL DEFAULT 0,
+    IsStackable BOOLEAN NOT NULL DEFAULT 0,
     DateCreated TEXT,
     DateModified TEXT,
     DisplayOrder INTEGER,

@@ -28,10 +28,10 @@ CREATE TABLE SubSystemProperty (
     DataTypeID INTEGER,
     UnitCategoryID INTEGER NOT NULL DEFAULT 0,
     SortKey INTEGER NOT NULL DEFAULT 0,
-    IsMandatory INTEGER NOT NULL DEFAULT 0,
-    UsedWithHydraulic INTEGER NOT NULL DEFAULT 1,
-    UsedWithPneumatic INTEGER NOT NULL DEFAULT 1,
-    UsedWithElectrical INTEGER NOT NULL DEFAULT 1
+    IsMandatory BOOLEAN NOT NULL DEFAULT 0,
+    UsedWithHydraulic BOOLEAN NOT NULL DEFAULT 1,
+    UsedWithPneumatic BOOLEAN NOT NULL DEFAULT 1,
+    UsedWithElectrical BOOLEAN NOT NULL DEFAULT 1
 );
 -- Values of the optional properties, in the database's unit system (SubSystemSetting).
 CREATE TABLE SubSystemPropertyValue (
