@@ -19,7 +19,7 @@ Public Class LibrariesData
     ''' <summary>
     ''' Connection to the library's menu database, with the data database attached.
     ''' </summary>
-    Public oConn As OdbcConnection
+    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' Opens (or makes) the library's menu database at libraryPath and attaches the data database
@@ -59,15 +59,11 @@ Public Class LibrariesData
     End Function
 
     ''' <summary>
-    ''' Stamps the symbol's modification date (and, for a sub-system, the modification by the
-    ''' program's own data, VESTModified, too).
+    ''' Stamps the symbol's modification date. A sub-system library's symbols (IsSubSystem) are kept
+    ''' in the same table, so the flag changes nothing here.
     ''' </summary>
     Public Function UpdateDateModified(ByVal SymbolName As String, ByVal IsSubSystem As Boolean) As Boolean
-        Dim sNow As String = Now.ToString("yyyy-MM-dd HH:mm:ss")
-        If IsSubSystem Then
-            Return Execute(oConn, "UPDATE SymbolData SET DateModified = ?, VESTModified = ? WHERE DrawingName = ?", sNow, sNow, SymbolName) > 0
-        End If
-        Return Execute(oConn, "UPDATE SymbolData SET DateModified = ? WHERE DrawingName = ?", sNow, SymbolName) > 0
+        Return Execute(oConn, "UPDATE SymbolData SET DateModified = ? WHERE DrawingName = ?", Now.ToString("yyyy-MM-dd HH:mm:ss"), SymbolName) > 0
     End Function
 
     ''' <summary>

@@ -15,7 +15,7 @@ Public Class SubSystemsData
     ''' <summary>
     ''' Connection to the sub-systems database, with the data database attached.
     ''' </summary>
-    Public oConn As OdbcConnection
+    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' The base query of the sub-system lists: one row a sub-system with its mandatory properties.
