@@ -11,7 +11,7 @@ Friend Module DataFiles
     ''' says).
     ''' </summary>
     Friend Function DataDatabaseFile(ByVal DataPath As String) As String
-        Return Path.Combine(DataPath, "HyDrawData.db")
+        Return LocalPath(Path.Combine(DataPath, "HyDrawData.db"))
     End Function
 
     ''' <summary>
@@ -25,7 +25,15 @@ Friend Module DataFiles
     ''' The sub-systems database in the folder SubSystemDataPath.
     ''' </summary>
     Friend Function SubSystemsDatabaseFile(ByVal SubSystemDataPath As String) As String
-        Return Path.Combine(SubSystemDataPath, "SubSystems.db")
+        Return LocalPath(Path.Combine(SubSystemDataPath, "SubSystems.db"))
+    End Function
+
+    ''' <summary>
+    ''' The path with this system's folder separator: the callers build paths with "\", which the
+    ''' ODBC driver, opening the file itself, would otherwise take as part of a file name.
+    ''' </summary>
+    Friend Function LocalPath(ByVal sPath As String) As String
+        Return sPath.Replace("\"c, Path.DirectorySeparatorChar)
     End Function
 
 End Module

@@ -27,7 +27,7 @@ Public Class LibrariesData
     ''' </summary>
     Public Sub New(ByVal libraryPath As String, ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
         DataFiles.OpenDataDatabase(DataPath).Dispose()
-        oConn = OpenDatabase(libraryPath, "MenuData")
+        oConn = OpenDatabase(DataFiles.LocalPath(libraryPath), "MenuData")
         Execute(oConn, "ATTACH DATABASE ? AS HyData", DataFiles.DataDatabaseFile(DataPath))
         If Not IsDisplayOrderChecked Then
             Execute(oConn, "UPDATE SymbolData SET DisplayOrder = (SELECT COUNT(*) FROM SymbolData s WHERE s.NodeID = SymbolData.NodeID AND (s.DisplayOrder IS NOT NULL OR s.SymbolID < SymbolData.SymbolID)) + 1 WHERE DisplayOrder IS NULL")
