@@ -406,7 +406,7 @@ Public Class SubSystemsData
         If Bool("SELECT 1 FROM MasterPropertyValue WHERE PropertyID = ?", iProperty) Then
             Return GetTable(oConn, "SELECT Value FROM MasterPropertyValue WHERE PropertyID = ? ORDER BY Value", iProperty)
         End If
-        If Bool("SELECT 1 FROM main.sqlite_master WHERE name = 'SubSystem' AND ? IN (SELECT name FROM pragma_table_info('SubSystem'))", PropInternalName) Then
+        If Bool("SELECT 1 FROM pragma_table_info('SubSystem') WHERE name = ?", PropInternalName) Then
             Dim sColumn As String = SchemaName("SubSystem", PropInternalName)
             Return GetTable(oConn, "SELECT " & sColumn & " FROM SubSystem WHERE " & sColumn & " IS NOT NULL GROUP BY " & sColumn & " ORDER BY MAX(SubSystemID)")
         End If
