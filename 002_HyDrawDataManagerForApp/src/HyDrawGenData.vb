@@ -316,6 +316,37 @@ Public Class HyDrawGenData : Implements IDisposable
         Return GetTable(oConn, ConnectionPropertyColumns & "WHERE p.ObjectKind = 'Connection' AND p.IsDesignProperty ORDER BY p.SortKey, p.PropertyID")
     End Function
 
+    Private Const LinkedToConnectionType As String = " AND p.PropertyID IN (SELECT l.PropertyID FROM ConnectionPropertyLink l WHERE l.ConnectionTypeID = 0 OR l.ConnectionTypeID IN " &
+        "(SELECT ConnectionTypeID FROM ConnectionType WHERE InternalName = ? OR DisplayName = ?))"
+
+    ''' <summary>
+    ''' The model properties of connection lines linked to the connection type (by internal or
+    ''' display name), or to every type (the link tables of Schema/HyDrawData.2.Connections.sql).
+    ''' </summary>
+    Public Function GetLinkedModelPropertiesToConnectionType(ByVal ConnectorType As String) As DataTable
+        Return GetTable(oConn, ConnectionPropertyColumns & "WHERE p.ObjectKind = 'Connection' AND NOT p.IsDesignProperty" & LinkedToConnectionType & " ORDER BY p.SortKey, p.PropertyID", ConnectorType, ConnectorType)
+    End Function
+
+    ''' <summary>
+    ''' The design properties of connection lines linked to the connection type, or to every type.
+    ''' </summary>
+    Public Function GetLinkedDesignPropertiesToConnectionType(ByVal ConnectorType As String) As DataTable
+        Return GetTable(oConn, ConnectionPropertyColumns & "WHERE p.ObjectKind = 'Connection' AND p.IsDesignProperty" & LinkedToConnectionType & " ORDER BY p.SortKey, p.PropertyID", ConnectorType, ConnectorType)
+    End Function
+
+    ''' <summary>
+    ''' Gives the connection types of the data database in the folder DataPath the line types of
+    ''' ISO 1219-1: pilot, drain, control and flushing lines dashed, enclosure (boundary) lines
+    ''' chain-dotted, every other (working) line continuous.
+    ''' </summary>
+    Public Sub UpdateConnectionLineAsperISO(ByVal DataPath As String)
+        Using oData As OdbcConnection = OpenDataDatabaseIn(DataPath)
+            Execute(oData, "UPDATE ConnectionType SET LineType = CASE " &
+                    "WHEN lower(InternalName) LIKE '%pilot%' OR lower(InternalName) LIKE '%drain%' OR lower(InternalName) LIKE '%control%' OR lower(InternalName) LIKE '%flush%' THEN ? " &
+                    "WHEN lower(InternalName) LIKE '%enclosure%' OR lower(InternalName) LIKE '%boundary%' THEN ? ELSE ? END", "DASHED", "DASHDOT", "CONTINUOUS")
+        End Using
+    End Sub
+
 #End Region
 
     ''' <summary>
