@@ -141,15 +141,15 @@ Public Class ConnectionLineData
     End Function
 
     Public Function GetConnectionInternalName(ByVal displayName As String) As String
-        Return Text("SELECT InternalName FROM ConnectionType WHERE DisplayName = ?", displayName)
+        Return GetText(oConn, "SELECT InternalName FROM ConnectionType WHERE DisplayName = ?", displayName)
     End Function
 
     Public Function GetConnectionDisplayName(ByVal ConnInternalName As String) As String
-        Return Text("SELECT DisplayName FROM ConnectionType WHERE InternalName = ?", ConnInternalName)
+        Return GetText(oConn, "SELECT DisplayName FROM ConnectionType WHERE InternalName = ?", ConnInternalName)
     End Function
 
     Public Function GetConnectionTypeID(ByVal InternalName As String) As Integer
-        Return Number("SELECT ConnectionTypeID FROM ConnectionType WHERE InternalName = ?", InternalName)
+        Return GetInteger(oConn, "SELECT ConnectionTypeID FROM ConnectionType WHERE InternalName = ?", InternalName)
     End Function
 
     ''' <summary>
@@ -168,11 +168,11 @@ Public Class ConnectionLineData
     End Function
 
     Public Function GetLineTypeID(ByVal LineType As String) As Integer
-        Return Number("SELECT LineTypeID FROM LineType WHERE LineType = ? OR InternalName = ?", LineType, LineType)
+        Return GetInteger(oConn, "SELECT LineTypeID FROM LineType WHERE LineType = ? OR InternalName = ?", LineType, LineType)
     End Function
 
     Public Function GetLineTypeInternalName(ByVal LineType As String) As String
-        Return Text("SELECT InternalName FROM LineType WHERE LineType = ? OR InternalName = ?", LineType, LineType)
+        Return GetText(oConn, "SELECT InternalName FROM LineType WHERE LineType = ? OR InternalName = ?", LineType, LineType)
     End Function
 
     Public Function IsConnTypeLinkedToPhysicalConnectionType(ByVal ConnTypeID As String, ByVal LineTypeID As Integer) As Boolean
@@ -247,7 +247,7 @@ Public Class ConnectionLineData
     ''' </summary>
     Private Function DatabaseValue(ByVal InternalName As String, ByVal dValue As Double, ByVal UnitType As Integer) As Double
         Dim iCategory As Integer = GetPropertyUnitCategoryID(InternalName)
-        Dim iStored As Integer = Number("SELECT CurrentUnitType FROM UnitCategory WHERE UnitCategoryID = ?", iCategory)
+        Dim iStored As Integer = GetInteger(oConn, "SELECT CurrentUnitType FROM UnitCategory WHERE UnitCategoryID = ?", iCategory)
         Return Double.Parse(UnitValues.ConvertValue(oConn, "", dValue.ToString(Globalization.CultureInfo.InvariantCulture), iCategory, UnitType, iStored), Globalization.CultureInfo.InvariantCulture)
     End Function
 
@@ -259,7 +259,7 @@ Public Class ConnectionLineData
     End Function
 
     Public Function GetDesignPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return Number("SELECT PropertyDataType FROM Property WHERE ObjectKind = 'Connection' AND IsDesignProperty = 1 AND InternalName = ?", InternalName)
+        Return GetInteger(oConn, "SELECT PropertyDataType FROM Property WHERE ObjectKind = 'Connection' AND IsDesignProperty = 1 AND InternalName = ?", InternalName)
     End Function
 
     ''' <summary>

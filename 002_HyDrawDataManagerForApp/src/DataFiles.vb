@@ -1,4 +1,3 @@
-Imports System.Data.Odbc
 Imports System.IO
 
 ''' <summary>
@@ -11,14 +10,7 @@ Friend Module DataFiles
     ''' says).
     ''' </summary>
     Friend Function DataDatabaseFile(ByVal DataPath As String) As String
-        Return LocalPath(Path.Combine(DataPath, "HyDrawData.db"))
-    End Function
-
-    ''' <summary>
-    ''' An open connection to the data database, made from the HyDrawData scripts when missing.
-    ''' </summary>
-    Friend Function OpenDataDatabase(ByVal DataPath As String) As OdbcConnection
-        Return OpenDatabase(DataDatabaseFile(DataPath), "HyDrawData")
+        Return LocalPath(Path.Combine(DataPath, DataDatabaseFileName))
     End Function
 
     ''' <summary>

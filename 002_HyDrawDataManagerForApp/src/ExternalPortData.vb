@@ -56,7 +56,7 @@ Public Class ExternalPortData
     ''' The display name of a port model or design property.
     ''' </summary>
     Public Function GetPortPropertyDisplayName(ByVal internalName As String) As String
-        Return Text("SELECT DisplayName FROM Property WHERE ObjectKind = 'Port' AND InternalName = ? ORDER BY IsDesignProperty", internalName)
+        Return GetText(oConn, "SELECT DisplayName FROM Property WHERE ObjectKind = 'Port' AND InternalName = ? ORDER BY IsDesignProperty", internalName)
     End Function
 
     ''' <summary>
@@ -128,7 +128,7 @@ Public Class ExternalPortData
     Public Function SavePortDataToLibrary(ByVal portData As ModelData, ByVal unitType As Integer) As Boolean
         Dim oValues As List(Of Object) = Nothing
         Dim oColumns As List(Of String) = PortColumns(portData, oValues)
-        Return Execute(oConn, "INSERT INTO PortSize (" & String.Join(", ", oColumns) & ") VALUES (" & String.Join(", ", Enumerable.Repeat("?", oColumns.Count)) & ")", oValues.ToArray()) > 0
+        Return Execute(oConn, "INSERT INTO PortSize (" & String.Join(", ", oColumns) & ") VALUES (" & InList(oColumns.Count) & ")", oValues.ToArray()) > 0
     End Function
 
     ''' <summary>

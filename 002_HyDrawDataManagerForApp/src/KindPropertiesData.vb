@@ -22,17 +22,8 @@ Public MustInherit Class KindPropertiesData
 
     Protected Sub New(ByVal DataPath As String, ByVal ObjectKind As String)
         sKind = ObjectKind
-        oConn = DataFiles.OpenDataDatabase(DataPath)
+        oConn = OpenDataDatabaseIn(DataPath)
     End Sub
-
-    Protected Function Text(ByVal sql As String, ByVal ParamArray values() As Object) As String
-        Dim oValue As Object = GetValue(oConn, sql, values)
-        Return If(oValue Is Nothing, String.Empty, oValue.ToString())
-    End Function
-
-    Protected Function Number(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
-        Return CInt(If(GetValue(oConn, sql, values), 0))
-    End Function
 
     ''' <summary>
     ''' One column of the kind's property (design: IsDesignProperty 1) found by a column's value.
@@ -53,7 +44,7 @@ Public MustInherit Class KindPropertiesData
     ''' The display name of the unit of the property's category in the unit system.
     ''' </summary>
     Private Function Units(ByVal InternalName As String, ByVal bDesign As Boolean, ByVal UnitType As Integer) As String
-        Return Text("SELECT u.DisplayName FROM Property p JOIN UnitCategory c ON c.UnitCategoryID = p.UnitCategory JOIN Unit u ON u.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END " &
+        Return GetText(oConn, "SELECT u.DisplayName FROM Property p JOIN UnitCategory c ON c.UnitCategoryID = p.UnitCategory JOIN Unit u ON u.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END " &
                     "WHERE p.ObjectKind = ? AND p.IsDesignProperty = ? AND p.InternalName = ?", UnitType, sKind, If(bDesign, 1, 0), InternalName)
     End Function
 
@@ -132,8 +123,7 @@ Public MustInherit Class KindPropertiesData
     ''' </summary>
     Public Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
         Dim oNames() As Object = InternalName.Where(Function(s) s IsNot Nothing).Cast(Of Object).ToArray()
-        Dim sList As String = If(oNames.Length = 0, "NULL", String.Join(",", Enumerable.Repeat("?", oNames.Length)))
-        Return GetTable(oConn, "SELECT InternalName, MAX(UnitCategory) AS UnitCategory FROM Property WHERE ObjectKind = ? AND InternalName IN (" & sList & ") GROUP BY InternalName", {CObj(sKind)}.Concat(oNames).ToArray())
+        Return GetTable(oConn, "SELECT InternalName, MAX(UnitCategory) AS UnitCategory FROM Property WHERE ObjectKind = ? AND InternalName IN (" & InList(oNames.Length) & ") GROUP BY InternalName", {CObj(sKind)}.Concat(oNames).ToArray())
     End Function
 
     Public Function GetUnitCategorywithInternalNameForDisplayFormat(ByVal prop1 As String, ByVal prop2 As String, ByVal prop3 As String) As DataTable
@@ -148,7 +138,7 @@ Public MustInherit Class KindPropertiesData
     End Function
 
     Public Function GetDisplayPropertyIDByInternalName(ByVal InternalName As String) As Integer
-        Return Number("SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = ? AND InternalName = ?", sKind, InternalName)
+        Return GetInteger(oConn, "SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = ? AND InternalName = ?", sKind, InternalName)
     End Function
 
     ''' <summary>
@@ -166,9 +156,8 @@ Public MustInherit Class KindPropertiesData
     Public Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
         Dim iColumn As Integer = If(displayPropID.Columns.Contains("DisplayPropertyID"), displayPropID.Columns("DisplayPropertyID").Ordinal, 0)
         Dim oIDs() As Object = displayPropID.Rows.Cast(Of DataRow).Select(Function(r) r(iColumn)).ToArray()
-        Dim sList As String = If(oIDs.Length = 0, "NULL", String.Join(",", Enumerable.Repeat("?", oIDs.Length)))
         Return GetTable(oConn, "SELECT i.*, p.InternalName, p.DisplayName, p.PropertyDataType, p.UnitCategory FROM DisplayPropertyInfo i JOIN Property p ON p.PropertyID = i.PropertyID " &
-                        "WHERE i.DisplayPropertyID IN (" & sList & ") ORDER BY i.DisplayPropertyID, i.PropertyIndex", oIDs)
+                        "WHERE i.DisplayPropertyID IN (" & InList(oIDs.Length) & ") ORDER BY i.DisplayPropertyID, i.PropertyIndex", oIDs)
     End Function
 
     Private disposedValue As Boolean = False

@@ -26,7 +26,7 @@ Public Class LibrariesData
     ''' under DataPath. The last argument is the caller's mode and is not used here.
     ''' </summary>
     Public Sub New(ByVal libraryPath As String, ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
-        DataFiles.OpenDataDatabase(DataPath).Dispose()
+        OpenDataDatabaseIn(DataPath).Dispose()
         oConn = OpenDatabase(DataFiles.LocalPath(libraryPath), "MenuData")
         Execute(oConn, "ATTACH DATABASE ? AS HyData", DataFiles.DataDatabaseFile(DataPath))
         If Not IsDisplayOrderChecked Then
@@ -34,14 +34,6 @@ Public Class LibrariesData
             IsDisplayOrderChecked = True
         End If
     End Sub
-
-    ''' <summary>
-    ''' "?,?,..." for count values; "NULL" for none, so that IN (...) then matches no row.
-    ''' </summary>
-    Private Shared Function Placeholders(ByVal count As Integer) As String
-        If count = 0 Then Return "NULL"
-        Return String.Join(",", Enumerable.Repeat("?", count))
-    End Function
 
     Private Function ComponentTypeID(ByVal compType As String) As Object
         Return GetValue(oConn, "SELECT ComponentTypeID FROM HyData.ComponentType WHERE ComponentType = ?", compType)
@@ -152,7 +144,7 @@ Public Class LibrariesData
     ''' The symbols of the given component types.
     ''' </summary>
     Public Function SearchSymbols(ByVal ComponentTypeID() As Integer) As DataTable
-        Return GetTable(oConn, "SELECT * FROM SymbolData WHERE ComponentTypeID IN (" & Placeholders(ComponentTypeID.Length) & ") ORDER BY NodeID, DisplayOrder", ComponentTypeID.Cast(Of Object).ToArray())
+        Return GetTable(oConn, "SELECT * FROM SymbolData WHERE ComponentTypeID IN (" & InList(ComponentTypeID.Length) & ") ORDER BY NodeID, DisplayOrder", ComponentTypeID.Cast(Of Object).ToArray())
     End Function
 
     ''' <summary>
@@ -160,7 +152,7 @@ Public Class LibrariesData
     ''' their parent folders: the menu tree cut down to those types.
     ''' </summary>
     Public Function GetCompleteManuDataWithComponentType(ByVal ComponentTypeID() As Integer) As DataTable
-        Return GetTable(oConn, "WITH RECURSIVE Tree(NodeID) AS (SELECT NodeID FROM SymbolData WHERE ComponentTypeID IN (" & Placeholders(ComponentTypeID.Length) & ") " &
+        Return GetTable(oConn, "WITH RECURSIVE Tree(NodeID) AS (SELECT NodeID FROM SymbolData WHERE ComponentTypeID IN (" & InList(ComponentTypeID.Length) & ") " &
                         "UNION SELECT m.ParentNodeID FROM MenuData m JOIN Tree t ON m.NodeID = t.NodeID WHERE m.ParentNodeID <> 0) " &
                         "SELECT NodeID, ParentNodeID, NodeName, NodeOrder FROM MenuData WHERE NodeID IN (SELECT NodeID FROM Tree) ORDER BY ParentNodeID, NodeOrder, NodeID", ComponentTypeID.Cast(Of Object).ToArray())
     End Function
@@ -169,7 +161,7 @@ Public Class LibrariesData
     ''' DrawingName and Path of the symbols of the component types in the collection.
     ''' </summary>
     Public Function GetDwgNameAndPathbyCompID(ByVal ComponentTypeIDs As Collection) As DataTable
-        Return GetTable(oConn, "SELECT DrawingName, Path, ComponentTypeID FROM SymbolData WHERE ComponentTypeID IN (" & Placeholders(ComponentTypeIDs.Count) & ")", ComponentTypeIDs.Cast(Of Object).ToArray())
+        Return GetTable(oConn, "SELECT DrawingName, Path, ComponentTypeID FROM SymbolData WHERE ComponentTypeID IN (" & InList(ComponentTypeIDs.Count) & ")", ComponentTypeIDs.Cast(Of Object).ToArray())
     End Function
 
     Public Function GetDwgNameAndPathbyCompID(ByVal ComponentTypeID As Integer) As DataTable
@@ -234,7 +226,7 @@ Public Class LibrariesData
     ''' The rows of the symbols named in the collection.
     ''' </summary>
     Public Function FetchDataTablebyDrawingNames(ByVal dwgsList As Collection) As DataTable
-        Return GetTable(oConn, "SELECT * FROM SymbolData WHERE DrawingName IN (" & Placeholders(dwgsList.Count) & ")", dwgsList.Cast(Of Object).ToArray())
+        Return GetTable(oConn, "SELECT * FROM SymbolData WHERE DrawingName IN (" & InList(dwgsList.Count) & ")", dwgsList.Cast(Of Object).ToArray())
     End Function
 
     Public Function GetCountByDrawingName(ByVal newDwgName As String) As Integer

@@ -29,26 +29,13 @@ Public Class SubSystemsData
     ''' in DataPath. The last argument is the caller's mode and is not used here.
     ''' </summary>
     Public Sub New(ByVal SubSystemDataPath As String, ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
-        DataFiles.OpenDataDatabase(DataPath).Dispose()
+        OpenDataDatabaseIn(DataPath).Dispose()
         oConn = OpenDatabase(DataFiles.SubSystemsDatabaseFile(SubSystemDataPath), "SubSystems")
         Execute(oConn, "ATTACH DATABASE ? AS HyData", DataFiles.DataDatabaseFile(DataPath))
     End Sub
 
-    Private Function Bool(ByVal sql As String, ByVal ParamArray values() As Object) As Boolean
-        Return GetValue(oConn, sql, values) IsNot Nothing
-    End Function
-
-    Private Function Text(ByVal sql As String, ByVal ParamArray values() As Object) As String
-        Dim oValue As Object = GetValue(oConn, sql, values)
-        Return If(oValue Is Nothing, String.Empty, oValue.ToString())
-    End Function
-
-    Private Function Number(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
-        Return CInt(If(GetValue(oConn, sql, values), 0))
-    End Function
-
     Private Function PropertyID(ByVal InternalName As String) As Integer
-        Return Number("SELECT PropertyID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
+        Return GetInteger(oConn, "SELECT PropertyID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
     End Function
 
     Private Function ManufacturerID(ByVal Manufacturer As String) As Object
@@ -113,11 +100,11 @@ Public Class SubSystemsData
     End Function
 
     Public Function GetInternalName(ByVal PropertyID As Integer) As String
-        Return Text("SELECT InternalName FROM SubSystemProperty WHERE PropertyID = ?", PropertyID)
+        Return GetText(oConn, "SELECT InternalName FROM SubSystemProperty WHERE PropertyID = ?", PropertyID)
     End Function
 
     Public Function GetInternalName(ByVal DisplayName As String) As String
-        Return Text("SELECT InternalName FROM SubSystemProperty WHERE DisplayName = ?", DisplayName)
+        Return GetText(oConn, "SELECT InternalName FROM SubSystemProperty WHERE DisplayName = ?", DisplayName)
     End Function
 
     ''' <summary>
@@ -162,7 +149,7 @@ Public Class SubSystemsData
     End Function
 
     Public Function GetPropertyDisplayName(ByVal internalname As String) As String
-        Return Text("SELECT DisplayName FROM SubSystemProperty WHERE InternalName = ?", internalname)
+        Return GetText(oConn, "SELECT DisplayName FROM SubSystemProperty WHERE InternalName = ?", internalname)
     End Function
 
     ''' <summary>
@@ -170,12 +157,12 @@ Public Class SubSystemsData
     ''' metric); empty for a property without units.
     ''' </summary>
     Public Function GetPropertyUnits(ByVal InternalName As String, ByVal UnitType As Integer) As String
-        Return Text("SELECT u.DisplayName FROM SubSystemProperty p JOIN HyData.UnitCategory c ON c.UnitCategoryID = p.UnitCategoryID " &
+        Return GetText(oConn, "SELECT u.DisplayName FROM SubSystemProperty p JOIN HyData.UnitCategory c ON c.UnitCategoryID = p.UnitCategoryID " &
                     "JOIN HyData.Unit u ON u.UnitID = CASE WHEN ? = 1 THEN c.UnitIDImperial ELSE c.UnitIDMetric END WHERE p.InternalName = ?", UnitType, InternalName)
     End Function
 
     Public Function GetDrawingName(ByVal SubSystemID As Integer) As String
-        Return Text("SELECT DrawingName FROM SubSystem WHERE SubSystemID = ?", SubSystemID)
+        Return GetText(oConn, "SELECT DrawingName FROM SubSystem WHERE SubSystemID = ?", SubSystemID)
     End Function
 
     ''' <summary>
@@ -276,7 +263,7 @@ Public Class SubSystemsData
     Public Function GetMasterPropertyID(ByVal PropertyTableName As String, ByVal columnName As String, ByVal propertyData As String) As Integer
         Dim sTable As String = SchemaName(PropertyTableName)
         Dim sKey As String = GetTable(oConn, "PRAGMA main.table_info(" & sTable & ")").Select("pk = 1")(0)("name").ToString()
-        Return Number("SELECT " & sKey & " FROM " & sTable & " WHERE " & SchemaName(sTable, columnName) & " = ?", propertyData)
+        Return GetInteger(oConn, "SELECT " & sKey & " FROM " & sTable & " WHERE " & SchemaName(sTable, columnName) & " = ?", propertyData)
     End Function
 
     ''' <summary>
@@ -304,19 +291,19 @@ Public Class SubSystemsData
     End Function
 
     Public Function IsPropertyExist(ByVal DisplayName As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystemProperty WHERE DisplayName = ?", DisplayName)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemProperty WHERE DisplayName = ?", DisplayName)
     End Function
 
     Public Function IsSubSysPropertyExist(ByVal InternalName As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystemProperty WHERE InternalName = ?", InternalName)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemProperty WHERE InternalName = ?", InternalName)
     End Function
 
     Public Function IsCategoryExist(ByVal CategoryName As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystemCategory WHERE Category = ?", CategoryName)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemCategory WHERE Category = ?", CategoryName)
     End Function
 
     Public Function IsModelCodeExist(ByVal modelcode As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystem WHERE ModelCode = ?", modelcode)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystem WHERE ModelCode = ?", modelcode)
     End Function
 
     ''' <summary>
@@ -324,29 +311,29 @@ Public Class SubSystemsData
     ''' </summary>
     Public Function IsMasterPropValueUsed(ByVal PropertyName As String, ByVal Value As String) As Boolean
         Select Case PropertyName
-            Case "Manufacturer" : Return Bool("SELECT 1 FROM SubSystem s JOIN Manufacturer m ON m.ManufacturerID = s.ManufacturerID WHERE m.Manufacturer = ?", Value)
+            Case "Manufacturer" : Return GetFlag(oConn, "SELECT 1 FROM SubSystem s JOIN Manufacturer m ON m.ManufacturerID = s.ManufacturerID WHERE m.Manufacturer = ?", Value)
             Case "Category" : Return IsCategoryUsed(Value)
         End Select
-        Return Bool("SELECT 1 FROM SubSystemPropertyValue v JOIN SubSystemProperty p ON p.PropertyID = v.PropertyID WHERE p.InternalName = ? AND v.Value = ?", PropertyName, Value)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemPropertyValue v JOIN SubSystemProperty p ON p.PropertyID = v.PropertyID WHERE p.InternalName = ? AND v.Value = ?", PropertyName, Value)
     End Function
 
     Public Function IsCategoryUsed(ByVal CategoryName As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystem s JOIN SubSystemCategory c ON c.CategoryID = s.CategoryID WHERE c.Category = ?", CategoryName)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystem s JOIN SubSystemCategory c ON c.CategoryID = s.CategoryID WHERE c.Category = ?", CategoryName)
     End Function
 
     Public Function GetPropertyUnitCategoryID(ByVal InternalName As String) As Integer
-        Return Number("SELECT UnitCategoryID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
+        Return GetInteger(oConn, "SELECT UnitCategoryID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
     End Function
 
     Public Function GetPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return Number("SELECT DataTypeID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
+        Return GetInteger(oConn, "SELECT DataTypeID FROM SubSystemProperty WHERE InternalName = ?", InternalName)
     End Function
 
     ''' <summary>
     ''' The unit system the stored values are in (0 metric, 1 imperial).
     ''' </summary>
     Public Function GetCurrentDataUnitType() As Integer
-        Return Number("SELECT CurrentUnitType FROM SubSystemSetting")
+        Return GetInteger(oConn, "SELECT CurrentUnitType FROM SubSystemSetting")
     End Function
 
     ''' <summary>
@@ -367,18 +354,18 @@ Public Class SubSystemsData
     ''' </summary>
     Public Function IsMasterPropertyValueExists(ByVal TableName As String, ByVal FiledName As String, ByVal Value As String) As Boolean
         Dim sTable As String = SchemaName(TableName)
-        Return Bool("SELECT 1 FROM " & sTable & " WHERE " & SchemaName(sTable, FiledName) & " = ?", Value)
+        Return GetFlag(oConn, "SELECT 1 FROM " & sTable & " WHERE " & SchemaName(sTable, FiledName) & " = ?", Value)
     End Function
 
     ''' <summary>
     ''' The ID of the sub-system with the model code ("0" when there is none).
     ''' </summary>
     Public Function GetSubsystemID(ByVal ModelCode As String) As String
-        Return Number("SELECT SubSystemID FROM SubSystem WHERE ModelCode = ?", ModelCode).ToString()
+        Return GetInteger(oConn, "SELECT SubSystemID FROM SubSystem WHERE ModelCode = ?", ModelCode).ToString()
     End Function
 
     Public Function GetApplicationID(ByVal SubsystemID As Integer) As String
-        Return Text("SELECT ApplicationID FROM SubSystem WHERE SubSystemID = ?", SubsystemID)
+        Return GetText(oConn, "SELECT ApplicationID FROM SubSystem WHERE SubSystemID = ?", SubsystemID)
     End Function
 
     ''' <summary>
@@ -403,10 +390,10 @@ Public Class SubSystemsData
             Case "Category" : Return GetTable(oConn, "SELECT Category FROM SubSystemCategory ORDER BY Category")
         End Select
         Dim iProperty As Integer = PropertyID(PropInternalName)
-        If Bool("SELECT 1 FROM MasterPropertyValue WHERE PropertyID = ?", iProperty) Then
+        If GetFlag(oConn, "SELECT 1 FROM MasterPropertyValue WHERE PropertyID = ?", iProperty) Then
             Return GetTable(oConn, "SELECT Value FROM MasterPropertyValue WHERE PropertyID = ? ORDER BY Value", iProperty)
         End If
-        If Bool("SELECT 1 FROM pragma_table_info('SubSystem') WHERE name = ?", PropInternalName) Then
+        If GetFlag(oConn, "SELECT 1 FROM pragma_table_info('SubSystem') WHERE name = ?", PropInternalName) Then
             Dim sColumn As String = SchemaName("SubSystem", PropInternalName)
             Return GetTable(oConn, "SELECT " & sColumn & " FROM SubSystem WHERE " & sColumn & " IS NOT NULL GROUP BY " & sColumn & " ORDER BY MAX(SubSystemID)")
         End If
@@ -417,11 +404,11 @@ Public Class SubSystemsData
     ''' True when a sub-system of the application has a value for the property.
     ''' </summary>
     Public Function IsPropertyUsed(ByVal PropInternalName As String, ByVal AppID As Integer) As Boolean
-        Return Bool("SELECT 1 FROM SubSystemPropertyValue v JOIN SubSystemProperty p ON p.PropertyID = v.PropertyID JOIN SubSystem s ON s.SubSystemID = v.SubSystemID WHERE p.InternalName = ? AND s.ApplicationID = ?", PropInternalName, AppID)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemPropertyValue v JOIN SubSystemProperty p ON p.PropertyID = v.PropertyID JOIN SubSystem s ON s.SubSystemID = v.SubSystemID WHERE p.InternalName = ? AND s.ApplicationID = ?", PropInternalName, AppID)
     End Function
 
     Public Function IsMandatoryProperty(ByVal PropInternalName As String) As Boolean
-        Return Bool("SELECT 1 FROM SubSystemProperty WHERE InternalName = ? AND IsMandatory = 1", PropInternalName)
+        Return GetFlag(oConn, "SELECT 1 FROM SubSystemProperty WHERE InternalName = ? AND IsMandatory = 1", PropInternalName)
     End Function
 
     ''' <summary>
@@ -445,7 +432,7 @@ Public Class SubSystemsData
     End Function
 
     Public Function GetApplicationName(ByVal ApplicationID As Integer) As String
-        Return Text("SELECT ApplicationName FROM HyData.Application WHERE ApplicationID = ?", ApplicationID)
+        Return GetText(oConn, "SELECT ApplicationName FROM HyData.Application WHERE ApplicationID = ?", ApplicationID)
     End Function
 
     ''' <summary>
@@ -496,11 +483,11 @@ Public Class SubSystemsData
     End Function
 
     Public Function IsNumericProperty(ByVal PropertyDataTypeID As Integer) As Boolean
-        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND IsNumeric = 1", PropertyDataTypeID)
+        Return GetFlag(oConn, "SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND IsNumeric = 1", PropertyDataTypeID)
     End Function
 
     Public Function IsYesNoProperty(ByVal PropertyDataTypeID As Integer) As Boolean
-        Return Bool("SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND InternalName = 'YesNo'", PropertyDataTypeID)
+        Return GetFlag(oConn, "SELECT 1 FROM HyData.PropertyDataType WHERE PropertyDataTypeID = ? AND InternalName = 'YesNo'", PropertyDataTypeID)
     End Function
 
     ''' <summary>
@@ -584,7 +571,7 @@ Public Class SubSystemsData
     ''' are stored in the database's); an optional property made empty loses its value.
     ''' </summary>
     Public Function UpdatesubSystem(ByVal subsystemData As Properties, ByVal IDModelCode As Integer, ByVal Category As String, ByVal UnitType As Integer) As Boolean
-        If Not Bool("SELECT 1 FROM SubSystem WHERE SubSystemID = ?", IDModelCode) Then Return False
+        If Not GetFlag(oConn, "SELECT 1 FROM SubSystem WHERE SubSystemID = ?", IDModelCode) Then Return False
         Dim iDataUnit As Integer = GetCurrentDataUnitType()
         UpdateMandatoryProperty("Category", IDModelCode.ToString(), Category)
         For Each oSpec As PropertySpec In subsystemData
