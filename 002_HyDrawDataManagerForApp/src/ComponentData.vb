@@ -269,7 +269,7 @@ Public Class ComponentData : Implements IDisposable
         oFilter.StartsWith("m.BaseModel", ModelFamily)
         oFilter.StartsWith("m.PartNumber", PartNumber)
         If ModelsWithSymbols Then oFilter.WithSymbols()
-        oFilter.Add("ct.IsSubSystem = " & If(IsSubsystem, "1", "0"))
+        oFilter.Add("ct.IsSubSystem = ?", IsSubsystem)
         Return GetTable(oConn, "SELECT m.ModelCodeID, m.ModelCode, mf.Manufacturer, m.BaseModel, m.PartNumber" & ModelFrom & "WHERE " & oFilter.ToString() & " ORDER BY m.ModelCode", oFilter.Values.ToArray())
     End Function
 
@@ -461,8 +461,8 @@ Public Class ComponentData : Implements IDisposable
     ''' a symbol: ComponentTypeID, ComponentType, ComponentCode, ...
     ''' </summary>
     Public Function GetComponentTypesWithSymbol(ByVal applicationID As Integer, ByVal IsSubSystem As Boolean) As DataTable
-        Return GetTable(oConn, TypeColumns & "WHERE ct.ApplicationID = ? AND ct.IsSubSystem = " & If(IsSubSystem, "1", "0") &
-                        " AND EXISTS (SELECT 1 FROM ModelCode m JOIN ModelSymbol s ON s.ModelCodeID = m.ModelCodeID WHERE m.ComponentTypeID = ct.ComponentTypeID) ORDER BY ct.ComponentType", applicationID)
+        Return GetTable(oConn, TypeColumns & "WHERE ct.ApplicationID = ? AND ct.IsSubSystem = ?" &
+                        " AND EXISTS (SELECT 1 FROM ModelCode m JOIN ModelSymbol s ON s.ModelCodeID = m.ModelCodeID WHERE m.ComponentTypeID = ct.ComponentTypeID) ORDER BY ct.ComponentType", applicationID, IsSubSystem)
     End Function
 
     ''' <summary>
@@ -470,8 +470,8 @@ Public Class ComponentData : Implements IDisposable
     ''' PartialCompType (every type when blank).
     ''' </summary>
     Public Function GetComponentType(ByVal applicationID As Integer, ByVal IsSubSystem As Boolean, ByVal PartialCompType As String) As DataTable
-        Return GetTable(oConn, TypeColumns & "WHERE ct.ApplicationID = ? AND ct.IsSubSystem = " & If(IsSubSystem, "1", "0") & " AND ct.ComponentType LIKE ? ORDER BY ct.ComponentType",
-                        applicationID, "%" & If(PartialCompType, "").Trim() & "%")
+        Return GetTable(oConn, TypeColumns & "WHERE ct.ApplicationID = ? AND ct.IsSubSystem = ? AND ct.ComponentType LIKE ? ORDER BY ct.ComponentType",
+                        applicationID, IsSubSystem, "%" & If(PartialCompType, "").Trim() & "%")
     End Function
 
     Public Function GetComponentTypeWithPartialName(ByVal ApplicationId As Integer, ByVal IsSubSystem As Boolean, ByVal PartialCompType As String) As DataTable
@@ -482,7 +482,7 @@ Public Class ComponentData : Implements IDisposable
     ''' The same over every application.
     ''' </summary>
     Public Function GetComponentTypeWithPartialName(ByVal IsSubSystem As Boolean, ByVal PartialCompType As String) As DataTable
-        Return GetTable(oConn, TypeColumns & "WHERE ct.IsSubSystem = " & If(IsSubSystem, "1", "0") & " AND ct.ComponentType LIKE ? ORDER BY ct.ComponentType", "%" & If(PartialCompType, "").Trim() & "%")
+        Return GetTable(oConn, TypeColumns & "WHERE ct.IsSubSystem = ? AND ct.ComponentType LIKE ? ORDER BY ct.ComponentType", IsSubSystem, "%" & If(PartialCompType, "").Trim() & "%")
     End Function
 
     ''' <summary>
@@ -552,7 +552,7 @@ Public Class ComponentData : Implements IDisposable
     ''' The groups of an application, of accessories or not and of subsystems or not.
     ''' </summary>
     Public Function GetComponentTypeGroup(ByVal ApplicationId As Integer, ByVal IsAccessory As Boolean, ByVal IsSubSystem As Boolean) As DataTable
-        Return GetTable(oConn, GroupColumns & "WHERE g.ApplicationID = ? AND g.IsAccessory = " & If(IsAccessory, "1", "0") & " AND g.IsSubSystem = " & If(IsSubSystem, "1", "0") & " ORDER BY g.GroupName", ApplicationId)
+        Return GetTable(oConn, GroupColumns & "WHERE g.ApplicationID = ? AND g.IsAccessory = ? AND g.IsSubSystem = ? ORDER BY g.GroupName", ApplicationId, IsAccessory, IsSubSystem)
     End Function
 
     ''' <summary>
