@@ -51,7 +51,7 @@ Imports System.Globalization
             ServerPort = sPortNumber
         ElseIf UCase(sLicenseType) = UCase(StandAlone) Or UCase(sLicenseType) = UCase(StandAloneOld) Then
             LicenseType = ClientLicensingModel.StandAloneLocal
-        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Then
+        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Or UCase(sLicenseType) = UCase(NetworkCloudOld) Then
             LicenseType = ClientLicensingModel.NetworkCloud
         Else
             LicenseType = ClientLicensingModel.Trial
@@ -94,7 +94,7 @@ Imports System.Globalization
             ServerPort = sPortNumber
         ElseIf UCase(sLicenseType) = UCase(StandAlone) Or UCase(sLicenseType) = UCase(StandAloneOld) Then
             LicenseType = ClientLicensingModel.StandAloneLocal
-        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Then
+        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Or UCase(sLicenseType) = UCase(NetworkCloudOld) Then
             LicenseType = ClientLicensingModel.NetworkCloud
         Else
             LicenseType = ClientLicensingModel.Trial
@@ -136,7 +136,7 @@ Imports System.Globalization
             ServerPort = sPortNumber
         ElseIf UCase(sLicenseType) = UCase(StandAlone) Or UCase(sLicenseType) = UCase(StandAloneOld) Then
             LicenseType = ClientLicensingModel.StandAloneLocal
-        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Then
+        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Or UCase(sLicenseType) = UCase(NetworkCloudOld) Then
             LicenseType = ClientLicensingModel.NetworkCloud
         Else
             LicenseType = ClientLicensingModel.Trial
@@ -177,7 +177,7 @@ Imports System.Globalization
         ElseIf UCase(sLicenseType) = UCase(StandAlone) Or UCase(sLicenseType) = UCase(StandAloneOld) Then
             LicenseType = ClientLicensingModel.StandAloneLocal
             writelog("MachineLocked - lic type")
-        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Then
+        ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Or UCase(sLicenseType) = UCase(NetworkCloudOld) Then
             LicenseType = ClientLicensingModel.NetworkCloud
             writelog("MachineLocked - lic type")
         Else
@@ -223,7 +223,7 @@ Imports System.Globalization
                 ServerPort = sPortNumber
             ElseIf UCase(sLicenseType) = UCase(StandAlone) Or UCase(sLicenseType) = UCase(StandAloneOld) Then
                 LicenseType = ClientLicensingModel.StandAloneLocal
-            ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Then
+            ElseIf UCase(sLicenseType) = UCase(NetworkCloud) Or UCase(sLicenseType) = UCase(NetworkCloudOld) Then
                 LicenseType = ClientLicensingModel.NetworkCloud
             ElseIf UCase(sLicenseType) = UCase(Trial) Then
                 LicenseType = ClientLicensingModel.Trial
@@ -315,8 +315,8 @@ Imports System.Globalization
     ''' acquisition left a licensing object with a licence manager. It then creates a new licensing
     ''' object, resets the manager for network models and reacquires the feature. Trial takes it
     ''' from the licence manager directly; other models use AcquireLicense, which can fill
-    ''' strErrorMsg. If nothing is acquired it falls back to CheckLicense. If that also fails, it
-    ''' shows the options dialog and returns False.
+    ''' strErrorMsg. If nothing is acquired it falls back to CheckLicense, which shows the options
+    ''' dialog when it fails; then it returns False.
     ''' </summary>
     Public Function CheckLicenseOnCommandRun(ByRef strErrorMsg As String) As Boolean
         CheckLicenseOnCommandRun = False
@@ -356,13 +356,9 @@ Imports System.Globalization
             End Try
 
             If acquiredLicense Is Nothing Then
-                ' CheckLicense shows its own options dialog when it fails. This second dialog's
-                ' result is ignored, and the method returns False regardless of how the dialog
-                ' closes.
+                ' CheckLicense shows its own options dialog when it fails, and the method returns
+                ' False.
                 If CheckLicense() = False Then
-                    Dim FrmLO As New LicenseOptionsHyDraw(False)
-                    Dim LicensingDialogResults As System.Windows.Forms.DialogResult
-                    LicensingDialogResults = FrmLO.ShowDialog
                     Exit Function
                 End If
             End If

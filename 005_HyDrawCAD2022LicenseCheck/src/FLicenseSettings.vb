@@ -575,15 +575,16 @@ Public Class FLicenseSettings
         TxtPortOrExpDate.ReadOnly = True
         PanelCount.Visible = True
         TxtTotalLicense.Text = FeatureCount
-        ' Every branch here subtracts one from available. Total 5 and available 5 gives 1 in
-        ' use, and total 0 with available 2 gives -1, which the clamp below turns into 0.
+        ' As for the network view, one is subtracted from available when hosted or when this
+        ' machine holds one of the seats. Total 5 and available 5 then gives 1 in use, and total
+        ' 0 with available 2 gives -1, which the clamp below turns into 0.
         If RunFromHyDraw Then
             TxtLicenseInUse.Text = CDbl(FeatureCount) - (CDbl(FeatureCountAvailable) - 1)
         Else
             If cCloudLicensingFuntions.CheckNamedFeatureExistsInTSForLicenseInUseCount(licensing, DesiredFeatureName, DesiredFeatureVersion) Then
                 TxtLicenseInUse.Text = CDbl(FeatureCount) - (CDbl(FeatureCountAvailable) - 1)
             Else
-                TxtLicenseInUse.Text = CDbl(FeatureCount) - (CDbl(FeatureCountAvailable) - 1)
+                TxtLicenseInUse.Text = CDbl(FeatureCount) - CDbl(FeatureCountAvailable)
             End If
         End If
 
@@ -852,14 +853,14 @@ Public Class FLicenseSettings
                 End If
             ElseIf oSetting.LicenseType.ToUpper() = StandAlone.ToUpper() Or oSetting.LicenseType.ToUpper() = StandAloneOld.ToUpper() Then '  modification 20.04.2013
                 oLicenseType = HyDrawLicenseManagerSettings.ClsCommonLicensing.ClientLicensingModel.StandAlone
-            ElseIf oSetting.LicenseType.ToUpper() = NetworkCloud.ToUpper() Or oSetting.LicenseType.ToUpper() = NetworkCloud.ToUpper() Then
+            ElseIf oSetting.LicenseType.ToUpper() = NetworkCloud.ToUpper() Or oSetting.LicenseType.ToUpper() = NetworkCloudOld.ToUpper() Then
                 oLicenseType = HyDrawLicenseManagerSettings.ClsCommonLicensing.ClientLicensingModel.NetworkCloud
             End If
             'code added on 13/7/2023
             If TxtTotalLicense.Text <> "" And TxtLicenseInUse.Text <> "" Then
-                ' Zero seats in total and zero in use is treated as the seat limit being
-                ' reached, and nothing is borrowed.
-                If CDbl(TxtTotalLicense.Text) = 0 And CDbl(TxtLicenseInUse.Text) = 0 Then
+                ' Zero seats in total (shown as NA) and zero in use is treated as the seat limit
+                ' being reached, and nothing is borrowed.
+                If Val(TxtTotalLicense.Text) = 0 And Val(TxtLicenseInUse.Text) = 0 And cmdGetBorrow.Text.ToUpper = BorrowText.ToUpper Then
                     MsgBox(ResManager.GetString("LicensedNumbersOfUsersAlreadyReached"), MsgBoxStyle.Exclamation, MsgBoxCaption)
                     Exit Sub
                 End If
@@ -1253,7 +1254,7 @@ Public Class FLicenseSettings
     Public Function GetProductDetails() As Tuple(Of String, String, String)
         Dim tmpConfigPath As String = String.Empty
         Dim oExe As String = System.Reflection.Assembly.GetExecutingAssembly().CodeBase
-        oExe = oExe.Remove(0, 8)
+        oExe = New Uri(oExe).LocalPath
         Dim exeName As String = Path.GetDirectoryName(oExe)
         oExe = exeName + "\HyDrawCAD DataInterface.dll"
         Try

@@ -114,9 +114,9 @@ Public Class InstalledUpdates
                     ' Subkeys with no values are skipped.
                     If regSubKey.GetValueNames().Count > 0 Then
                         Dim sName As String = regSubKey.GetValue("Name")
-                        ' Removes the product prefix with the release year, plus every "EN" and
-                        ' "IT" anywhere in the name, e.g. "HyDraw CAD 2022 SP1 EN" becomes "SP1".
-                        sName = sName.Replace("HyDraw CAD " + hydRelYar, String.Empty).Replace("EN", String.Empty).Replace("IT", String.Empty).Trim()
+                        ' Removes the product prefix with the release year, plus the language words
+                        ' "EN" and "IT", e.g. "HyDraw CAD 2022 SP1 EN" becomes "SP1".
+                        sName = Regex.Replace(sName.Replace("HyDraw CAD " + hydRelYar, String.Empty), "\b(EN|IT)\b", String.Empty).Trim()
                         Dim sVersion As String = regSubKey.GetValue("BuildNumber")
                         ' The short-date string converts back to a Date, which drops the time
                         ' part; storing it in the String array below turns it into text again
@@ -195,7 +195,7 @@ Public Class InstalledUpdates
     Private Function GetProductDetails() As String()
         Dim strConfigFilePath As String = String.Empty
         Dim filePath As String = Assembly.GetExecutingAssembly.CodeBase
-        filePath = filePath.Remove(0, 8)    ' remove "file:///" from URL
+        filePath = New Uri(filePath).LocalPath    ' the file path of the "file:///" URL
         Dim directoryPath As String = Path.GetDirectoryName(filePath)
         ' Settings are read from the config of a DLL placed next to this assembly.
         filePath = directoryPath & "\HyDrawCAD DataInterface.dll"

@@ -826,14 +826,12 @@ Public Class LicenseOptionsHyDraw
     End Sub
 
     ''' <summary>
-    ''' Does not look at the mode, so it also runs while single-user or trial is shown; every change
-    ''' is cached in NetworkLocalPort.
+    ''' Decides Apply only while Multi-User with a network server is chosen, where the port is
+    ''' needed; every change is cached in NetworkLocalPort.
     ''' </summary>
     Private Sub txtPortNumber_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPortNumber.TextChanged
-        If TxtServerName.Text.Trim <> "" And txtPortNumber.Text.Trim() <> "" Then
-            btnApply.Enabled = True
-        Else
-            btnApply.Enabled = False
+        If rbtnNetworkLocal.Checked And RbnLicNetworkLocal.Checked Then
+            btnApply.Enabled = TxtServerName.Text.Trim <> "" And txtPortNumber.Text.Trim() <> ""
         End If
         NetworkLocalPort = txtPortNumber.Text
     End Sub
