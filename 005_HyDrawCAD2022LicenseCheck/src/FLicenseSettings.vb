@@ -166,7 +166,7 @@ Public Class FLicenseSettings
         ' The comparison is case-insensitive against the NetworkLocal, StandAlone and
         ' NetworkCloud names. Any other text, including an empty string, becomes Trial. Only
         ' these current names are matched here; cmdGetBorrow_Click also accepts
-        ' NetworkLocalOld and StandAloneOld.
+        ' NetworkLocalOld, StandAloneOld and NetworkCloudOld.
         If LicenseType.ToUpper.Equals(NetworkLocal.ToUpper()) Then       ' modification 20.04.2013
             oLicenseType = HyDrawLicenseManagerSettings.ClsCommonLicensing.ClientLicensingModel.NetworkLicense
         ElseIf LicenseType.ToUpper.Equals(StandAlone.ToUpper()) Then       ' modification 20.04.2013
