@@ -1,5 +1,14 @@
-' Stand-in of the AutoCAD host's .NET API: the application object, its dialogs and main window.
-' Plain behaviour that lets the plug-in's code run; it is not the host.
+' Stand-in of the AutoCAD host's .NET API: the application object, its dialogs and main window, system
+' variables, the documents (each with a database and an editor), document locks and the document and
+' command events. Plain behaviour that lets the plug-in's code run; it is not the host.
+
+Imports System.Runtime.CompilerServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Runtime
+Imports RtException = Autodesk.AutoCAD.Runtime.Exception
+
+<Assembly: InternalsVisibleTo("acad")>
 
 Namespace Autodesk.AutoCAD.ApplicationServices
 
@@ -20,6 +29,546 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return formToShow.ShowDialog(owner)
         End Function
 
+        ''' <summary>Shows the form without waiting; the start program's message loop runs it.</summary>
+        Public Shared Sub ShowModelessDialog(ByVal formToShow As Form)
+            formToShow.Show()
+        End Sub
+
+        Public Shared Sub ShowModelessDialog(ByVal owner As IWin32Window, ByVal formToShow As Form)
+            formToShow.Show(owner)
+        End Sub
+
+        Public Shared Sub ShowModelessDialog(ByVal owner As IntPtr, ByVal formToShow As Form)
+            formToShow.Show()
+        End Sub
+
+        Public Shared ReadOnly Property DocumentManager As DocumentCollection
+            Get
+                Return Core.Application.DocumentManager
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property MainWindow As Autodesk.AutoCAD.Windows.Window
+            Get
+                Return Core.Application.MainWindow
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property LongTransactionManager As LongTransactionManager
+            Get
+                Return Core.Application.LongTransactionManager
+            End Get
+        End Property
+
+        Public Shared Function GetSystemVariable(ByVal name As String) As Object
+            Return Core.Application.GetSystemVariable(name)
+        End Function
+
+        Public Shared Sub SetSystemVariable(ByVal name As String, ByVal value As Object)
+            Core.Application.SetSystemVariable(name, value)
+        End Sub
+
+        ''' <summary>The host's preferences (reached late-bound: Preferences.Files.QNewTemplateFile ...).</summary>
+        Public Shared ReadOnly Property Preferences As Object = New AcadPreferences
+
+        Private Shared ReadOnly moMenus As New List(Of String)
+
+        ''' <summary>The partial menu files loaded in this session.</summary>
+        Friend Shared ReadOnly Property PartialMenus As List(Of String)
+            Get
+                Return moMenus
+            End Get
+        End Property
+
+        ''' <summary>Loads a partial menu file: the stand-in has no menus, so it records the file.</summary>
+        Public Shared Sub LoadPartialMenu(ByVal file As String)
+            If Not IO.File.Exists(file) Then Throw New RtException(ErrorStatus.FileNotFound, file)
+            If Not moMenus.Contains(file, StringComparer.OrdinalIgnoreCase) Then moMenus.Add(file)
+        End Sub
+
+        Public Shared Sub UnloadPartialMenu(ByVal file As String)
+            moMenus.RemoveAll(Function(s) String.Equals(s, file, StringComparison.OrdinalIgnoreCase))
+        End Sub
+
+        ''' <summary>Raised when the host's message loop becomes idle.</summary>
+        Public Shared Event Idle As EventHandler
+        Public Shared Event SystemVariableChanged As SystemVariableChangedEventHandler
+        ''' <summary>Raised when the menu customization editor closes (the stand-in has none).</summary>
+        Public Shared Event EndCustomizationMode As EventHandler
+        Public Shared Event QuitWillStart As EventHandler
+
+        Friend Shared Sub RaiseIdle()
+            RaiseEvent Idle(Nothing, EventArgs.Empty)
+        End Sub
+
+        Friend Shared Sub RaiseSystemVariableChanged(ByVal sName As String)
+            RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(sName, True))
+        End Sub
+
+        Friend Shared Sub RaiseQuitWillStart()
+            RaiseEvent QuitWillStart(Nothing, EventArgs.Empty)
+        End Sub
+    End Class
+
+    ''' <summary>The preferences object's file settings (templates, help file, support path).</summary>
+    Public Class AcadPreferences
+        Public ReadOnly Property Files As New AcadPreferencesFiles
+    End Class
+
+    Public Class AcadPreferencesFiles
+        Public Property QNewTemplateFile As String = ""
+        Public Property HelpFilePath As String = ""
+        Public Property SupportPath As String = ""
+        Public Property TemplateDwgPath As String = ""
+    End Class
+
+    Public Class SystemVariableChangedEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Changed As Boolean
+
+        Public Sub New(ByVal name As String, ByVal changed As Boolean)
+            Me.Name = name
+            Me.Changed = changed
+        End Sub
+    End Class
+
+    Public Delegate Sub SystemVariableChangedEventHandler(ByVal sender As Object, ByVal e As SystemVariableChangedEventArgs)
+
+    ''' <summary>Long transactions (reference editing); the stand-in never has one open.</summary>
+    Public Class LongTransactionManager
+        Public Function CurrentLongTransactionFor(ByVal doc As Document) As ObjectId
+            Return ObjectId.Null
+        End Function
+    End Class
+
+    Public Enum DocumentLockMode
+        NotLocked = 0
+        Write = 1
+        ProtectedAutoWrite = 2
+        Read = 4
+        ProtectedAutoRead = 8
+        AutoWrite = 16
+        ExclusiveWrite = 32
+    End Enum
+
+    Public Class CommandEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property GlobalCommandName As String
+
+        Public Sub New(ByVal globalCommandName As String)
+            Me.GlobalCommandName = globalCommandName
+        End Sub
+    End Class
+
+    Public Delegate Sub CommandEventHandler(ByVal sender As Object, ByVal e As CommandEventArgs)
+
+    Public Class DocumentCollectionEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Document As Document
+
+        Public Sub New(ByVal document As Document)
+            Me.Document = document
+        End Sub
+    End Class
+
+    Public Delegate Sub DocumentCollectionEventHandler(ByVal sender As Object, ByVal e As DocumentCollectionEventArgs)
+
+    Public Class DocumentDestroyedEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property FileName As String
+
+        Public Sub New(ByVal fileName As String)
+            Me.FileName = fileName
+        End Sub
+    End Class
+
+    Public Delegate Sub DocumentDestroyedEventHandler(ByVal sender As Object, ByVal e As DocumentDestroyedEventArgs)
+
+    Public Class DocumentLockModeChangedEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Document As Document
+        Public ReadOnly Property GlobalCommandName As String
+        Public ReadOnly Property CurrentMode As DocumentLockMode
+        Public ReadOnly Property MyNewMode As DocumentLockMode
+        Friend Property IsVetoed As Boolean
+
+        Public Sub New(ByVal doc As Document, ByVal currentMode As DocumentLockMode, ByVal newMode As DocumentLockMode, ByVal globalCommandName As String)
+            Document = doc
+            Me.CurrentMode = currentMode
+            MyNewMode = newMode
+            Me.GlobalCommandName = If(globalCommandName, "")
+        End Sub
+
+        ''' <summary>Refuses the lock (and so the command asking for it).</summary>
+        Public Sub Veto()
+            IsVetoed = True
+        End Sub
+    End Class
+
+    Public Delegate Sub DocumentLockModeChangedEventHandler(ByVal sender As Object, ByVal e As DocumentLockModeChangedEventArgs)
+
+    ''' <summary>A document lock; disposing it puts back the lock mode held before.</summary>
+    Public Class DocumentLock
+        Inherits DisposableWrapper
+
+        Private ReadOnly moDoc As Document
+        Private ReadOnly mePrevious As DocumentLockMode
+
+        Friend Sub New(ByVal oDoc As Document, ByVal ePrevious As DocumentLockMode)
+            moDoc = oDoc
+            mePrevious = ePrevious
+        End Sub
+
+        Protected Overrides Sub DeleteUnmanagedObject()
+            moDoc.mLockMode = mePrevious
+        End Sub
+    End Class
+
+    ''' <summary>The window of a document: a handle unique to the document.</summary>
+    Public Class DocumentWindow
+        Inherits Autodesk.AutoCAD.Windows.Window
+
+        Friend Sub New(ByVal hHandle As IntPtr)
+            MyBase.New(hHandle)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' An open drawing: its database, editor, window, user data, lock and the command it runs. The start
+    ''' program raises its command events around each command.
+    ''' </summary>
+    Public Class Document
+        Inherits DisposableWrapper
+
+        Private Shared miNextWindow As Integer = 1
+
+        Private ReadOnly moDb As Database
+        Private ReadOnly moEditor As Editor
+        Private ReadOnly moWindow As DocumentWindow
+        Private ReadOnly moUserData As New Hashtable
+        Private msName As String
+        Friend mLockMode As DocumentLockMode = DocumentLockMode.NotLocked
+        Friend msCommand As String = ""
+        Private miDbmod As Integer
+
+        Public Event CommandWillStart As CommandEventHandler
+        Public Event CommandEnded As CommandEventHandler
+        Public Event CommandCancelled As CommandEventHandler
+        Public Event CommandFailed As CommandEventHandler
+        Public Event ImpliedSelectionChanged As EventHandler
+        Public Event BeginDocumentClose As EventHandler
+
+        Friend Sub New(ByVal oDb As Database, ByVal sName As String)
+            moDb = oDb
+            msName = sName
+            moEditor = New Editor(Me)
+            moWindow = New DocumentWindow(New IntPtr(&H10000 + miNextWindow))
+            miNextWindow += 1
+        End Sub
+
+        Public ReadOnly Property Database As Database
+            Get
+                Return moDb
+            End Get
+        End Property
+
+        Public ReadOnly Property Editor As Editor
+            Get
+                Return moEditor
+            End Get
+        End Property
+
+        Public ReadOnly Property Window As DocumentWindow
+            Get
+                Return moWindow
+            End Get
+        End Property
+
+        Public ReadOnly Property UserData As Hashtable
+            Get
+                Return moUserData
+            End Get
+        End Property
+
+        ''' <summary>The drawing's file path (or its default name while unsaved).</summary>
+        Public ReadOnly Property Name As String
+            Get
+                Return msName
+            End Get
+        End Property
+
+        Friend Sub Rename(ByVal sName As String)
+            msName = sName
+        End Sub
+
+        Public ReadOnly Property IsActive As Boolean
+            Get
+                Return Core.Application.DocumentManager.MdiActiveDocument Is Me
+            End Get
+        End Property
+
+        Public ReadOnly Property IsReadOnly As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        ''' <summary>The global name of the command running, "" when none.</summary>
+        Public ReadOnly Property CommandInProgress As String
+            Get
+                Return msCommand
+            End Get
+        End Property
+
+        Public ReadOnly Property TransactionManager As TransactionManager
+            Get
+                Return moDb.TransactionManager
+            End Get
+        End Property
+
+        Public ReadOnly Property LockMode As DocumentLockMode
+            Get
+                Return mLockMode
+            End Get
+        End Property
+
+        Public Function LockDocument() As DocumentLock
+            Return LockDocument(DocumentLockMode.Write, Nothing, Nothing, True)
+        End Function
+
+        ''' <summary>Locks the document; a handler of DocumentLockModeChanged may refuse it.</summary>
+        Public Function LockDocument(ByVal lockMode As DocumentLockMode, ByVal globalCommandName As String, ByVal localCommandName As String, ByVal promptIfFails As Boolean) As DocumentLock
+            If Not Core.Application.DocumentManager.RaiseLockModeChanged(Me, lockMode, globalCommandName) Then Throw New RtException(ErrorStatus.LockViolation)
+            Dim oLock As New DocumentLock(Me, mLockMode)
+            mLockMode = lockMode
+            Return oLock
+        End Function
+
+        ''' <summary>Queues the text as typed input (space or Enter ends each item, ^C cancels).</summary>
+        Public Sub SendStringToExecute(ByVal command As String, ByVal activate As Boolean, ByVal wrapUpInactiveDoc As Boolean, ByVal echoCommand As Boolean)
+            If activate AndAlso Not IsActive Then Core.Application.DocumentManager.MdiActiveDocument = Me
+            CommandInput.Queue(command)
+        End Sub
+
+        ''' <summary>Saves the modified flag; PopDbmod puts it back.</summary>
+        Public Sub PushDbmod()
+            miDbmod += 1
+        End Sub
+
+        Public Sub PopDbmod()
+            If miDbmod > 0 Then miDbmod -= 1
+        End Sub
+
+        Public Sub CloseAndDiscard()
+            Core.Application.DocumentManager.Close(Me)
+        End Sub
+
+        Public Sub CloseAndSave(ByVal fileName As String)
+            moDb.SaveAs(fileName, DwgVersion.Current)
+            Core.Application.DocumentManager.Close(Me)
+        End Sub
+
+        Friend Sub RaiseCommandWillStart(ByVal sName As String)
+            RaiseEvent CommandWillStart(Me, New CommandEventArgs(sName))
+        End Sub
+
+        Friend Sub RaiseCommandEnded(ByVal sName As String)
+            RaiseEvent CommandEnded(Me, New CommandEventArgs(sName))
+        End Sub
+
+        Friend Sub RaiseCommandCancelled(ByVal sName As String)
+            RaiseEvent CommandCancelled(Me, New CommandEventArgs(sName))
+        End Sub
+
+        Friend Sub RaiseCommandFailed(ByVal sName As String)
+            RaiseEvent CommandFailed(Me, New CommandEventArgs(sName))
+        End Sub
+
+        Friend Sub RaiseImpliedSelectionChanged()
+            RaiseEvent ImpliedSelectionChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Friend Sub RaiseBeginClose()
+            RaiseEvent BeginDocumentClose(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    ''' <summary>The open documents and the active one; opens and closes drawings with their events.</summary>
+    Public Class DocumentCollection
+        Implements IEnumerable
+
+        Private ReadOnly moDocs As New List(Of Document)
+        Private moActive As Document
+        Private miUnnamed As Integer
+
+        Public Event DocumentCreated As DocumentCollectionEventHandler
+        Public Event DocumentToBeDestroyed As DocumentCollectionEventHandler
+        Public Event DocumentDestroyed As DocumentDestroyedEventHandler
+        Public Event DocumentBecameCurrent As DocumentCollectionEventHandler
+        Public Event DocumentToBeActivated As DocumentCollectionEventHandler
+        Public Event DocumentActivated As DocumentCollectionEventHandler
+        Public Event DocumentToBeDeactivated As DocumentCollectionEventHandler
+        Public Event DocumentLockModeChanged As DocumentLockModeChangedEventHandler
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return moDocs.Count
+            End Get
+        End Property
+
+        Public Property MdiActiveDocument As Document
+            Get
+                Return moActive
+            End Get
+            Set(ByVal value As Document)
+                Activate(value)
+            End Set
+        End Property
+
+        Public Property CurrentDocument As Document
+            Get
+                Return moActive
+            End Get
+            Set(ByVal value As Document)
+                Activate(value)
+            End Set
+        End Property
+
+        Public Property DocumentActivationEnabled As Boolean = True
+
+        Private Sub Activate(ByVal oDoc As Document)
+            If oDoc Is moActive Then Return
+            If oDoc IsNot Nothing AndAlso Not moDocs.Contains(oDoc) Then Throw New RtException(ErrorStatus.InvalidInput, "not an open document")
+            If moActive IsNot Nothing Then RaiseEvent DocumentToBeDeactivated(Me, New DocumentCollectionEventArgs(moActive))
+            If oDoc IsNot Nothing Then RaiseEvent DocumentToBeActivated(Me, New DocumentCollectionEventArgs(oDoc))
+            moActive = oDoc
+            HostApplicationServices.WorkingDatabase = oDoc?.Database
+            If oDoc IsNot Nothing Then
+                RaiseEvent DocumentActivated(Me, New DocumentCollectionEventArgs(oDoc))
+                RaiseEvent DocumentBecameCurrent(Me, New DocumentCollectionEventArgs(oDoc))
+            End If
+        End Sub
+
+        ''' <summary>Opens a drawing file of the stand-in's format as a new active document.</summary>
+        Public Function Open(ByVal fileName As String, ByVal forReadOnly As Boolean) As Document
+            Dim oDb As New Database(False, False)
+            oDb.ReadDwgFile(fileName, IO.FileShare.Read, True, "")
+            Return AddDocument(oDb, IO.Path.GetFullPath(fileName))
+        End Function
+
+        Public Function Open(ByVal fileName As String) As Document
+            Return Open(fileName, False)
+        End Function
+
+        ''' <summary>A new drawing (from the template file when one is given and found).</summary>
+        Public Function Add(ByVal templateFileName As String) As Document
+            Dim oDb As Database
+            If Not String.IsNullOrEmpty(templateFileName) AndAlso IO.File.Exists(templateFileName) Then
+                oDb = New Database(False, False)
+                oDb.ReadDwgFile(templateFileName, IO.FileShare.Read, True, "")
+            Else
+                oDb = New Database(True, False)
+            End If
+            miUnnamed += 1
+            Return AddDocument(oDb, "Drawing" & miUnnamed & ".dwg")
+        End Function
+
+        Private Function AddDocument(ByVal oDb As Database, ByVal sName As String) As Document
+            Dim oDoc As New Document(oDb, sName)
+            moDocs.Add(oDoc)
+            RaiseEvent DocumentCreated(Me, New DocumentCollectionEventArgs(oDoc))
+            Activate(oDoc)
+            Return oDoc
+        End Function
+
+        Friend Sub Close(ByVal oDoc As Document)
+            oDoc.RaiseBeginClose()
+            RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
+            If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))
+            moDocs.Remove(oDoc)
+            RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(oDoc.Name))
+        End Sub
+
+        ''' <summary>Announces a lock mode change; False when a handler vetoed it.</summary>
+        Friend Function RaiseLockModeChanged(ByVal oDoc As Document, ByVal eMode As DocumentLockMode, ByVal sCommand As String) As Boolean
+            Dim e As New DocumentLockModeChangedEventArgs(oDoc, oDoc.mLockMode, eMode, sCommand)
+            RaiseEvent DocumentLockModeChanged(Me, e)
+            Return Not e.IsVetoed
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return moDocs.ToList().GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The typed input of the session (a stand-in part, not the host's API): lines queued by
+    ''' SendStringToExecute come first, then lines read by the start program (standard input).
+    ''' Commands and prompt answers are read from here; a "^C" item cancels.
+    ''' </summary>
+    Friend NotInheritable Class CommandInput
+
+        Private Sub New()
+        End Sub
+
+        Friend Const CancelItem As String = ChrW(3)
+        Private Shared ReadOnly moPending As New LinkedList(Of String)
+
+        ''' <summary>Reads the next typed line; Nothing at the end of input.</summary>
+        Friend Shared Property Reader As Func(Of String) = Function() Console.In.ReadLine()
+
+        ''' <summary>Queues text: Enter or a space ends each item, each ^C is an item of its own.</summary>
+        Friend Shared Sub Queue(ByVal sText As String)
+            Dim sb As New Text.StringBuilder
+            For Each ch In sText
+                If ch = ChrW(3) Then
+                    If sb.Length > 0 Then moPending.AddLast(sb.ToString()) : sb.Clear()
+                    moPending.AddLast(CancelItem)
+                ElseIf ch = " "c OrElse ch = vbCr OrElse ch = vbLf Then
+                    moPending.AddLast(sb.ToString())
+                    sb.Clear()
+                Else
+                    sb.Append(ch)
+                End If
+            Next
+            If sb.Length > 0 Then moPending.AddLast(sb.ToString())
+        End Sub
+
+        Friend Shared ReadOnly Property HasPending As Boolean
+            Get
+                Return moPending.Count > 0
+            End Get
+        End Property
+
+        Friend Shared Function PeekPending() As String
+            Return If(moPending.Count = 0, Nothing, moPending.First.Value)
+        End Function
+
+        ''' <summary>The next queued item, else the next typed line.</summary>
+        Friend Shared Function NextLine() As String
+            If moPending.Count > 0 Then
+                Dim s = moPending.First.Value
+                moPending.RemoveFirst()
+                Return s
+            End If
+            Return Reader.Invoke()
+        End Function
+
+        ''' <summary>Drops queued cancel items at the head of the queue; True when there were any.</summary>
+        Friend Shared Function TakeCancels() As Boolean
+            Dim b = False
+            While moPending.Count > 0 AndAlso moPending.First.Value = CancelItem
+                moPending.RemoveFirst()
+                b = True
+            End While
+            Return b
+        End Function
     End Class
 
 End Namespace
@@ -32,12 +581,63 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         End Sub
 
         Private Shared ReadOnly oMainWindow As New Autodesk.AutoCAD.Windows.Window
+        Private Shared ReadOnly moDocs As New DocumentCollection
+        Private Shared ReadOnly moLongTransactions As New LongTransactionManager
 
         Public Shared ReadOnly Property MainWindow As Autodesk.AutoCAD.Windows.Window
             Get
                 Return oMainWindow
             End Get
         End Property
+
+        Public Shared ReadOnly Property DocumentManager As DocumentCollection
+            Get
+                Return moDocs
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property LongTransactionManager As LongTransactionManager
+            Get
+                Return moLongTransactions
+            End Get
+        End Property
+
+        ''' <summary>The session's system variables with their starting values (integers are Int16 as the host gives them).</summary>
+        Private Shared ReadOnly moVars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
+            {"ACTRECPATH", IO.Path.Combine(IO.Path.GetTempPath(), "ActionRecorder")},
+            {"BACKGROUNDPLOT", CShort(2)}, {"BLOCKEDITOR", CShort(0)}, {"COLORTHEME", CShort(0)},
+            {"GRIDMAJOR", CShort(5)}, {"GRIDMODE", CShort(0)}, {"GRIDUNIT", New Geometry.Point2d(0.5, 0.5)},
+            {"MENUNAME", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "acad")},
+            {"MIRRTEXT", CShort(0)}, {"NAVVCUBEDISPLAY", CShort(3)}, {"PICKADD", CShort(2)}, {"PICKFIRST", CShort(1)},
+            {"SNAPMODE", CShort(0)}, {"SNAPUNIT", New Geometry.Point2d(0.5, 0.5)}, {"VPCONTROL", CShort(1)},
+            {"WSCURRENT", "Drafting & Annotation"}, {"FILEDIA", CShort(1)}, {"CMDECHO", CShort(1)}, {"LOCALE", "ENU"}}
+
+        ''' <summary>A system variable's value; DWGNAME, DWGPREFIX, CLAYER and CTAB follow the active drawing.</summary>
+        Public Shared Function GetSystemVariable(ByVal name As String) As Object
+            Dim oDoc = moDocs.MdiActiveDocument
+            Select Case name.ToUpperInvariant()
+                Case "DWGNAME" : Return If(oDoc Is Nothing, "", IO.Path.GetFileName(oDoc.Name))
+                Case "DWGPREFIX" : Return If(oDoc Is Nothing, "", IO.Path.GetDirectoryName(IO.Path.GetFullPath(oDoc.Name)) & IO.Path.DirectorySeparatorChar)
+                Case "CLAYER" : Return If(oDoc Is Nothing, "0", oDoc.Database.Clayer)
+                Case "CTAB" : Return "Model"
+            End Select
+            Dim o As Object = Nothing
+            If Not moVars.TryGetValue(name, o) Then Throw New RtException(ErrorStatus.InvalidInput, "unknown system variable " & name)
+            Return o
+        End Function
+
+        ''' <summary>Sets a system variable (the value takes the variable's type) and raises SystemVariableChanged.</summary>
+        Public Shared Sub SetSystemVariable(ByVal name As String, ByVal value As Object)
+            Dim oOld As Object = Nothing
+            If name.Equals("CLAYER", StringComparison.OrdinalIgnoreCase) AndAlso moDocs.MdiActiveDocument IsNot Nothing Then
+                moDocs.MdiActiveDocument.Database.Clayer = CStr(value)
+            ElseIf moVars.TryGetValue(name, oOld) Then
+                moVars(name) = If(oOld Is Nothing OrElse value Is Nothing, value, Convert.ChangeType(value, oOld.GetType(), Globalization.CultureInfo.InvariantCulture))
+            Else
+                Throw New RtException(ErrorStatus.InvalidInput, "unknown system variable " & name)
+            End If
+            Autodesk.AutoCAD.ApplicationServices.Application.RaiseSystemVariableChanged(name)
+        End Sub
 
     End Class
 
@@ -46,17 +646,51 @@ End Namespace
 Namespace Autodesk.AutoCAD.Windows
 
     ''' <summary>
-    ''' The host's main window; the stand-in has none on screen, so its handle is zero and dialogs
-    ''' shown over it have no owner.
+    ''' A window of the host. The stand-in's main window is not on screen, so its handle is zero and
+    ''' dialogs shown over it have no owner; a document's window has a handle unique to the document.
     ''' </summary>
     Public Class Window
 
+        Friend mhHandle As IntPtr
+        Friend mbVisible As Boolean = True
+
+        Public Sub New()
+        End Sub
+
+        Friend Sub New(ByVal hHandle As IntPtr)
+            mhHandle = hHandle
+        End Sub
+
         Public ReadOnly Property Handle As IntPtr
             Get
-                Return IntPtr.Zero
+                Return mhHandle
             End Get
         End Property
 
+        Public Property Visible As Boolean
+            Get
+                Return GetVisible()
+            End Get
+            Set(ByVal value As Boolean)
+                SetVisible(value)
+            End Set
+        End Property
+
+        Friend Overridable Function GetVisible() As Boolean
+            Return mbVisible
+        End Function
+
+        Friend Overridable Sub SetVisible(ByVal value As Boolean)
+            mbVisible = value
+        End Sub
+
+        Public Property WindowState As State = State.Normal
+
+        Public Enum State
+            Normal = 0
+            Minimized = 1
+            Maximized = 2
+        End Enum
     End Class
 
 End Namespace

@@ -1,0 +1,281 @@
+' Stand-in of the AutoCAD host's .NET API, namespace Autodesk.AutoCAD.Windows: palette sets, shown as
+' a WinForms form holding the controls added to them, with their state events. Plain behaviour that
+' lets the plug-in's code run; it is not the host.
+
+Namespace Autodesk.AutoCAD.Windows
+
+    <Flags>
+    Public Enum DockSides
+        None = 0
+        Top = &H1000
+        Bottom = &H4000
+        Left = &H8000
+        Right = &H2000
+    End Enum
+
+    Public Enum StateEventIndex
+        Show = 0
+        Hide = 1
+        ThemeChange = 2
+    End Enum
+
+    <Flags>
+    Public Enum PaletteSetStyles
+        ShowPropertiesMenu = 16
+        ShowAutoHideButton = 2
+        ShowCloseButton = 8
+        NameEditable = 1
+        Snappable = 32
+        ShowTabForSingle = 64
+        UsePaletteNameAsTitleForSingle = 128
+    End Enum
+
+    Public Class PaletteSetStateEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property NewState As StateEventIndex
+
+        Public Sub New(ByVal newState As StateEventIndex)
+            Me.NewState = newState
+        End Sub
+    End Class
+
+    Public Delegate Sub PaletteSetStateEventHandler(ByVal sender As Object, ByVal e As PaletteSetStateEventArgs)
+
+    ''' <summary>A palette of a palette set: a named page holding one control.</summary>
+    Public Class Palette
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property PaletteSet As PaletteSet
+
+        Friend Sub New(ByVal sName As String, ByVal oSet As PaletteSet)
+            Name = sName
+            PaletteSet = oSet
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A palette set: a WinForms form with one tab page per added control. Showing and hiding it raises
+    ''' StateChanged (Show/Hide); closing the form hides it.
+    ''' </summary>
+    Public Class PaletteSet
+        Inherits Window
+
+        Private ReadOnly moForm As Form
+        Private ReadOnly moTabs As New TabControl With {.Dock = DockStyle.Fill}
+        Private ReadOnly moPalettes As New List(Of Palette)
+        Private meDock As DockSides = DockSides.None
+
+        Public Event StateChanged As PaletteSetStateEventHandler
+        Public Event SizeChanged As EventHandler
+
+        Public Sub New(ByVal name As String)
+            Me.New(name, Nothing, Guid.Empty)
+        End Sub
+
+        Public Sub New(ByVal name As String, ByVal toolId As Guid)
+            Me.New(name, Nothing, toolId)
+        End Sub
+
+        Public Sub New(ByVal name As String, ByVal cmd As String, ByVal toolId As Guid)
+            Me.Name = name
+            Me.ToolId = toolId
+            moForm = New Form With {.Text = name, .ShowInTaskbar = False, .FormBorderStyle = FormBorderStyle.SizableToolWindow, .Size = New Drawing.Size(300, 600)}
+            moForm.Controls.Add(moTabs)
+            mbVisible = False
+            AddHandler moForm.FormClosing, Sub(s, e)
+                                               If e.CloseReason = CloseReason.UserClosing Then
+                                                   e.Cancel = True
+                                                   Visible = False
+                                               End If
+                                           End Sub
+            AddHandler moForm.SizeChanged, Sub(s, e) RaiseEvent SizeChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Public Property Name As String
+        Public ReadOnly Property ToolId As Guid
+        Public Property Style As PaletteSetStyles
+        Public Property KeepFocus As Boolean
+        Public Property RolledUp As Boolean
+        Public Property Opacity As Integer = 100
+
+        ''' <summary>The form the palette set is shown in.</summary>
+        Friend ReadOnly Property Form As Form
+            Get
+                Return moForm
+            End Get
+        End Property
+
+        Public Property Dock As DockSides
+            Get
+                Return meDock
+            End Get
+            Set(ByVal value As DockSides)
+                meDock = value
+            End Set
+        End Property
+
+        Public Property Icon As Drawing.Icon
+            Get
+                Return moForm.Icon
+            End Get
+            Set(ByVal value As Drawing.Icon)
+                moForm.Icon = value
+            End Set
+        End Property
+
+        Public Property Size As Drawing.Size
+            Get
+                Return moForm.Size
+            End Get
+            Set(ByVal value As Drawing.Size)
+                moForm.Size = value
+            End Set
+        End Property
+
+        Public Property MinimumSize As Drawing.Size
+            Get
+                Return moForm.MinimumSize
+            End Get
+            Set(ByVal value As Drawing.Size)
+                moForm.MinimumSize = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return moPalettes.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As Palette
+            Get
+                Return moPalettes(index)
+            End Get
+        End Property
+
+        ''' <summary>Adds a control as a new palette (a tab page of the form).</summary>
+        Public Function Add(ByVal name As String, ByVal control As Control) As Palette
+            Dim oPage As New TabPage(name)
+            control.Dock = DockStyle.Fill
+            oPage.Controls.Add(control)
+            moTabs.TabPages.Add(oPage)
+            Dim oPalette As New Palette(name, Me)
+            moPalettes.Add(oPalette)
+            Return oPalette
+        End Function
+
+        Public Sub Remove(ByVal index As Integer)
+            moTabs.TabPages.RemoveAt(index)
+            moPalettes.RemoveAt(index)
+        End Sub
+
+        Public Sub Activate(ByVal index As Integer)
+            moTabs.SelectedIndex = index
+        End Sub
+
+        Friend Overrides Function GetVisible() As Boolean
+            Return mbVisible
+        End Function
+
+        Friend Overrides Sub SetVisible(ByVal value As Boolean)
+            If value = mbVisible Then Return
+            mbVisible = value
+            If value Then moForm.Show() Else moForm.Hide()
+            mhHandle = If(value, moForm.Handle, mhHandle)
+            RaiseEvent StateChanged(Me, New PaletteSetStateEventArgs(If(value, StateEventIndex.Show, StateEventIndex.Hide)))
+        End Sub
+
+        Public Sub Close()
+            Visible = False
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Autodesk.AutoCAD.Internal
+
+    Public NotInheritable Class AcAeUtilities
+        Private Sub New()
+        End Sub
+
+        ''' <summary>True while the block editor is open (the BLOCKEDITOR system variable).</summary>
+        Public Shared Function IsInBlockEditor() As Boolean
+            Return CInt(ApplicationServices.Core.Application.GetSystemVariable("BLOCKEDITOR")) <> 0
+        End Function
+
+        ''' <summary>Shows or hides the block authoring palettes (the stand-in has none).</summary>
+        Public Shared Sub ShowAuthorPalette(ByVal show As Boolean)
+        End Sub
+    End Class
+
+    Public NotInheritable Class Utils
+        Private Sub New()
+        End Sub
+
+        ''' <summary>Floating windows are always enabled in the stand-in.</summary>
+        Public Shared Sub EnableFloatingWindows(ByVal enable As Boolean)
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Autodesk.AutoCAD.Customization
+
+    ''' <summary>A menu customization file: its base name and the partial menus loaded with it.</summary>
+    Public Class CustomizationSection
+        Private ReadOnly msFile As String
+
+        Public Sub New(ByVal fileName As String, ByVal bReadOnly As Boolean)
+            msFile = fileName
+        End Sub
+
+        Public Sub New(ByVal fileName As String)
+            Me.New(fileName, False)
+        End Sub
+
+        Public ReadOnly Property CUIFileName As String
+            Get
+                Return msFile
+            End Get
+        End Property
+
+        Public ReadOnly Property CUIFileBaseName As String
+            Get
+                Return IO.Path.GetFileNameWithoutExtension(msFile)
+            End Get
+        End Property
+
+        Public ReadOnly Property PartialCuiFiles As PartialCuiFileCollection
+            Get
+                Return New PartialCuiFileCollection(ApplicationServices.Application.PartialMenus)
+            End Get
+        End Property
+    End Class
+
+    Public Class PartialCuiFileCollection
+        Implements IEnumerable
+
+        Private ReadOnly moFiles As List(Of String)
+
+        Friend Sub New(ByVal oFiles As IEnumerable(Of String))
+            moFiles = oFiles.ToList()
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return moFiles.Count
+            End Get
+        End Property
+
+        ''' <summary>True when a loaded partial menu has this path (or this file name).</summary>
+        Public Function Contains(ByVal fileName As String) As Boolean
+            Return moFiles.Any(Function(f) String.Equals(f, fileName, StringComparison.OrdinalIgnoreCase) OrElse
+                                   String.Equals(IO.Path.GetFileName(f), IO.Path.GetFileName(fileName), StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return moFiles.GetEnumerator()
+        End Function
+    End Class
+
+End Namespace
