@@ -29,6 +29,15 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return formToShow.ShowDialog(owner)
         End Function
 
+        ''' <summary>As ShowModalDialog(owner, form); the stand-in keeps no window sizes to persist.</summary>
+        Public Shared Function ShowModalDialog(ByVal owner As IntPtr, ByVal formToShow As Form, ByVal persistSizeAndPosition As Boolean) As DialogResult
+            Return ShowModalDialog(owner, formToShow)
+        End Function
+
+        Public Shared Function ShowModalDialog(ByVal owner As IWin32Window, ByVal formToShow As Form, ByVal persistSizeAndPosition As Boolean) As DialogResult
+            Return ShowModalDialog(owner, formToShow)
+        End Function
+
         ''' <summary>Shows the form without waiting; the start program's message loop runs it.</summary>
         Public Shared Sub ShowModelessDialog(ByVal formToShow As Form)
             formToShow.Show()
