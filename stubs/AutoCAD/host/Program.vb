@@ -1,6 +1,335 @@
-' The start program of the AutoCAD host stand-in (to be written): loads the plug-in assemblies and
-' reads typed commands.
+' The start program of the AutoCAD host stand-in: it does the host's part and no more. It opens the
+' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
+' extension application or command methods, registers their commands and initialises them, then runs
+' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
+' command read their answers from the following lines. Host commands: QUIT and SAVEAS.
+'
+' Usage: acad.exe [plug-in folder] [drawing file]   (default folder: ../plugins next to this program)
+
+Imports System.Collections.Concurrent
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.CompilerServices
+Imports System.Threading
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
+
 Module Program
-    Sub Main(ByVal args As String())
-    End Sub
+
+    Private msPluginFolder As String
+
+    <STAThread>
+    Function Main(ByVal args As String()) As Integer
+        msPluginFolder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "plugins"))
+        Dim sDrawing As String = Nothing
+        For Each a In args
+            If Directory.Exists(a) Then msPluginFolder = Path.GetFullPath(a) Else sDrawing = a
+        Next
+        ' The host API assembly and the plug-ins' libraries come from the plug-in folder, so the host
+        ' and the plug-ins share one AutoCAD.dll.
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveFromPluginFolder
+        Return Start(sDrawing)
+    End Function
+
+    ''' <summary>Kept apart from Main so that the host API types load only once the resolver is in place.</summary>
+    <MethodImpl(MethodImplOptions.NoInlining)>
+    Private Function Start(ByVal sDrawing As String) As Integer
+        Return Session.Run(msPluginFolder, sDrawing)
+    End Function
+
+    Private Function ResolveFromPluginFolder(ByVal sender As Object, ByVal e As ResolveEventArgs) As Assembly
+        Dim sFile = Path.Combine(msPluginFolder, New AssemblyName(e.Name).Name & ".dll")
+        Return If(File.Exists(sFile), Assembly.LoadFrom(sFile), Nothing)
+    End Function
+
 End Module
+
+''' <summary>One run of the host: documents, registered commands, extension applications, input.</summary>
+Friend NotInheritable Class Session
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>A registered command: its method and flags.</summary>
+    Private Class CommandEntry
+        Public Method As MethodInfo
+        Public Flags As CommandFlags
+    End Class
+
+    Private Shared ReadOnly moCommands As New Dictionary(Of String, CommandEntry)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly moApps As New List(Of IExtensionApplication)
+    Private Shared ReadOnly moInstances As New Dictionary(Of Tuple(Of Document, Type), Object)
+    Private Shared ReadOnly moTyped As New BlockingCollection(Of String)
+    Private Shared mbEnded, mbBusy, mbQuit As Boolean
+
+    <MethodImpl(MethodImplOptions.NoInlining)>
+    Friend Shared Function Run(ByVal sPluginFolder As String, ByVal sDrawing As String) As Integer
+        Dim oReader As New Thread(AddressOf ReadTyped) With {.IsBackground = True}
+        oReader.Start()
+        CommandInput.Reader = AddressOf NextTyped
+
+        Try
+            If String.IsNullOrEmpty(sDrawing) Then
+                Core.Application.DocumentManager.Add("")
+            Else
+                Core.Application.DocumentManager.Open(sDrawing, False)
+            End If
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Console.WriteLine("Cannot open " & sDrawing & ": " & ex.Message)
+            Return 1
+        End Try
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
+
+        ExtensionLoader.Registrar = AddressOf Register
+        LoadPlugins(sPluginFolder)
+
+        AddHandler System.Windows.Forms.Application.Idle, AddressOf OnIdle
+        Dim oTimer As New System.Windows.Forms.Timer With {.Interval = 20}
+        AddHandler oTimer.Tick, AddressOf OnTick
+        oTimer.Start()
+        Console.Write("Command: ")
+        System.Windows.Forms.Application.Run()
+        oTimer.Stop()
+        Return 0
+    End Function
+
+    ''' <summary>Reads standard input on its own thread; the end of input is a QUIT.</summary>
+    Private Shared Sub ReadTyped()
+        Dim s = Console.In.ReadLine()
+        While s IsNot Nothing
+            moTyped.Add(s)
+            s = Console.In.ReadLine()
+        End While
+        moTyped.CompleteAdding()
+    End Sub
+
+    ''' <summary>The next typed line for a prompt, keeping windows alive while waiting; Nothing at the end.</summary>
+    Private Shared Function NextTyped() As String
+        While True
+            Dim s As String = Nothing
+            If moTyped.TryTake(s, 20) Then Return s
+            If moTyped.IsCompleted Then Return Nothing
+            System.Windows.Forms.Application.DoEvents()
+        End While
+        Return Nothing
+    End Function
+
+    ' ---- plug-ins ----
+
+    ''' <summary>Loads each assembly of the folder that holds an extension application or command methods.</summary>
+    Private Shared Sub LoadPlugins(ByVal sFolder As String)
+        If Not Directory.Exists(sFolder) Then
+            Console.WriteLine("No plug-in folder " & sFolder)
+            Return
+        End If
+        For Each sFile In Directory.GetFiles(sFolder, "*.dll").OrderBy(Function(f) f, StringComparer.Ordinal)
+            If Path.GetFileName(sFile).Equals("AutoCAD.dll", StringComparison.OrdinalIgnoreCase) Then Continue For
+            Try
+                Dim oAsm = Assembly.LoadFrom(sFile)
+                If LoadableTypes(oAsm).Any(Function(t) IsExtensionApp(t) OrElse CommandMethods(t).Any()) Then ExtensionLoader.Load(sFile)
+            Catch ex As System.Exception
+                Console.WriteLine("Plug-in " & Path.GetFileName(sFile) & " not loaded: " & Inner(ex).Message)
+            End Try
+        Next
+    End Sub
+
+    Private Shared Function LoadableTypes(ByVal oAsm As Assembly) As Type()
+        Try
+            Return oAsm.GetTypes()
+        Catch ex As ReflectionTypeLoadException
+            Return ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+        End Try
+    End Function
+
+    Private Shared Function IsExtensionApp(ByVal t As Type) As Boolean
+        Return t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(IExtensionApplication).IsAssignableFrom(t)
+    End Function
+
+    Private Shared Function CommandMethods(ByVal t As Type) As IEnumerable(Of MethodInfo)
+        Try
+            Return t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).
+                Where(Function(m) m.IsDefined(GetType(CommandMethodAttribute), False)).ToList()
+        Catch ex As System.Exception
+            Return New MethodInfo() {}
+        End Try
+    End Function
+
+    ''' <summary>Registers the assembly's commands (only the CommandClass types when it names any) and initialises its extension applications.</summary>
+    Private Shared Sub Register(ByVal oAsm As Assembly)
+        Dim oTypes = LoadableTypes(oAsm)
+        Dim oClasses = oAsm.GetCustomAttributes(GetType(CommandClassAttribute), False).Cast(Of CommandClassAttribute)().Select(Function(a) a.Type).ToList()
+        For Each t In If(oClasses.Count > 0, oClasses.ToArray(), oTypes)
+            For Each m In CommandMethods(t)
+                For Each a As CommandMethodAttribute In m.GetCustomAttributes(GetType(CommandMethodAttribute), False)
+                    moCommands(a.GlobalName) = New CommandEntry With {.Method = m, .Flags = a.Flags}
+                Next
+            Next
+        Next
+        For Each t In oTypes.Where(AddressOf IsExtensionApp)
+            Try
+                Dim oApp = CType(Activator.CreateInstance(t), IExtensionApplication)
+                moApps.Add(oApp)
+                oApp.Initialize()
+            Catch ex As System.Exception
+                Console.WriteLine("Initialize of " & t.FullName & " failed: " & Inner(ex).Message)
+            End Try
+        Next
+        Console.WriteLine("Loaded " & Path.GetFileName(oAsm.Location))
+    End Sub
+
+    Private Shared Function Inner(ByVal ex As System.Exception) As System.Exception
+        While (TypeOf ex Is TargetInvocationException OrElse TypeOf ex Is TypeInitializationException) AndAlso ex.InnerException IsNot Nothing
+            ex = ex.InnerException
+        End While
+        Return ex
+    End Function
+
+    ' ---- the command line ----
+
+    Private Shared mbRibbonMade As Boolean
+
+    ''' <summary>The host's idle: the ribbon is made on the first pass, then Application.Idle is raised.</summary>
+    Private Shared Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
+        If Not mbRibbonMade Then
+            mbRibbonMade = True
+            Autodesk.Windows.ComponentManager.CreateRibbon()
+        End If
+        AcApp.RaiseIdle()
+    End Sub
+
+    ''' <summary>Runs the next queued or typed command line when none is running.</summary>
+    Private Shared Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
+        If mbBusy OrElse mbEnded Then Return
+        Dim s As String = Nothing
+        ' Queued input is echoed, and typed input when it does not come from a terminal.
+        Dim bEcho = True
+        If CommandInput.HasPending Then
+            s = CommandInput.NextLine()
+        ElseIf moTyped.TryTake(s) Then
+            bEcho = Console.IsInputRedirected
+        ElseIf moTyped.IsCompleted Then
+            s = "QUIT"
+        Else
+            Return
+        End If
+        mbBusy = True
+        Try
+            Execute(s, bEcho)
+        Finally
+            mbBusy = False
+        End Try
+        If mbEnded Then
+            System.Windows.Forms.Application.ExitThread()
+        ElseIf Not CommandInput.HasPending Then
+            Console.Write("Command: ")
+        End If
+    End Sub
+
+    ''' <summary>Runs one command line: a host command, a registered command, or says it is unknown.</summary>
+    Private Shared Sub Execute(ByVal sLine As String, ByVal bEcho As Boolean)
+        If bEcho Then Console.WriteLine(If(sLine = CommandInput.CancelItem, "^C", sLine))
+        If sLine = CommandInput.CancelItem OrElse sLine.Trim() = "^C" Then Return
+        Dim sText = sLine.Trim()
+        If sText = "" Then Return
+        Dim sName = sText.Split(" "c)(0)
+        Dim sRest = sText.Substring(sName.Length).Trim()
+        sName = sName.TrimStart("_"c, "."c)
+        Dim oDoc = Core.Application.DocumentManager.MdiActiveDocument
+        Select Case sName.ToUpperInvariant()
+            Case "QUIT", "EXIT"
+                Quit(oDoc)
+            Case "SAVEAS"
+                RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
+            Case Else
+                Dim oEntry As CommandEntry = Nothing
+                If Not moCommands.TryGetValue(sName, oEntry) Then
+                    Console.WriteLine("Unknown command """ & sName.ToUpperInvariant() & """.  Press F1 for help.")
+                    Return
+                End If
+                RunCommand(oDoc, sName.ToUpperInvariant(), oEntry.Flags, Sub() Invoke(oDoc, oEntry.Method))
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Runs a command between CommandWillStart and CommandEnded (or CommandCancelled when a "^C" is
+    ''' queued as it starts, or it fails). Commands without the Session flag run with the document locked.
+    ''' </summary>
+    Private Shared Sub RunCommand(ByVal oDoc As Document, ByVal sName As String, ByVal eFlags As CommandFlags, ByVal oBody As Action)
+        Dim oLock As DocumentLock = Nothing
+        If (eFlags And CommandFlags.Session) = 0 Then
+            Try
+                oLock = oDoc.LockDocument(DocumentLockMode.Write, sName, sName, False)
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Console.WriteLine("*Cancel*")
+                Return
+            End Try
+        End If
+        If (eFlags And CommandFlags.UsePickSet) = 0 Then oDoc.Editor.SetImpliedSelection(New ObjectId() {})
+        oDoc.msCommand = sName
+        Try
+            oDoc.RaiseCommandWillStart(sName)
+            If CommandInput.TakeCancels() Then
+                Console.WriteLine("*Cancel*")
+                oDoc.RaiseCommandCancelled(sName)
+                Return
+            End If
+            Try
+                oBody()
+            Catch ex As System.Exception
+                Console.WriteLine("; error: " & Inner(ex).Message)
+                oDoc.RaiseCommandCancelled(sName)
+                Return
+            End Try
+            oDoc.RaiseCommandEnded(sName)
+        Finally
+            oDoc.msCommand = ""
+            oLock?.Dispose()
+            oDoc.Editor.RaiseQuiescent()
+        End Try
+    End Sub
+
+    ''' <summary>Calls a command method; instance commands get one object per document.</summary>
+    Private Shared Sub Invoke(ByVal oDoc As Document, ByVal m As MethodInfo)
+        Dim oTarget As Object = Nothing
+        If Not m.IsStatic Then
+            Dim k = Tuple.Create(oDoc, m.DeclaringType)
+            If Not moInstances.TryGetValue(k, oTarget) Then
+                oTarget = Activator.CreateInstance(m.DeclaringType, True)
+                moInstances(k) = oTarget
+            End If
+        End If
+        m.Invoke(oTarget, Nothing)
+    End Sub
+
+    ''' <summary>SAVEAS [file]: writes the active drawing (the file name follows or is asked for).</summary>
+    Private Shared Sub SaveAs(ByVal oDoc As Document, ByVal sFile As String)
+        If sFile = "" Then
+            Console.Write("File name: ")
+            sFile = CommandInput.NextLine()
+            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "" Then Throw New Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.UserBreak, "no file name")
+            Console.WriteLine(sFile)
+            sFile = sFile.Trim()
+        End If
+        oDoc.Database.SaveAs(sFile, DwgVersion.Current)
+        oDoc.Rename(Path.GetFullPath(sFile))
+        Console.WriteLine("Saved " & sFile)
+    End Sub
+
+    ''' <summary>QUIT: ends each extension application (Terminate) and the session.</summary>
+    Private Shared Sub Quit(ByVal oDoc As Document)
+        If mbQuit Then Return
+        mbQuit = True
+        AcApp.RaiseQuitWillStart()
+        For Each oApp In Enumerable.Reverse(moApps)
+            Try
+                oApp.Terminate()
+            Catch ex As System.Exception
+                Console.WriteLine("Terminate of " & oApp.GetType().FullName & " failed: " & Inner(ex).Message)
+            End Try
+        Next
+        mbEnded = True
+    End Sub
+
+End Class

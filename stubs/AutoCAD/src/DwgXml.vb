@@ -167,9 +167,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Dim oObjects As New XElement("Objects")
                 For Each o In oDb.Objects.Values
                     If o.IsErased OrElse o.ObjectId.IsEffectivelyErased Then Continue For
-                    Dim x = o.WriteState()
-                    x.AddFirst(New XAttribute("handle", o.Handle.ToString()), New XAttribute("owner", IdText(o.OwnerId)))
+                    Dim oState = o.WriteState()
+                    Dim x As New XElement(oState.Name, New XAttribute("handle", o.Handle.ToString()), New XAttribute("owner", IdText(o.OwnerId)))
                     If Not o.mExtDictId.IsNull Then x.SetAttributeValue("extdict", IdText(o.mExtDictId))
+                    x.Add(oState.Attributes(), oState.Nodes())
                     oObjects.Add(x)
                 Next
                 oRoot.Add(oObjects)
