@@ -223,7 +223,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Shared Sub Save(ByVal oDb As Database, ByVal sFile As String, ByVal eVersion As DwgVersion)
             Try
-                Write(oDb, eVersion).Save(sFile)
+                Using oWriter As New IO.StreamWriter(sFile, False, New Text.UTF8Encoding(False))
+                    Write(oDb, eVersion).Save(oWriter)
+                End Using
             Catch ex As IO.IOException
                 Throw New RtException(ErrorStatus.FilerError, ex.Message)
             Catch ex As UnauthorizedAccessException
