@@ -384,9 +384,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return mPosition
             End Get
             Set(ByVal value As Point3d)
-                Dim d = mPosition.GetVectorTo(value)
+                ' As in the host, the attributes stay where they are (TransformBy moves them).
                 mPosition = value
-                MoveAttributes(Matrix3d.Displacement(d))
             End Set
         End Property
 
@@ -446,6 +445,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Dim a = CType(oId.Target, AttributeReference)
                 If Not a.IsErased AndAlso Not a.Invisible Then o.AddRange(a.Outline())
             Next
+            Return o
+        End Function
+
+        ''' <summary>A copy in no database, without attribute references.</summary>
+        Public Overrides Function Clone() As Object
+            Dim o = CType(MyBase.Clone(), BlockReference)
+            o.Attributes.Clear()
             Return o
         End Function
 
@@ -678,8 +684,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        ''' <summary>The loop's points (for a polyline loop each bulge rides as Z).</summary>
         Friend Function Points() As Point3d()
-            If Polyline IsNot Nothing Then Return Polyline.Select(Function(v) New Point3d(v.Vertex.X, v.Vertex.Y, 0)).ToArray()
+            If Polyline IsNot Nothing Then Return Polyline.Select(Function(v) New Point3d(v.Vertex.X, v.Vertex.Y, v.Bulge)).ToArray()
             Return Curves.SelectMany(Function(c) {c.StartPoint, c.EndPoint}).Select(Function(p) New Point3d(p.X, p.Y, 0)).ToArray()
         End Function
     End Class
@@ -796,7 +803,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Dim pts = e.Elements("P").Select(Function(p) DwgXml.ReadPoint(p.Value)).ToArray()
                 If CBool(e.Attribute("polyline")) Then
                     oLoop.Polyline = New BulgeVertexCollection
-                    oLoop.Polyline.AddRange(pts.Select(Function(p) New BulgeVertex(New Point2d(p.X, p.Y), 0)))
+                    oLoop.Polyline.AddRange(pts.Select(Function(p) New BulgeVertex(New Point2d(p.X, p.Y), p.Z)))
                 Else
                     oLoop.Curves = New Curve2dCollection
                     For i = 0 To pts.Length - 2 Step 2

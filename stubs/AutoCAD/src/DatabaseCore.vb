@@ -540,13 +540,39 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End If
         End Sub
 
+        ''' <summary>Ends the transaction; a nested one hands its objects to the one around it, the outermost closes them.</summary>
         Public Overridable Sub Commit()
             If mbEnded Then Throw New RtException(ErrorStatus.NoActiveTransactions)
             EndIt()
+            Dim oOuter = If(IsIndependent, Nothing, moManager.TopTransaction)
+            If oOuter IsNot Nothing Then
+                oOuter.Adopt(Me)
+                Return
+            End If
             For Each o In moOpened
                 o.CloseOpen()
             Next
         End Sub
+
+        ''' <summary>Takes over what a committed nested transaction opened, added and would put back.</summary>
+        Private Sub Adopt(ByVal oInner As Transaction)
+            For Each kv In oInner.moBefore
+                If Not moBefore.ContainsKey(kv.Key) AndAlso Not moAdded.Contains(kv.Key) Then moBefore(kv.Key) = kv.Value
+            Next
+            For Each o In oInner.moAdded
+                If Not moAdded.Contains(o) Then moAdded.Add(o)
+            Next
+            For Each o In oInner.moOpened
+                If Not moOpened.Contains(o) Then moOpened.Add(o)
+            Next
+        End Sub
+
+        ''' <summary>True for a transaction that does not nest in the one around it.</summary>
+        Friend Overridable ReadOnly Property IsIndependent As Boolean
+            Get
+                Return False
+            End Get
+        End Property
 
         Public Overridable Sub Abort()
             If mbEnded Then Return
@@ -584,6 +610,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             MyBase.New(oManager)
             oManager.Stack.Insert(0, Me)
         End Sub
+
+        Friend Overrides ReadOnly Property IsIndependent As Boolean
+            Get
+                Return True
+            End Get
+        End Property
     End Class
 
     Public Class IdPair
