@@ -321,7 +321,6 @@ Friend NotInheritable Class Session
     Private Shared Sub Quit(ByVal oDoc As Document)
         If mbQuit Then Return
         mbQuit = True
-        AcApp.RaiseQuitWillStart()
         For Each oApp In Enumerable.Reverse(moApps)
             Try
                 oApp.Terminate()

@@ -43,29 +43,9 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             formToShow.Show()
         End Sub
 
-        Public Shared Sub ShowModelessDialog(ByVal owner As IWin32Window, ByVal formToShow As Form)
-            formToShow.Show(owner)
-        End Sub
-
-        Public Shared Sub ShowModelessDialog(ByVal owner As IntPtr, ByVal formToShow As Form)
-            formToShow.Show()
-        End Sub
-
         Public Shared ReadOnly Property DocumentManager As DocumentCollection
             Get
                 Return Core.Application.DocumentManager
-            End Get
-        End Property
-
-        Public Shared ReadOnly Property MainWindow As Autodesk.AutoCAD.Windows.Window
-            Get
-                Return Core.Application.MainWindow
-            End Get
-        End Property
-
-        Public Shared ReadOnly Property LongTransactionManager As LongTransactionManager
-            Get
-                Return Core.Application.LongTransactionManager
             End Get
         End Property
 
@@ -95,16 +75,11 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If Not moMenus.Contains(file, StringComparer.OrdinalIgnoreCase) Then moMenus.Add(file)
         End Sub
 
-        Public Shared Sub UnloadPartialMenu(ByVal file As String)
-            moMenus.RemoveAll(Function(s) String.Equals(s, file, StringComparison.OrdinalIgnoreCase))
-        End Sub
-
         ''' <summary>Raised when the host's message loop becomes idle.</summary>
         Public Shared Event Idle As EventHandler
         Public Shared Event SystemVariableChanged As SystemVariableChangedEventHandler
         ''' <summary>Raised when the menu customization editor closes (the stand-in has none).</summary>
         Public Shared Event EndCustomizationMode As EventHandler
-        Public Shared Event QuitWillStart As EventHandler
 
         Friend Shared Sub RaiseIdle()
             RaiseEvent Idle(Nothing, EventArgs.Empty)
@@ -114,9 +89,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(sName, True))
         End Sub
 
-        Friend Shared Sub RaiseQuitWillStart()
-            RaiseEvent QuitWillStart(Nothing, EventArgs.Empty)
-        End Sub
     End Class
 
     ''' <summary>The preferences object's file settings (templates, help file, support path).</summary>
@@ -127,8 +99,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     Public Class AcadPreferencesFiles
         Public Property QNewTemplateFile As String = ""
         Public Property HelpFilePath As String = ""
-        Public Property SupportPath As String = ""
-        Public Property TemplateDwgPath As String = ""
     End Class
 
     Public Class SystemVariableChangedEventArgs
@@ -269,9 +239,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Public Event CommandWillStart As CommandEventHandler
         Public Event CommandEnded As CommandEventHandler
         Public Event CommandCancelled As CommandEventHandler
-        Public Event CommandFailed As CommandEventHandler
         Public Event ImpliedSelectionChanged As EventHandler
-        Public Event BeginDocumentClose As EventHandler
 
         Friend Sub New(ByVal oDb As Database, ByVal sName As String)
             moDb = oDb
@@ -322,12 +290,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
         End Property
 
-        Public ReadOnly Property IsReadOnly As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-
         ''' <summary>The global name of the command running, "" when none.</summary>
         Public ReadOnly Property CommandInProgress As String
             Get
@@ -338,12 +300,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Public ReadOnly Property TransactionManager As TransactionManager
             Get
                 Return moDb.TransactionManager
-            End Get
-        End Property
-
-        Public ReadOnly Property LockMode As DocumentLockMode
-            Get
-                Return mLockMode
             End Get
         End Property
 
@@ -374,15 +330,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If miDbmod > 0 Then miDbmod -= 1
         End Sub
 
-        Public Sub CloseAndDiscard()
-            Core.Application.DocumentManager.Close(Me)
-        End Sub
-
-        Public Sub CloseAndSave(ByVal fileName As String)
-            moDb.SaveAs(fileName, DwgVersion.Current)
-            Core.Application.DocumentManager.Close(Me)
-        End Sub
-
         Friend Sub RaiseCommandWillStart(ByVal sName As String)
             RaiseEvent CommandWillStart(Me, New CommandEventArgs(sName))
         End Sub
@@ -395,17 +342,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             RaiseEvent CommandCancelled(Me, New CommandEventArgs(sName))
         End Sub
 
-        Friend Sub RaiseCommandFailed(ByVal sName As String)
-            RaiseEvent CommandFailed(Me, New CommandEventArgs(sName))
-        End Sub
-
         Friend Sub RaiseImpliedSelectionChanged()
             RaiseEvent ImpliedSelectionChanged(Me, EventArgs.Empty)
         End Sub
 
-        Friend Sub RaiseBeginClose()
-            RaiseEvent BeginDocumentClose(Me, EventArgs.Empty)
-        End Sub
     End Class
 
     ''' <summary>The open documents and the active one; opens and closes drawings with their events.</summary>
@@ -420,8 +360,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Public Event DocumentToBeDestroyed As DocumentCollectionEventHandler
         Public Event DocumentDestroyed As DocumentDestroyedEventHandler
         Public Event DocumentBecameCurrent As DocumentCollectionEventHandler
-        Public Event DocumentToBeActivated As DocumentCollectionEventHandler
-        Public Event DocumentActivated As DocumentCollectionEventHandler
         Public Event DocumentToBeDeactivated As DocumentCollectionEventHandler
         Public Event DocumentLockModeChanged As DocumentLockModeChangedEventHandler
 
@@ -449,17 +387,13 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Set
         End Property
 
-        Public Property DocumentActivationEnabled As Boolean = True
-
         Private Sub Activate(ByVal oDoc As Document)
             If oDoc Is moActive Then Return
             If oDoc IsNot Nothing AndAlso Not moDocs.Contains(oDoc) Then Throw New RtException(ErrorStatus.InvalidInput, "not an open document")
             If moActive IsNot Nothing Then RaiseEvent DocumentToBeDeactivated(Me, New DocumentCollectionEventArgs(moActive))
-            If oDoc IsNot Nothing Then RaiseEvent DocumentToBeActivated(Me, New DocumentCollectionEventArgs(oDoc))
             moActive = oDoc
             HostApplicationServices.WorkingDatabase = oDoc?.Database
             If oDoc IsNot Nothing Then
-                RaiseEvent DocumentActivated(Me, New DocumentCollectionEventArgs(oDoc))
                 RaiseEvent DocumentBecameCurrent(Me, New DocumentCollectionEventArgs(oDoc))
             End If
         End Sub
@@ -469,10 +403,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Dim oDb As New Database(False, False)
             oDb.ReadDwgFile(fileName, IO.FileShare.Read, True, "")
             Return AddDocument(oDb, IO.Path.GetFullPath(fileName))
-        End Function
-
-        Public Function Open(ByVal fileName As String) As Document
-            Return Open(fileName, False)
         End Function
 
         ''' <summary>A new drawing (from the template file when one is given and found).</summary>
@@ -495,14 +425,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Activate(oDoc)
             Return oDoc
         End Function
-
-        Friend Sub Close(ByVal oDoc As Document)
-            oDoc.RaiseBeginClose()
-            RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
-            If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))
-            moDocs.Remove(oDoc)
-            RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(oDoc.Name))
-        End Sub
 
         ''' <summary>Announces a lock mode change; False when a handler vetoed it.</summary>
         Friend Function RaiseLockModeChanged(ByVal oDoc As Document, ByVal eMode As DocumentLockMode, ByVal sCommand As String) As Boolean

@@ -18,7 +18,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Height As Double = 0.2
         Public Property Rotation As Double
         Public Property WidthFactor As Double = 1
-        Public Property Oblique As Double
         Public Property TextStyleId As ObjectId
         Public Property HorizontalMode As TextHorizontalMode = TextHorizontalMode.TextLeft
         Public Property VerticalMode As TextVerticalMode = TextVerticalMode.TextBase
@@ -49,14 +48,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 End Select
             End Set
         End Property
-
-        Public Sub AdjustAlignment(ByVal alignmentDatabase As Database)
-            If HorizontalMode = TextHorizontalMode.TextLeft AndAlso VerticalMode = TextVerticalMode.TextBase Then Return
-            Dim w = TextWidth()
-            Dim f = If(HorizontalMode = TextHorizontalMode.TextRight, 1.0, If(HorizontalMode = TextHorizontalMode.TextLeft, 0.0, 0.5))
-            Dim v = If(VerticalMode = TextVerticalMode.TextTop, 1.0, If(VerticalMode = TextVerticalMode.TextVerticalMid, 0.5, 0.0))
-            Position = AlignmentPoint + New Vector3d(-w * f * Math.Cos(Rotation) + Height * v * Math.Sin(Rotation), -w * f * Math.Sin(Rotation) - Height * v * Math.Cos(Rotation), 0)
-        End Sub
 
         Friend Function TextWidth() As Double
             Return Math.Max(1, If(TextString, "").Length) * Height * 0.6 * WidthFactor
@@ -203,7 +194,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property UseBackgroundColor As Boolean
         Public Property BackgroundScaleFactor As Double = 1.5
 
-        Public ReadOnly Property Text As String
+        Friend ReadOnly Property Text As String
             Get
                 Return String.Join(vbLf, Lines())
             End Get
@@ -219,13 +210,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return s.Replace("{", "").Replace("}", "")
         End Function
 
-        Public ReadOnly Property ActualHeight As Double
+        Friend ReadOnly Property ActualHeight As Double
             Get
                 Return Lines().Length * TextHeight * 5 / 3
             End Get
         End Property
 
-        Public ReadOnly Property ActualWidth As Double
+        Friend ReadOnly Property ActualWidth As Double
             Get
                 Return If(Width > 0, Width, Lines().Max(Function(l) Math.Max(1, l.Length)) * TextHeight * 0.6)
             End Get
@@ -542,30 +533,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Origin As Point3d
         Public Property Units As UnitsValue = UnitsValue.Undefined
-        Public Property Comments As String = ""
-        Public Property PathName As String = ""
 
-        Public ReadOnly Property IsLayout As Boolean
+        Friend ReadOnly Property IsLayout As Boolean
             Get
                 Return msName.StartsWith("*Model_Space", StringComparison.OrdinalIgnoreCase) OrElse msName.StartsWith("*Paper_Space", StringComparison.OrdinalIgnoreCase)
-            End Get
-        End Property
-
-        Public ReadOnly Property IsAnonymous As Boolean
-            Get
-                Return msName.StartsWith("*") AndAlso Not IsLayout
-            End Get
-        End Property
-
-        Public ReadOnly Property IsFromExternalReference As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-
-        Public ReadOnly Property IsDynamicBlock As Boolean
-            Get
-                Return False
             End Get
         End Property
 
@@ -624,7 +595,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             MyBase.WriteXml(x)
             x.SetAttributeValue("origin", DwgXml.PointText(Origin))
             x.SetAttributeValue("units", CInt(Units))
-            x.SetAttributeValue("comments", Comments)
             x.Add(DwgXml.WriteIds("Entities", Entities))
         End Sub
 
@@ -632,7 +602,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             MyBase.ReadXml(x, oMap)
             Origin = DwgXml.ReadPoint(CStr(x.Attribute("origin")))
             Units = CType(CInt(x.Attribute("units")), UnitsValue)
-            Comments = CStr(x.Attribute("comments"))
             Entities.Clear()
             Entities.AddRange(DwgXml.ReadIds(x.Element("Entities"), oMap))
         End Sub

@@ -45,10 +45,6 @@ Namespace Autodesk.AutoCAD.Colors
             Return New Color(colorMethod, colorIndex, AciToRgb(colorIndex))
         End Function
 
-        Public Shared Function FromRgb(ByVal red As Byte, ByVal green As Byte, ByVal blue As Byte) As Color
-            Return FromColor(Drawing.Color.FromArgb(red, green, blue))
-        End Function
-
         Public Shared Function FromColor(ByVal value As Drawing.Color) As Color
             Dim c = Drawing.Color.FromArgb(value.R, value.G, value.B)
             Return New Color(ColorMethod.ByColor, NearestAci(c), c)
@@ -64,36 +60,6 @@ Namespace Autodesk.AutoCAD.Colors
         Public ReadOnly Property ColorValue As Drawing.Color
             Get
                 Return moValue
-            End Get
-        End Property
-
-        Public ReadOnly Property Red As Byte
-            Get
-                Return moValue.R
-            End Get
-        End Property
-
-        Public ReadOnly Property Green As Byte
-            Get
-                Return moValue.G
-            End Get
-        End Property
-
-        Public ReadOnly Property Blue As Byte
-            Get
-                Return moValue.B
-            End Get
-        End Property
-
-        Public ReadOnly Property IsByLayer As Boolean
-            Get
-                Return ColorMethod = ColorMethod.ByLayer OrElse (ColorMethod = ColorMethod.ByAci AndAlso miIndex = 256)
-            End Get
-        End Property
-
-        Public ReadOnly Property IsByBlock As Boolean
-            Get
-                Return ColorMethod = ColorMethod.ByBlock OrElse (ColorMethod = ColorMethod.ByAci AndAlso miIndex = 0)
             End Get
         End Property
 

@@ -27,13 +27,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         MangleName = 4
     End Enum
 
-    Public Enum FileOpenMode
-        OpenForReadAndReadShare = 1
-        OpenForReadAndWriteNoShare = 2
-        OpenForReadAndAllShare = 3
-        OpenTryForReadShare = 4
-    End Enum
-
     Public NotInheritable Class HostApplicationServices
         Private Sub New()
         End Sub
@@ -215,12 +208,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property ViewTableId As ObjectId
-            Get
-                Return mViewTableId
-            End Get
-        End Property
-
         Public ReadOnly Property NamedObjectsDictionaryId As ObjectId
             Get
                 Return mNamedObjectsId
@@ -294,8 +281,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Orthomode As Boolean
         Public Property Extmin As Point3d = New Point3d(1.0E+20, 1.0E+20, 1.0E+20)
         Public Property Extmax As Point3d = New Point3d(-1.0E+20, -1.0E+20, -1.0E+20)
-        Public Property Filename As String = ""
-        Public Property OriginalFileVersion As DwgVersion = DwgVersion.Current
+        Friend Property Filename As String = ""
 
         ''' <summary>The id of the object with the handle; unknown handles fail (or give Null when asked to create).</summary>
         Public Function GetObjectId(ByVal createIfNotFound As Boolean, ByVal objHandle As Handle, ByVal identifier As Integer) As ObjectId
@@ -305,7 +291,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Throw New RtException(ErrorStatus.UnknownHandle, objHandle.ToString())
         End Function
 
-        Public Function TryGetObjectId(ByVal objHandle As Handle, ByRef id As ObjectId) As Boolean
+        Friend Function TryGetObjectId(ByVal objHandle As Handle, ByRef id As ObjectId) As Boolean
             Dim o As DBObject = Nothing
             If Not Objects.TryGetValue(objHandle.Value, o) Then Return False
             id = o.ObjectId
@@ -315,10 +301,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ' ---- drawing files ----
 
         Public Sub ReadDwgFile(ByVal fileName As String, ByVal fileSharing As IO.FileShare, ByVal allowCPConversion As Boolean, ByVal password As String)
-            DwgXml.Load(Me, fileName)
-        End Sub
-
-        Public Sub ReadDwgFile(ByVal fileName As String, ByVal mode As FileOpenMode, ByVal allowCPConversion As Boolean, ByVal password As String)
             DwgXml.Load(Me, fileName)
         End Sub
 
@@ -339,10 +321,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' <summary>Writes the drawing in the stand-in's one file format (whatever the extension).</summary>
         Public Sub DxfOut(ByVal fileName As String, ByVal precision As Integer, ByVal dwgVer As DwgVersion)
             DwgXml.Save(Me, fileName, dwgVer)
-        End Sub
-
-        Public Sub DxfOut(ByVal fileName As String, ByVal precision As Integer, ByVal saveThumbnailImage As Boolean)
-            DwgXml.Save(Me, fileName, DwgVersion.Current)
         End Sub
 
         ' ---- extents, linetypes ----
@@ -468,12 +446,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             oDb.CloneEntities(oBlock.Entities, CType(oDb.CurrentSpaceId.Target, BlockTableRecord), New IdMapping,
                               Matrix3d.Displacement(oBlock.Origin.GetVectorTo(Point3d.Origin)))
             oDb.Insunits = oBlock.Units
-            Return oDb
-        End Function
-
-        Public Function Wblock(ByVal outObjIds As ObjectIdCollection, ByVal basePoint As Point3d) As Database
-            Dim oDb As New Database(True, True)
-            oDb.CloneEntities(outObjIds, CType(oDb.CurrentSpaceId.Target, BlockTableRecord), New IdMapping, Matrix3d.Displacement(basePoint.GetVectorTo(Point3d.Origin)))
             Return oDb
         End Function
 

@@ -36,8 +36,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>The id of a database object for the session; Null names no object.</summary>
     Public Structure ObjectId
-        Implements IComparable(Of ObjectId)
-
         Private Shared ReadOnly moById As New Dictionary(Of Long, DBObject)
         Private Shared mlNextId As Long = 1
         Friend ReadOnly Target As DBObject
@@ -70,12 +68,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                Return Target IsNot Nothing AndAlso Target.Database IsNot Nothing
-            End Get
-        End Property
-
         Public ReadOnly Property IsErased As Boolean
             Get
                 Return Target IsNot Nothing AndAlso Target.IsErased
@@ -104,7 +96,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property OldIdPtr As IntPtr
+        Friend ReadOnly Property OldIdPtr As IntPtr
             Get
                 Return New IntPtr(If(Target Is Nothing, 0, Target.SessionId))
             End Get
@@ -137,10 +129,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Overrides Function GetHashCode() As Integer
             Return If(Target Is Nothing, 0, Target.SessionId.GetHashCode())
-        End Function
-
-        Public Function CompareTo(ByVal other As ObjectId) As Integer Implements IComparable(Of ObjectId).CompareTo
-            Return OldIdPtr.ToInt64().CompareTo(other.OldIdPtr.ToInt64())
         End Function
 
         Public Shared Operator =(ByVal a As ObjectId, ByVal b As ObjectId) As Boolean
@@ -258,21 +246,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property IsNewObject As Boolean
-            Get
-                Return Database Is Nothing
-            End Get
-        End Property
-
         Public ReadOnly Property IsWriteEnabled As Boolean
             Get
                 Return Database Is Nothing OrElse (mbOpen AndAlso mOpenMode = OpenMode.ForWrite)
-            End Get
-        End Property
-
-        Public ReadOnly Property IsReadEnabled As Boolean
-            Get
-                Return Database Is Nothing OrElse mbOpen
             End Get
         End Property
 
@@ -445,12 +421,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property NumberOfActiveTransactions As Integer
-            Get
-                Return Stack.Count
-            End Get
-        End Property
-
         Public Function StartTransaction() As Transaction
             Dim oTr As New Transaction(Me)
             Stack.Add(oTr)
@@ -459,11 +429,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function StartOpenCloseTransaction() As OpenCloseTransaction
             Return New OpenCloseTransaction(Me)
-        End Function
-
-        Public Function GetObject(ByVal id As ObjectId, ByVal mode As OpenMode) As DBObject
-            If TopTransaction Is Nothing Then Throw New RtException(ErrorStatus.NoActiveTransactions)
-            Return TopTransaction.GetObject(id, mode)
         End Function
 
         Public Sub AddNewlyCreatedDBObject(ByVal obj As DBObject, ByVal add As Boolean)
@@ -475,8 +440,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub QueueForGraphicsFlush()
         End Sub
 
-        Public Sub FlushGraphics()
-        End Sub
     End Class
 
     ''' <summary>

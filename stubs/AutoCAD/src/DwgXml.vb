@@ -218,7 +218,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             oDb.mViewportTableId = ReadId(oHeader.Element("ViewportTableId").Value, oReader)
             oDb.mViewTableId = ReadId(oHeader.Element("ViewTableId").Value, oReader)
             oDb.mNamedObjectsId = ReadId(oHeader.Element("NamedObjectsId").Value, oReader)
-            oDb.OriginalFileVersion = CType([Enum].Parse(GetType(DwgVersion), CStr(oRoot.Attribute("version"))), DwgVersion)
         End Sub
 
         Friend Shared Sub Save(ByVal oDb As Database, ByVal sFile As String, ByVal eVersion As DwgVersion)

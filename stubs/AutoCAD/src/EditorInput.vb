@@ -43,14 +43,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             moNames.Add(globalName)
         End Sub
 
-        Public Sub Add(ByVal globalName As String, ByVal localName As String)
-            moNames.Add(globalName)
-        End Sub
-
-        Public Sub Add(ByVal globalName As String, ByVal localName As String, ByVal displayName As String)
-            moNames.Add(globalName)
-        End Sub
-
         Public ReadOnly Property Count As Integer
             Get
                 Return moNames.Count
@@ -124,22 +116,9 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
     End Class
 
-    Public Class PromptStringOptions
-        Inherits PromptOptions
-
-        Public Property AllowSpaces As Boolean = True
-        Public Property DefaultValue As String = ""
-
-        Public Sub New(ByVal message As String)
-            MyBase.New(message)
-        End Sub
-    End Class
-
     Public Class PromptSelectionOptions
         Public Property MessageForAdding As String = "Select objects"
-        Public Property MessageForRemoval As String = "Remove objects"
         Public Property SingleOnly As Boolean
-        Public Property AllowDuplicates As Boolean
         Public ReadOnly Property Keywords As New KeywordCollection
     End Class
 
@@ -148,9 +127,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Public Property Filter As String = ""
         Public Property FilterIndex As Integer
-        Public Property InitialFileName As String = ""
-        Public Property InitialDirectory As String = ""
-        Public Property DialogCaption As String = ""
 
         Protected Sub New(ByVal message As String)
             MyBase.New(message)
@@ -158,14 +134,6 @@ Namespace Autodesk.AutoCAD.EditorInput
     End Class
 
     Public Class PromptSaveFileOptions
-        Inherits PromptFileOptions
-
-        Public Sub New(ByVal message As String)
-            MyBase.New(message)
-        End Sub
-    End Class
-
-    Public Class PromptOpenFileOptions
         Inherits PromptFileOptions
 
         Public Sub New(ByVal message As String)
@@ -196,8 +164,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Class PromptFileNameResult
         Inherits PromptResult
-
-        Public ReadOnly Property [ReadOnly] As Boolean
 
         Friend Sub New(ByVal eStatus As PromptStatus, ByVal sResult As String)
             MyBase.New(eStatus, sResult)
@@ -233,10 +199,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Friend Sub New(ByVal oItems As IEnumerable(Of SelectedObject))
             moItems = oItems.ToList()
         End Sub
-
-        Public Shared Function FromObjectIds(ByVal ids As ObjectId()) As SelectionSet
-            Return New SelectionSetDelayMarshalled(ids.Select(Function(i) New SelectedObject(i, SelectionMethod.NonGraphical, IntPtr.Zero)))
-        End Function
 
         Public ReadOnly Property Count As Integer
             Get
@@ -277,10 +239,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Sub New(ByVal value As TypedValue())
             maValues = If(value, New TypedValue() {})
         End Sub
-
-        Public Function GetFilter() As TypedValue()
-            Return maValues
-        End Function
 
         Friend Function Matches(ByVal e As Entity) As Boolean
             Dim i = 0
@@ -333,18 +291,10 @@ Namespace Autodesk.AutoCAD.EditorInput
         Private moImplied As New List(Of ObjectId)
 
         Public Event EnteringQuiescentState As EventHandler
-        Public Event LeavingQuiescentState As EventHandler
-        Public Event SelectionAdded As EventHandler
 
         Friend Sub New(ByVal oDoc As Document)
             moDoc = oDoc
         End Sub
-
-        Public ReadOnly Property Document As Document
-            Get
-                Return moDoc
-            End Get
-        End Property
 
         Public Property CurrentUserCoordinateSystem As Matrix3d = Matrix3d.Identity
 
@@ -380,10 +330,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Return True
         End Function
 
-        Public Function GetPoint(ByVal message As String) As PromptPointResult
-            Return GetPoint(New PromptPointOptions(message))
-        End Function
-
         ''' <summary>Reads "x,y[,z]", a keyword, or Enter (the default keyword, else None).</summary>
         Public Function GetPoint(ByVal options As PromptPointOptions) As PromptPointResult
             While True
@@ -407,10 +353,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Return GetPoint(options)
         End Function
 
-        Public Function GetCorner(ByVal message As String, ByVal basePoint As Point3d) As PromptPointResult
-            Return GetPoint(New PromptCornerOptions(message, basePoint))
-        End Function
-
         ''' <summary>Reads a keyword; Enter gives the default keyword, else None when allowed.</summary>
         Public Function GetKeywords(ByVal options As PromptKeywordOptions) As PromptResult
             While True
@@ -426,13 +368,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                 Console.WriteLine("Invalid option keyword.")
             End While
             Return Nothing
-        End Function
-
-        Public Function GetString(ByVal options As PromptStringOptions) As PromptResult
-            Dim s = Ask(options.PromptText())
-            If s Is Nothing Then Return New PromptResult(PromptStatus.Cancel, "")
-            If s = "" AndAlso options.DefaultValue <> "" Then s = options.DefaultValue
-            Return New PromptResult(PromptStatus.OK, s)
         End Function
 
         ''' <summary>Reads a file name; FilterIndex becomes the first filter entry matching its extension.</summary>
@@ -462,10 +397,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Return New PromptSelectionResult(PromptStatus.OK, New SelectionSet(a.Select(Function(i) New SelectedObject(i, eMethod, IntPtr.Zero))))
         End Function
 
-        Public Function SelectAll() As PromptSelectionResult
-            Return SelectAll(Nothing)
-        End Function
-
         Public Function SelectAll(ByVal filter As SelectionFilter) As PromptSelectionResult
             Return Result(Selectable(filter), SelectionMethod.NonGraphical)
         End Function
@@ -484,16 +415,8 @@ Namespace Autodesk.AutoCAD.EditorInput
             SetImpliedSelection(If(selectionSet Is Nothing, New ObjectId() {}, selectionSet.GetObjectIds()))
         End Sub
 
-        Public Function GetSelection() As PromptSelectionResult
-            Return GetSelection(New PromptSelectionOptions, Nothing)
-        End Function
-
         Public Function GetSelection(ByVal options As PromptSelectionOptions) As PromptSelectionResult
             Return GetSelection(options, Nothing)
-        End Function
-
-        Public Function GetSelection(ByVal filter As SelectionFilter) As PromptSelectionResult
-            Return GetSelection(New PromptSelectionOptions, filter)
         End Function
 
         ''' <summary>

@@ -128,14 +128,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return {MinPoint, New Point3d(MaxPoint.X, MinPoint.Y, MinPoint.Z), MaxPoint, New Point3d(MinPoint.X, MaxPoint.Y, MaxPoint.Z)}
         End Function
 
-        Public Sub AddPoint(ByVal p As Point3d)
-            SetTo(Of_(Corners().Concat({p})))
-        End Sub
-
-        Public Sub AddExtents(ByVal e As Extents3d)
-            SetTo(Of_(Corners().Concat(e.Corners())))
-        End Sub
-
         Public Sub TransformBy(ByVal m As Matrix3d)
             SetTo(Of_(Corners().Select(Function(p) p.TransformBy(m))))
         End Sub
@@ -200,15 +192,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As String)
                 msLinetype = value
-            End Set
-        End Property
-
-        Public Property LinetypeId As ObjectId
-            Get
-                Return If(Database Is Nothing, ObjectId.Null, Database.LinetypeTable.Find(msLinetype))
-            End Get
-            Set(ByVal value As ObjectId)
-                msLinetype = CType(value.Target, LinetypeTableRecord).Name
             End Set
         End Property
 
@@ -298,12 +281,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Me.Transform(transform)
         End Sub
 
-        Public Function GetTransformedCopy(ByVal transform As Matrix3d) As Entity
-            Dim o = CType(Clone(), Entity)
-            o.Transform(transform)
-            Return o
-        End Function
-
         ''' <summary>The stand-in draws nothing; highlighting is a flag.</summary>
         Public Sub Highlight()
             IsHighlighted = True
@@ -316,9 +293,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Property IsHighlighted As Boolean
 
         Public Sub RecordGraphicsModified(ByVal setModified As Boolean)
-        End Sub
-
-        Public Sub Draw()
         End Sub
 
         ''' <summary>Points where the outlines of the two entities cross.</summary>
@@ -452,12 +426,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Set(ByVal value As Point3d)
                 moEnd = value
             End Set
-        End Property
-
-        Public ReadOnly Property Length As Double
-            Get
-                Return moStart.DistanceTo(moEnd)
-            End Get
         End Property
 
         Friend Overrides Function Outline() As List(Of Point3d())
@@ -630,10 +598,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             moVertices.Insert(index, New Vertex With {.P = pt, .Bulge = bulge, .StartWidth = startWidth, .EndWidth = endWidth})
         End Sub
 
-        Public Sub RemoveVertexAt(ByVal index As Integer)
-            moVertices.RemoveAt(Check(index))
-        End Sub
-
         Private Function Check(ByVal index As Integer) As Integer
             If index < 0 OrElse index >= moVertices.Count Then Throw New RtException(ErrorStatus.InvalidIndex)
             Return index
@@ -652,20 +616,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             moVertices(Check(index)).P = pt
         End Sub
 
-        Public Function GetBulgeAt(ByVal index As Integer) As Double
+        Friend Function GetBulgeAt(ByVal index As Integer) As Double
             Return moVertices(Check(index)).Bulge
         End Function
-
-        Public Sub SetBulgeAt(ByVal index As Integer, ByVal bulge As Double)
-            moVertices(Check(index)).Bulge = bulge
-        End Sub
-
-        Public ReadOnly Property Length As Double
-            Get
-                Dim a = Outline()(0)
-                Return Enumerable.Range(0, a.Length - 1).Sum(Function(i) a(i).DistanceTo(a(i + 1)))
-            End Get
-        End Property
 
         Friend Overrides Function Outline() As List(Of Point3d())
             Dim oPts As New List(Of Point3d)

@@ -50,10 +50,6 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector2d(p.X - X, p.Y - Y)
         End Function
 
-        Public Function GetDistanceTo(ByVal p As Point2d) As Double
-            Return GetVectorTo(p).Length
-        End Function
-
         Public Shared Operator +(ByVal p As Point2d, ByVal v As Vector2d) As Point2d
             Return New Point2d(p.X + v.X, p.Y + v.Y)
         End Operator
@@ -111,14 +107,6 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X)
         End Function
 
-        Public Function DotProduct(ByVal v As Vector3d) As Double
-            Return X * v.X + Y * v.Y + Z * v.Z
-        End Function
-
-        Public Function TransformBy(ByVal m As Matrix3d) As Vector3d
-            Return m.ApplyVector(Me)
-        End Function
-
         Public Shared Operator *(ByVal v As Vector3d, ByVal d As Double) As Vector3d
             Return New Vector3d(v.X * d, v.Y * d, v.Z * d)
         End Operator
@@ -147,10 +135,6 @@ Namespace Autodesk.AutoCAD.Geometry
             Me.Z = z
         End Sub
 
-        Public Sub New(ByVal xyz As Double())
-            Me.New(xyz(0), xyz(1), If(xyz.Length > 2, xyz(2), 0))
-        End Sub
-
         Public Shared ReadOnly Property Origin As Point3d
             Get
                 Return New Point3d(0, 0, 0)
@@ -167,18 +151,6 @@ Namespace Autodesk.AutoCAD.Geometry
 
         Public Function TransformBy(ByVal m As Matrix3d) As Point3d
             Return m.ApplyPoint(Me)
-        End Function
-
-        Public Function Add(ByVal v As Vector3d) As Point3d
-            Return Me + v
-        End Function
-
-        Public Function IsEqualTo(ByVal p As Point3d) As Boolean
-            Return DistanceTo(p) < 0.0000000001
-        End Function
-
-        Public Function ToArray() As Double()
-            Return {X, Y, Z}
         End Function
 
         Public Shared Operator +(ByVal p As Point3d, ByVal v As Vector3d) As Point3d
@@ -255,10 +227,6 @@ Namespace Autodesk.AutoCAD.Geometry
             End Get
         End Property
 
-        Public Function ToArray() As Double()
-            Return CType(V.Clone(), Double())
-        End Function
-
         Friend Function ApplyPoint(ByVal p As Point3d) As Point3d
             Dim m = V
             Return New Point3d(m(0) * p.X + m(1) * p.Y + m(2) * p.Z + m(3),
@@ -275,11 +243,6 @@ Namespace Autodesk.AutoCAD.Geometry
 
         Public Shared Function Displacement(ByVal v As Vector3d) As Matrix3d
             Return New Matrix3d(New Double() {1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1})
-        End Function
-
-        Public Shared Function Scaling(ByVal scaleAll As Double, ByVal center As Point3d) As Matrix3d
-            Dim s = scaleAll
-            Return New Matrix3d(New Double() {s, 0, 0, center.X * (1 - s), 0, s, 0, center.Y * (1 - s), 0, 0, s, center.Z * (1 - s), 0, 0, 0, 1})
         End Function
 
         ''' <summary>Rotation by an angle (radians) about an axis through a point.</summary>
@@ -305,11 +268,6 @@ Namespace Autodesk.AutoCAD.Geometry
                 0, 0, 0, 1}
             Dim p = line.PointOnLine
             Return Displacement(Point3d.Origin.GetVectorTo(p)) * New Matrix3d(r) * Displacement(p.GetVectorTo(Point3d.Origin))
-        End Function
-
-        ''' <summary>Reflection through a point.</summary>
-        Public Shared Function Mirroring(ByVal p As Point3d) As Matrix3d
-            Return New Matrix3d(New Double() {-1, 0, 0, 2 * p.X, 0, -1, 0, 2 * p.Y, 0, 0, -1, 2 * p.Z, 0, 0, 0, 1})
         End Function
 
         ''' <summary>From the plane with the given normal (through the origin) to world coordinates.</summary>

@@ -57,8 +57,6 @@ Namespace Autodesk.Windows
     Public Class RibbonToolTip
         Public Property Title As String = ""
         Public Property Content As Object
-        Public Property Command As String = ""
-        Public Property HelpTopic As String = ""
         Public Property IsHelpEnabled As Boolean = True
     End Class
 
@@ -69,7 +67,6 @@ Namespace Autodesk.Windows
         Public Property Id As String = ""
         Public Property Name As String = ""
         Public Property Text As String = ""
-        Public Property Description As String = ""
         Public Property ToolTip As Object
         Public Property ShowText As Boolean = True
         Public Property ShowImage As Boolean = True
@@ -79,7 +76,6 @@ Namespace Autodesk.Windows
         Public Property IsEnabled As Boolean = True
         Public Property IsVisible As Boolean = True
         Public Property MinWidth As Double
-        Public Property Width As Double
         Public Property Tag As Object
         Public Property GroupName As String = ""
 
@@ -125,7 +121,6 @@ Namespace Autodesk.Windows
         Private miOrientation As Integer
 
         Public Property IsChecked As Boolean
-        Public Property IsCheckable As Boolean
 
         Public Property Orientation As System.Windows.Controls.Orientation
             Get
@@ -137,10 +132,6 @@ Namespace Autodesk.Windows
         End Property
     End Class
 
-    Public Class RibbonToggleButton
-        Inherits RibbonButton
-    End Class
-
     Public Class RibbonListButton
         Inherits RibbonButton
 
@@ -149,10 +140,6 @@ Namespace Autodesk.Windows
     End Class
 
     Public Class RibbonMenuButton
-        Inherits RibbonListButton
-    End Class
-
-    Public Class RibbonSplitButton
         Inherits RibbonListButton
     End Class
 
@@ -207,10 +194,6 @@ Namespace Autodesk.Windows
         Inherits RibbonList
     End Class
 
-    Public Class RibbonGallery
-        Inherits RibbonCombo
-    End Class
-
     Public Class RibbonPanelSource
         Public Property Id As String = ""
         Public Property Name As String = ""
@@ -234,10 +217,8 @@ Namespace Autodesk.Windows
 
         Public Property Id As String = ""
         Public Property Name As String = ""
-        Public Property Title As String = ""
         Public Property Tag As Object
         Public Property IsVisible As Boolean = True
-        Public Property IsContextualTab As Boolean
         Public ReadOnly Property Panels As New RibbonPanelCollection
 
         ''' <summary>The ribbon the tab is in (Nothing until added).</summary>

@@ -198,18 +198,6 @@ Namespace Autodesk.AutoCAD.Runtime
         End Sub
     End Class
 
-    ''' <summary>Marks the extension application class of an assembly.</summary>
-    <AttributeUsage(AttributeTargets.Assembly)>
-    Public NotInheritable Class ExtensionApplicationAttribute
-        Inherits Attribute
-
-        Public ReadOnly Property Type As Type
-
-        Public Sub New(ByVal type As Type)
-            Me.Type = type
-        End Sub
-    End Class
-
     ''' <summary>Loads plug-in assemblies into the host: their commands and extension applications.</summary>
     Public NotInheritable Class ExtensionLoader
 
@@ -223,10 +211,6 @@ Namespace Autodesk.AutoCAD.Runtime
 
         Public Shared Function IsLoaded(ByVal fileName As String) As Boolean
             Return moLoaded.ContainsKey(System.IO.Path.GetFullPath(fileName))
-        End Function
-
-        Public Shared Function IsLoaded(ByVal oAssembly As System.Reflection.Assembly) As Boolean
-            Return moLoaded.ContainsValue(oAssembly)
         End Function
 
         ''' <summary>Loads the assembly file (once) and hands it to the host's registrar.</summary>

@@ -292,7 +292,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Inherits SymbolTableRecord
 
         Public Property AsciiDescription As String = ""
-        Public Property Comments As String = ""
 
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
@@ -307,24 +306,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class TextStyleTableRecord
         Inherits SymbolTableRecord
-
-        Public Property FileName As String = "txt"
-        Public Property TextSize As Double
-        Public Property XScale As Double = 1
-
-        Friend Overrides Sub WriteXml(ByVal x As XElement)
-            MyBase.WriteXml(x)
-            x.SetAttributeValue("file", FileName)
-            x.SetAttributeValue("size", TextSize)
-            x.SetAttributeValue("xscale", XScale)
-        End Sub
-
-        Friend Overrides Sub ReadXml(ByVal x As XElement, ByVal oMap As DwgXml.Reader)
-            MyBase.ReadXml(x, oMap)
-            FileName = CStr(x.Attribute("file"))
-            TextSize = CDbl(x.Attribute("size"))
-            XScale = CDbl(x.Attribute("xscale"))
-        End Sub
     End Class
 
     Public Class LayerTableRecord
@@ -333,16 +314,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Color As Colors.Color = Colors.Color.FromColorIndex(Colors.ColorMethod.ByAci, 7)
         Public Property LinetypeObjectId As ObjectId
         Public Property LineWeight As LineWeight = LineWeight.ByLineWeightDefault
-        Public Property IsOff As Boolean
-        Public Property IsFrozen As Boolean
-        Public Property IsLocked As Boolean
 
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
             x.SetAttributeValue("color", Color.ToString())
             x.SetAttributeValue("linetype", DwgXml.IdText(LinetypeObjectId))
             x.SetAttributeValue("lineweight", CInt(LineWeight))
-            x.SetAttributeValue("flags", If(IsOff, 1, 0) + If(IsFrozen, 2, 0) + If(IsLocked, 4, 0))
         End Sub
 
         Friend Overrides Sub ReadXml(ByVal x As XElement, ByVal oMap As DwgXml.Reader)
@@ -350,8 +327,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Color = Colors.Color.Parse(CStr(x.Attribute("color")))
             LinetypeObjectId = DwgXml.ReadId(CStr(x.Attribute("linetype")), oMap)
             LineWeight = CType(CInt(x.Attribute("lineweight")), LineWeight)
-            Dim f = CInt(x.Attribute("flags"))
-            IsOff = (f And 1) <> 0 : IsFrozen = (f And 2) <> 0 : IsLocked = (f And 4) <> 0
         End Sub
     End Class
 
@@ -459,18 +434,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return Entries.FindIndex(Function(e) String.Equals(e.Key, key, StringComparison.OrdinalIgnoreCase) AndAlso Not e.Value.IsErased)
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Entries.Where(Function(e) Not e.Value.IsErased).Count()
-            End Get
-        End Property
-
         Public Function Contains(ByVal key As String) As Boolean
             Return IndexOf(key) >= 0
-        End Function
-
-        Public Function Contains(ByVal id As ObjectId) As Boolean
-            Return Entries.Any(Function(e) e.Value = id)
         End Function
 
         Public Function GetAt(ByVal key As String) As ObjectId
@@ -500,13 +465,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Entries.RemoveAt(i)
             Return id
         End Function
-
-        Public Sub Remove(ByVal id As ObjectId)
-            AssertWrite()
-            Dim i = Entries.FindIndex(Function(e) e.Value = id)
-            If i < 0 Then Throw New RtException(ErrorStatus.KeyNotFound)
-            Entries.RemoveAt(i)
-        End Sub
 
         Public Function GetEnumerator() As DbDictionaryEnumerator
             Return New DbDictionaryEnumerator(Entries.Where(Function(e) Not e.Value.IsErased).ToArray())
@@ -572,14 +530,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Public Sub MoveToBottom(ByVal entityIds As ObjectIdCollection)
-            AssertWrite()
-            Dim oBlock = TryCast(mOwnerId.Target, BlockTableRecord)
-            If oBlock Is Nothing Then Return
-            For Each oId In entityIds.AsEnumerable().Reverse()
-                If oBlock.Entities.Remove(oId) Then oBlock.Entities.Insert(0, oId)
-            Next
-        End Sub
     End Class
 
 End Namespace

@@ -292,14 +292,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Name As String
-            Get
-                Return CStr(GetCustomData("$name"))
-            End Get
-            Set(ByVal value As String)
-                SetCustomData("$name", value)
-            End Set
-        End Property
     End Class
 
     Public Class RowsCollection
@@ -439,32 +431,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property Width As Double
-            Get
-                Return ColumnWidths.Sum()
-            End Get
-        End Property
-
-        Public ReadOnly Property NumRows As Integer
-            Get
-                Return RowCount
-            End Get
-        End Property
-
-        Public ReadOnly Property NumColumns As Integer
-            Get
-                Return ColumnCount
-            End Get
-        End Property
-
-        Public Sub SetSize(ByVal rows As Integer, ByVal columns As Integer)
-            AssertWrite()
-            While RowHeights.Count < rows : RowHeights.Add(RowHeights.Last()) : End While
-            While RowHeights.Count > rows : DeleteRows(RowHeights.Count - 1, 1) : End While
-            While ColumnWidths.Count < columns : ColumnWidths.Add(ColumnWidths.Last()) : End While
-            While ColumnWidths.Count > columns : DeleteColumns(ColumnWidths.Count - 1, 1) : End While
-        End Sub
-
         ''' <summary>Shifts the cell data of rows (or columns) at or after index by delta.</summary>
         Private Sub Shift(ByVal bRows As Boolean, ByVal index As Integer, ByVal delta As Integer)
             Dim oOld = moCells.ToList()
@@ -491,13 +457,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Public Sub DeleteRows(ByVal row As Integer, ByVal rows As Integer)
-            AssertWrite()
-            If row < 0 OrElse row + rows > RowCount Then Throw New RtException(ErrorStatus.InvalidIndex)
-            RowHeights.RemoveRange(row, rows)
-            Shift(True, row, -rows)
-        End Sub
-
         Public Sub InsertColumns(ByVal column As Integer, ByVal width As Double, ByVal columns As Integer)
             AssertWrite()
             If column < 0 OrElse column > ColumnCount Then Throw New RtException(ErrorStatus.InvalidIndex)
@@ -505,13 +464,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For i = 1 To columns
                 ColumnWidths.Insert(column, width)
             Next
-        End Sub
-
-        Public Sub DeleteColumns(ByVal column As Integer, ByVal columns As Integer)
-            AssertWrite()
-            If column < 0 OrElse column + columns > ColumnCount Then Throw New RtException(ErrorStatus.InvalidIndex)
-            ColumnWidths.RemoveRange(column, columns)
-            Shift(False, column, -columns)
         End Sub
 
         ''' <summary>Grows each row to fit its text (height plus the style's margins).</summary>
@@ -528,13 +480,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Public Sub RecomputeTableBlock(ByVal forceUpdate As Boolean)
-            GenerateLayout()
-        End Sub
-
         Friend Overrides Function Outline() As List(Of Point3d())
             Dim ux = New Vector3d(Math.Cos(mRotation), Math.Sin(mRotation), 0), uy = New Vector3d(-Math.Sin(mRotation), Math.Cos(mRotation), 0)
-            Dim p = mPosition, w = Width, h = Height
+            Dim p = mPosition, w = ColumnWidths.Sum(), h = Height
             Return New List(Of Point3d()) From {New Point3d() {p, p + ux * w, p + ux * w - uy * h, p - uy * h, p}}
         End Function
 
@@ -559,7 +507,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     End If
                     x += ColumnWidths(c)
                 Next
-                entitySet.Add(New Line(mPosition - uy * y, mPosition + ux * Width - uy * y))
+                entitySet.Add(New Line(mPosition - uy * y, mPosition + ux * ColumnWidths.Sum() - uy * y))
                 y += RowHeights(r)
             Next
         End Sub
@@ -620,7 +568,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Description As String = ""
         Public Property IsTitleSuppressed As Boolean
-        Public Property IsHeaderSuppressed As Boolean
 
         Public ReadOnly Property Name As String
             Get
@@ -684,7 +631,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             x.SetAttributeValue("description", Description)
-            x.SetAttributeValue("flags", If(IsTitleSuppressed, 1, 0) + If(IsHeaderSuppressed, 2, 0))
+            x.SetAttributeValue("flags", If(IsTitleSuppressed, 1, 0))
             For Each kv In moTextStyles
                 x.Add(New XElement("TextStyle", New XAttribute("cellstyle", kv.Key), New XAttribute("id", DwgXml.IdText(kv.Value))))
             Next
@@ -699,7 +646,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overrides Sub ReadXml(ByVal x As XElement, ByVal oMap As DwgXml.Reader)
             Description = CStr(x.Attribute("description"))
             Dim f = CInt(x.Attribute("flags"))
-            IsTitleSuppressed = (f And 1) <> 0 : IsHeaderSuppressed = (f And 2) <> 0
+            IsTitleSuppressed = (f And 1) <> 0
             moTextStyles.Clear() : moHeights.Clear() : moMargins.Clear()
             For Each e In x.Elements("TextStyle")
                 moTextStyles(CStr(e.Attribute("cellstyle"))) = DwgXml.ReadId(CStr(e.Attribute("id")), oMap)

@@ -19,17 +19,6 @@ Namespace Autodesk.AutoCAD.Windows
         ThemeChange = 2
     End Enum
 
-    <Flags>
-    Public Enum PaletteSetStyles
-        ShowPropertiesMenu = 16
-        ShowAutoHideButton = 2
-        ShowCloseButton = 8
-        NameEditable = 1
-        Snappable = 32
-        ShowTabForSingle = 64
-        UsePaletteNameAsTitleForSingle = 128
-    End Enum
-
     Public Class PaletteSetStateEventArgs
         Inherits EventArgs
 
@@ -66,7 +55,6 @@ Namespace Autodesk.AutoCAD.Windows
         Private meDock As DockSides = DockSides.None
 
         Public Event StateChanged As PaletteSetStateEventHandler
-        Public Event SizeChanged As EventHandler
 
         Public Sub New(ByVal name As String)
             Me.New(name, Nothing, Guid.Empty)
@@ -88,15 +76,11 @@ Namespace Autodesk.AutoCAD.Windows
                                                    Visible = False
                                                End If
                                            End Sub
-            AddHandler moForm.SizeChanged, Sub(s, e) RaiseEvent SizeChanged(Me, EventArgs.Empty)
         End Sub
 
         Public Property Name As String
         Public ReadOnly Property ToolId As Guid
-        Public Property Style As PaletteSetStyles
-        Public Property KeepFocus As Boolean
         Public Property RolledUp As Boolean
-        Public Property Opacity As Integer = 100
 
         ''' <summary>The form the palette set is shown in.</summary>
         Friend ReadOnly Property Form As Form
@@ -123,36 +107,6 @@ Namespace Autodesk.AutoCAD.Windows
             End Set
         End Property
 
-        Public Property Size As Drawing.Size
-            Get
-                Return moForm.Size
-            End Get
-            Set(ByVal value As Drawing.Size)
-                moForm.Size = value
-            End Set
-        End Property
-
-        Public Property MinimumSize As Drawing.Size
-            Get
-                Return moForm.MinimumSize
-            End Get
-            Set(ByVal value As Drawing.Size)
-                moForm.MinimumSize = value
-            End Set
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moPalettes.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Palette
-            Get
-                Return moPalettes(index)
-            End Get
-        End Property
-
         ''' <summary>Adds a control as a new palette (a tab page of the form).</summary>
         Public Function Add(ByVal name As String, ByVal control As Control) As Palette
             Dim oPage As New TabPage(name)
@@ -163,15 +117,6 @@ Namespace Autodesk.AutoCAD.Windows
             moPalettes.Add(oPalette)
             Return oPalette
         End Function
-
-        Public Sub Remove(ByVal index As Integer)
-            moTabs.TabPages.RemoveAt(index)
-            moPalettes.RemoveAt(index)
-        End Sub
-
-        Public Sub Activate(ByVal index As Integer)
-            moTabs.SelectedIndex = index
-        End Sub
 
         Friend Overrides Function GetVisible() As Boolean
             Return mbVisible
@@ -185,9 +130,6 @@ Namespace Autodesk.AutoCAD.Windows
             RaiseEvent StateChanged(Me, New PaletteSetStateEventArgs(If(value, StateEventIndex.Show, StateEventIndex.Hide)))
         End Sub
 
-        Public Sub Close()
-            Visible = False
-        End Sub
     End Class
 
 End Namespace
