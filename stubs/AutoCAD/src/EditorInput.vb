@@ -436,7 +436,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     Dim oFound As New List(Of ObjectId)
                     Dim bBad = False
                     For Each sHandle In s.Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
-                        Dim l As Long, id As ObjectId
+                        Dim l As Long, id As ObjectId = ObjectId.Null
                         If Long.TryParse(sHandle, NumberStyles.HexNumber, CultureInfo.InvariantCulture, l) AndAlso
                             moDoc.Database.TryGetObjectId(New Handle(l), id) AndAlso Not id.IsErased AndAlso TypeOf id.Target Is Entity Then
                             If filter Is Nothing OrElse filter.Matches(CType(id.Target, Entity)) Then oFound.Add(id)

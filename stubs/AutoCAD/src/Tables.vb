@@ -589,7 +589,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property TextStyle(ByVal cellStyle As String) As ObjectId
             Get
-                Dim id As ObjectId
+                Dim id As ObjectId = ObjectId.Null
                 moTextStyles.TryGetValue(cellStyle, id)
                 Return id
             End Get
