@@ -317,10 +317,13 @@ Friend NotInheritable Class Session
         Console.WriteLine("Saved " & sFile)
     End Sub
 
-    ''' <summary>QUIT: ends each extension application (Terminate) and the session.</summary>
+    ''' <summary>QUIT: closes the documents, ends each extension application (Terminate) and the session.</summary>
     Private Shared Sub Quit(ByVal oDoc As Document)
         If mbQuit Then Return
         mbQuit = True
+        For Each d As Document In Core.Application.DocumentManager
+            Core.Application.DocumentManager.Close(d)
+        Next
         For Each oApp In Enumerable.Reverse(moApps)
             Try
                 oApp.Terminate()

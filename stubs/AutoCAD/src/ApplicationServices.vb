@@ -426,6 +426,14 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return oDoc
         End Function
 
+        ''' <summary>Closes a document (the start program closes each on QUIT).</summary>
+        Friend Sub Close(ByVal oDoc As Document)
+            RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
+            If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))
+            moDocs.Remove(oDoc)
+            RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(oDoc.Name))
+        End Sub
+
         ''' <summary>Announces a lock mode change; False when a handler vetoed it.</summary>
         Friend Function RaiseLockModeChanged(ByVal oDoc As Document, ByVal eMode As DocumentLockMode, ByVal sCommand As String) As Boolean
             Dim e As New DocumentLockModeChangedEventArgs(oDoc, oDoc.mLockMode, eMode, sCommand)
