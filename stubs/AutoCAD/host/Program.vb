@@ -217,6 +217,8 @@ Friend NotInheritable Class Session
         mbBusy = True
         Try
             Execute(s, bEcho)
+        Catch ex As System.Exception
+            Console.WriteLine("; error: " & Inner(ex).Message)
         Finally
             mbBusy = False
         End Try
