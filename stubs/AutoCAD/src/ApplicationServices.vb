@@ -25,16 +25,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return formToShow.ShowDialog(If(owner = IntPtr.Zero, Nothing, Control.FromHandle(owner)))
         End Function
 
-        Public Shared Function ShowModalDialog(ByVal owner As IWin32Window, ByVal formToShow As Form) As DialogResult
-            Return formToShow.ShowDialog(owner)
-        End Function
-
         ''' <summary>As ShowModalDialog(owner, form); the stand-in keeps no window sizes to persist.</summary>
         Public Shared Function ShowModalDialog(ByVal owner As IntPtr, ByVal formToShow As Form, ByVal persistSizeAndPosition As Boolean) As DialogResult
-            Return ShowModalDialog(owner, formToShow)
-        End Function
-
-        Public Shared Function ShowModalDialog(ByVal owner As IWin32Window, ByVal formToShow As Form, ByVal persistSizeAndPosition As Boolean) As DialogResult
             Return ShowModalDialog(owner, formToShow)
         End Function
 
@@ -86,7 +78,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Sub
 
         Friend Shared Sub RaiseSystemVariableChanged(ByVal sName As String)
-            RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(sName, True))
+            RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(sName))
         End Sub
 
     End Class
@@ -105,11 +97,9 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Inherits EventArgs
 
         Public ReadOnly Property Name As String
-        Public ReadOnly Property Changed As Boolean
 
-        Public Sub New(ByVal name As String, ByVal changed As Boolean)
+        Public Sub New(ByVal name As String)
             Me.Name = name
-            Me.Changed = changed
         End Sub
     End Class
 
@@ -126,10 +116,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         NotLocked = 0
         Write = 1
         ProtectedAutoWrite = 2
-        Read = 4
-        ProtectedAutoRead = 8
         AutoWrite = 16
-        ExclusiveWrite = 32
     End Enum
 
     Public Class CommandEventArgs
@@ -158,12 +145,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
     Public Class DocumentDestroyedEventArgs
         Inherits EventArgs
-
-        Public ReadOnly Property FileName As String
-
-        Public Sub New(ByVal fileName As String)
-            Me.FileName = fileName
-        End Sub
     End Class
 
     Public Delegate Sub DocumentDestroyedEventHandler(ByVal sender As Object, ByVal e As DocumentDestroyedEventArgs)
@@ -171,16 +152,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     Public Class DocumentLockModeChangedEventArgs
         Inherits EventArgs
 
-        Public ReadOnly Property Document As Document
         Public ReadOnly Property GlobalCommandName As String
-        Public ReadOnly Property CurrentMode As DocumentLockMode
-        Public ReadOnly Property MyNewMode As DocumentLockMode
         Friend Property IsVetoed As Boolean
 
-        Public Sub New(ByVal doc As Document, ByVal currentMode As DocumentLockMode, ByVal newMode As DocumentLockMode, ByVal globalCommandName As String)
-            Document = doc
-            Me.CurrentMode = currentMode
-            MyNewMode = newMode
+        Public Sub New(ByVal globalCommandName As String)
             Me.GlobalCommandName = If(globalCommandName, "")
         End Sub
 
@@ -309,7 +284,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         ''' <summary>Locks the document; a handler of DocumentLockModeChanged may refuse it.</summary>
         Public Function LockDocument(ByVal lockMode As DocumentLockMode, ByVal globalCommandName As String, ByVal localCommandName As String, ByVal promptIfFails As Boolean) As DocumentLock
-            If Not Core.Application.DocumentManager.RaiseLockModeChanged(Me, lockMode, globalCommandName) Then Throw New RtException(ErrorStatus.LockViolation)
+            If Not Core.Application.DocumentManager.RaiseLockModeChanged(globalCommandName) Then Throw New RtException(ErrorStatus.LockViolation)
             Dim oLock As New DocumentLock(Me, mLockMode)
             mLockMode = lockMode
             Return oLock
@@ -431,12 +406,12 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
             If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))
             moDocs.Remove(oDoc)
-            RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs(oDoc.Name))
+            RaiseEvent DocumentDestroyed(Me, New DocumentDestroyedEventArgs())
         End Sub
 
         ''' <summary>Announces a lock mode change; False when a handler vetoed it.</summary>
-        Friend Function RaiseLockModeChanged(ByVal oDoc As Document, ByVal eMode As DocumentLockMode, ByVal sCommand As String) As Boolean
-            Dim e As New DocumentLockModeChangedEventArgs(oDoc, oDoc.mLockMode, eMode, sCommand)
+        Friend Function RaiseLockModeChanged(ByVal sCommand As String) As Boolean
+            Dim e As New DocumentLockModeChangedEventArgs(sCommand)
             RaiseEvent DocumentLockModeChanged(Me, e)
             Return Not e.IsVetoed
         End Function
@@ -627,7 +602,6 @@ Namespace Autodesk.AutoCAD.Windows
 
         Public Enum State
             Normal = 0
-            Minimized = 1
             Maximized = 2
         End Enum
     End Class

@@ -23,7 +23,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property VerticalMode As TextVerticalMode = TextVerticalMode.TextBase
         Public Property IsMirroredInX As Boolean
         Public Property IsMirroredInY As Boolean
-        Public Property Normal As Vector3d = Vector3d.ZAxis
 
         Public Property Justify As AttachmentPoint
             Get
@@ -113,17 +112,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Invisible As Boolean
         Public Property Constant As Boolean
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal position As Point3d, ByVal text As String, ByVal tag As String, ByVal prompt As String, ByVal style As ObjectId)
-            Me.Position = position
-            TextString = text
-            Me.Tag = tag
-            Me.Prompt = prompt
-            TextStyleId = style
-        End Sub
-
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
             x.SetAttributeValue("tag", Tag)
@@ -147,24 +135,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Tag As String = ""
         Public Property Invisible As Boolean
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal position As Point3d, ByVal text As String, ByVal tag As String, ByVal style As ObjectId)
-            Me.Position = position
-            TextString = text
-            Me.Tag = tag
-            TextStyleId = style
-        End Sub
-
-        ''' <summary>Takes text, tag and look from a definition, placed by the reference's transform.</summary>
-        Public Sub SetAttributeFromBlock(ByVal attDef As AttributeDefinition, ByVal blockTransform As Matrix3d)
-            ReadXml(attDef.WriteState(), Nothing)
-            Tag = attDef.Tag
-            Invisible = attDef.Invisible
-            Transform(blockTransform)
-        End Sub
 
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
@@ -303,15 +273,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        ''' <summary>Adds an attribute reference to the (database-resident) block reference.</summary>
-        Public Function AppendAttribute(ByVal attributeToAppend As AttributeReference) As ObjectId
-            If moOwner.Database Is Nothing Then Throw New RtException(ErrorStatus.NotInDatabase)
-            moOwner.AssertWrite()
-            moOwner.Database.AddObject(attributeToAppend, moOwner.ObjectId)
-            moOwner.Attributes.Add(attributeToAppend.ObjectId)
-            Return attributeToAppend.ObjectId
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Live.GetEnumerator()
         End Function
@@ -398,8 +359,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Normal As Vector3d = Vector3d.ZAxis
-
         Public ReadOnly Property AttributeCollection As AttributeCollection
             Get
                 Return New AttributeCollection(Me)
@@ -448,12 +407,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function GeometryExtentsBestFit() As Extents3d
             Return GeometricExtents
-        End Function
-
-        Public Function GeometryExtentsBestFit(ByVal parentXform As Matrix3d) As Extents3d
-            Dim e = GeometricExtents
-            e.TransformBy(parentXform)
-            Return e
         End Function
 
         Friend Overrides Sub Transform(ByVal m As Matrix3d)
@@ -608,19 +561,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Enum HatchPatternType
-        UserDefined = 0
         PreDefined = 1
-        CustomDefined = 2
     End Enum
 
     <Flags>
     Public Enum HatchLoopTypes
-        [Default] = 0
         External = 1
         Polyline = 2
-        Derived = 4
-        Textbox = 8
-        Outermost = 16
     End Enum
 
     Public Structure BulgeVertex
@@ -670,7 +617,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property PatternType As HatchPatternType = HatchPatternType.PreDefined
         Public Property PatternName As String = "SOLID"
         Public Property PatternScale As Double = 1
-        Public Property PatternAngle As Double
         Public Property Associative As Boolean
         Public Property Normal As Vector3d = Vector3d.ZAxis
         Public Property Elevation As Double
@@ -679,12 +625,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Me.PatternType = patternType
             Me.PatternName = patternName
         End Sub
-
-        Public ReadOnly Property NumberOfLoops As Integer
-            Get
-                Return moLoops.Count
-            End Get
-        End Property
 
         Public Function GetLoopAt(ByVal loopIndex As Integer) As HatchLoop
             If loopIndex < 0 OrElse loopIndex >= moLoops.Count Then Throw New RtException(ErrorStatus.InvalidIndex)

@@ -8,10 +8,6 @@ Namespace Autodesk.AutoCAD.Colors
         ByBlock = 193
         ByColor = 194
         ByAci = 195
-        ByPen = 196
-        Foreground = 197
-        LayerOff = 198
-        LayerFrozen = 199
         None = 200
     End Enum
 

@@ -16,15 +16,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         AC1027 = 31
         AC1032 = 33
         Current = 33
-        Newest = 33
     End Enum
 
     Public Enum DuplicateRecordCloning
-        NotApplicable = 0
-        Ignore = 1
         Replace = 2
-        XrefMangleName = 3
-        MangleName = 4
     End Enum
 
     Public NotInheritable Class HostApplicationServices
@@ -70,10 +65,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Event ObjectReappended As ObjectEventHandler
         Public Event ObjectUnappended As ObjectEventHandler
         Public Event ObjectOpenedForModify As ObjectEventHandler
-
-        Public Sub New()
-            Me.New(True, False)
-        End Sub
 
         ''' <summary>A database with the default tables and records, or an empty one to read a file into.</summary>
         Public Sub New(ByVal buildDefaultDrawing As Boolean, ByVal noDocument As Boolean)
@@ -313,11 +304,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Filename = fileName
         End Sub
 
-        Public Sub SaveAs(ByVal fileName As String, ByVal bBakAndRename As Boolean, ByVal version As DwgVersion, ByVal security As Object)
-            If bBakAndRename AndAlso IO.File.Exists(fileName) Then IO.File.Copy(fileName, IO.Path.ChangeExtension(fileName, ".bak"), True)
-            SaveAs(fileName, version)
-        End Sub
-
         ''' <summary>Writes the drawing in the stand-in's one file format (whatever the extension).</summary>
         Public Sub DxfOut(ByVal fileName As String, ByVal precision As Integer, ByVal dwgVer As DwgVersion)
             DwgXml.Save(Me, fileName, dwgVer)
@@ -360,13 +346,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ' ---- cloning ----
 
         ''' <summary>Copies an object (and what it owns) into this database under the owner; ids it refers to are mapped.</summary>
-        Friend Function CloneIn(ByVal src As DBObject, ByVal ownerId As ObjectId, ByVal map As IdMapping, ByVal bPrimary As Boolean) As DBObject
+        Friend Function CloneIn(ByVal src As DBObject, ByVal ownerId As ObjectId, ByVal map As IdMapping) As DBObject
             Dim oState = src.WriteState()
             Dim oCopy = CType(Activator.CreateInstance(src.GetType(), True), DBObject)
             AddObject(oCopy, ownerId, False)
-            map.Add(New IdPair(src.ObjectId, oCopy.ObjectId, True, bPrimary))
+            map.Add(New IdPair(src.ObjectId, oCopy.ObjectId))
             For Each oId In src.OwnedIds().ToList()
-                If Not oId.IsNull AndAlso Not oId.IsErased AndAlso Not map.Contains(oId) Then CloneIn(oId.Target, oCopy.ObjectId, map, False)
+                If Not oId.IsNull AndAlso Not oId.IsErased AndAlso Not map.Contains(oId) Then CloneIn(oId.Target, oCopy.ObjectId, map)
             Next
             oCopy.ReadState(oState, New DwgXml.Reader(Me, map, src.Database))
             oCopy.mExtDictId = If(src.mExtDictId.IsNull OrElse Not map.Contains(src.mExtDictId), ObjectId.Null, map(src.mExtDictId).Value)
@@ -383,7 +369,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 If oTable Is Nothing Then Return ObjectId.Null
                 Dim oMine = oTable.Find(oRec.Name)
                 If Not oMine.IsNull Then Return oMine
-                Dim oCopy = CloneIn(oRec, oTable.ObjectId, map, False)
+                Dim oCopy = CloneIn(oRec, oTable.ObjectId, map)
                 oTable.Records.Add(oCopy.ObjectId)
                 Return oCopy.ObjectId
             End If
@@ -391,7 +377,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If oStyle IsNot Nothing Then
                 Dim oDict = CType(TableStyleDictionaryId.Target, DBDictionary)
                 If oDict.Contains(oStyle.Name) Then Return oDict.GetAt(oStyle.Name)
-                Dim oCopy = CloneIn(oStyle, oDict.ObjectId, map, False)
+                Dim oCopy = CloneIn(oStyle, oDict.ObjectId, map)
                 oDict.Entries.Add(New DBDictionaryEntry(oStyle.Name, oCopy.ObjectId))
                 Return oCopy.ObjectId
             End If
@@ -401,7 +387,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private Sub CloneEntities(ByVal ids As IEnumerable(Of ObjectId), ByVal oOwner As BlockTableRecord, ByVal map As IdMapping, ByVal m As Matrix3d?)
             For Each oId In ids.ToList()
                 If oId.IsErased Then Continue For
-                Dim oCopy = CType(CloneIn(oId.Target, oOwner.ObjectId, map, True), Entity)
+                Dim oCopy = CType(CloneIn(oId.Target, oOwner.ObjectId, map), Entity)
                 If m.HasValue Then oCopy.Transform(m.Value)
                 oOwner.Entities.Add(oCopy.ObjectId)
             Next
@@ -416,7 +402,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return
             End If
             For Each i In identifiers
-                Dim oCopy = oDest.CloneIn(i.Target, id, mapping, True)
+                Dim oCopy = oDest.CloneIn(i.Target, id, mapping)
                 Dim oDict = TryCast(id.Target, DBDictionary)
                 Dim oSrcDict = TryCast(i.Target.mOwnerId.Target, DBDictionary)
                 If oDict IsNot Nothing AndAlso oSrcDict IsNot Nothing Then
@@ -431,13 +417,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub DeepCloneObjects(ByVal objectIds As ObjectIdCollection, ByVal owner As ObjectId, ByVal idMap As IdMapping, ByVal deferXlation As Boolean)
             CloneEntities(objectIds, CType(owner.Target, BlockTableRecord), idMap, Nothing)
         End Sub
-
-        ''' <summary>A new database holding a copy of this one.</summary>
-        Public Function Wblock() As Database
-            Dim oDb As New Database(False, True)
-            DwgXml.Read(oDb, DwgXml.Write(Me, DwgVersion.Current))
-            Return oDb
-        End Function
 
         ''' <summary>A new database whose model space holds copies of the block's entities.</summary>
         Public Function Wblock(ByVal blockId As ObjectId) As Database
@@ -460,11 +439,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             oBlock.CloseOpen()
             Return oBlock.ObjectId
         End Function
-
-        ''' <summary>Copies the other database's model space into this model space, transformed.</summary>
-        Public Sub Insert(ByVal transform As Matrix3d, ByVal fromDatabase As Database, ByVal preserveSourceDatabase As Boolean)
-            CloneEntities(CType(fromDatabase.CurrentSpaceId.Target, BlockTableRecord).Entities, CType(CurrentSpaceId.Target, BlockTableRecord), New IdMapping, transform)
-        End Sub
     End Class
 
 End Namespace

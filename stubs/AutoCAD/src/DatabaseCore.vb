@@ -10,7 +10,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum OpenMode
         ForRead = 0
         ForWrite = 1
-        ForNotify = 2
     End Enum
 
     ''' <summary>An object's handle: a number unique within its database.</summary>
@@ -162,10 +161,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class DBObjectCollection
         Inherits List(Of DBObject)
-        Implements IDisposable
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Class ObjectEventArgs
@@ -431,11 +426,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return New OpenCloseTransaction(Me)
         End Function
 
-        Public Sub AddNewlyCreatedDBObject(ByVal obj As DBObject, ByVal add As Boolean)
-            If TopTransaction Is Nothing Then Throw New RtException(ErrorStatus.NoActiveTransactions)
-            TopTransaction.AddNewlyCreatedDBObject(obj, add)
-        End Sub
-
         ''' <summary>The stand-in draws nothing, so there is nothing to flush.</summary>
         Public Sub QueueForGraphicsFlush()
         End Sub
@@ -584,14 +574,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Class IdPair
         Public ReadOnly Property Key As ObjectId
         Public ReadOnly Property Value As ObjectId
-        Public ReadOnly Property IsCloned As Boolean
-        Public ReadOnly Property IsPrimary As Boolean
 
-        Public Sub New(ByVal key As ObjectId, ByVal value As ObjectId, ByVal isCloned As Boolean, ByVal isPrimary As Boolean)
+        Public Sub New(ByVal key As ObjectId, ByVal value As ObjectId)
             Me.Key = key
             Me.Value = value
-            Me.IsCloned = isCloned
-            Me.IsPrimary = isPrimary
         End Sub
     End Class
 

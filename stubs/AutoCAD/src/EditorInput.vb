@@ -14,8 +14,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Enum PromptStatus
         None = 5000
-        Modeless = 5027
-        Other = 5028
         OK = 5100
         Keyword = -5005
         Cancel = -5002
@@ -24,17 +22,10 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Enum SelectionMethod
         PickPoint = 1
-        Window = 2
-        Crossing = 3
-        Fence = 4
         NonGraphical = 5
-        Unavailable = 6
-        SubEntity = 7
     End Enum
 
     Public Class KeywordCollection
-        Implements IEnumerable
-
         Private ReadOnly moNames As New List(Of String)
 
         Public Property [Default] As String = ""
@@ -56,10 +47,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Dim sExact = moNames.FirstOrDefault(Function(k) String.Equals(k, s, StringComparison.OrdinalIgnoreCase))
             If sExact IsNot Nothing Then Return sExact
             Return moNames.FirstOrDefault(Function(k) k.StartsWith(s, StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return moNames.GetEnumerator()
         End Function
 
         Public Overrides Function ToString() As String
@@ -119,7 +106,6 @@ Namespace Autodesk.AutoCAD.EditorInput
     Public Class PromptSelectionOptions
         Public Property MessageForAdding As String = "Select objects"
         Public Property SingleOnly As Boolean
-        Public ReadOnly Property Keywords As New KeywordCollection
     End Class
 
     Public MustInherit Class PromptFileOptions

@@ -11,26 +11,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum LineWeight
         ByLineWeightDefault = -3
-        ByBlock = -2
         ByLayer = -1
-        LineWeight000 = 0
-        LineWeight005 = 5
-        LineWeight009 = 9
-        LineWeight013 = 13
-        LineWeight015 = 15
-        LineWeight018 = 18
         LineWeight020 = 20
-        LineWeight025 = 25
-        LineWeight030 = 30
-        LineWeight035 = 35
-        LineWeight040 = 40
-        LineWeight050 = 50
-        LineWeight053 = 53
-        LineWeight060 = 60
-        LineWeight070 = 70
-        LineWeight080 = 80
-        LineWeight090 = 90
-        LineWeight100 = 100
     End Enum
 
     Public Enum Intersect
@@ -38,7 +20,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ExtendNone = 0
         ExtendThis = 1
         ExtendArgument = 2
-        ExtendBoth = 3
     End Enum
 
     Public Enum TextHorizontalMode
@@ -78,10 +59,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum UnitsValue
         Undefined = 0
         Inches = 1
-        Feet = 2
-        Millimeters = 4
-        Centimeters = 5
-        Meters = 6
     End Enum
 
     Public Structure Transparency
@@ -312,10 +289,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As Long, ByVal otherGraphicSystemMarker As Long)
-            IntersectWith(entityPointer, intersectType, points, IntPtr.Zero, IntPtr.Zero)
-        End Sub
-
         Private Shared Function SegmentCross(ByVal a1 As Point3d, ByVal a2 As Point3d, ByVal b1 As Point3d, ByVal b2 As Point3d,
                                              ByVal bExtA As Boolean, ByVal bExtB As Boolean, ByRef p As Point3d) As Boolean
             Dim rx = a2.X - a1.X, ry = a2.Y - a1.Y, sx = b2.X - b1.X, sy = b2.Y - b1.Y
@@ -455,16 +428,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Center As Point3d
         Public Property Radius As Double
-        Public Property Normal As Vector3d = Vector3d.ZAxis
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal center As Point3d, ByVal normal As Vector3d, ByVal radius As Double)
-            Me.Center = center
-            Me.Normal = normal
-            Me.Radius = radius
-        End Sub
 
         Friend Overrides Function IsClosedCore() As Boolean
             Return True
@@ -499,16 +462,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Radius As Double
         Public Property StartAngle As Double
         Public Property EndAngle As Double
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal center As Point3d, ByVal radius As Double, ByVal startAngle As Double, ByVal endAngle As Double)
-            Me.Center = center
-            Me.Radius = radius
-            Me.StartAngle = startAngle
-            Me.EndAngle = endAngle
-        End Sub
 
         Friend Overrides Function Outline() As List(Of Point3d())
             Return New List(Of Point3d()) From {ArcPoints(Center, Radius, StartAngle, EndAngle)}
@@ -552,8 +505,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private mbClosed As Boolean
 
         Public Property Elevation As Double
-        Public Property Normal As Vector3d = Vector3d.ZAxis
-
         Public Sub New()
         End Sub
 
@@ -655,15 +606,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 v.P = New Point2d(p.X, p.Y)
                 If det < 0 Then v.Bulge = -v.Bulge
                 v.StartWidth *= m.ScaleX : v.EndWidth *= m.ScaleX
-            Next
-        End Sub
-
-        Public Overrides Sub Explode(ByVal entitySet As DBObjectCollection)
-            Dim n = moVertices.Count
-            For i = 0 To If(mbClosed, n - 1, n - 2)
-                Dim oLine As New Line(GetPoint3dAt(i), GetPoint3dAt((i + 1) Mod n))
-                oLine.CopyPropsFrom(Me)
-                entitySet.Add(oLine)
             Next
         End Sub
 

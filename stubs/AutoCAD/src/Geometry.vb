@@ -12,18 +12,8 @@ Namespace Autodesk.AutoCAD.Geometry
             Me.Y = y
         End Sub
 
-        Public ReadOnly Property Length As Double
-            Get
-                Return Math.Sqrt(X * X + Y * Y)
-            End Get
-        End Property
-
         Public Shared Operator /(ByVal v As Vector2d, ByVal d As Double) As Vector2d
             Return New Vector2d(v.X / d, v.Y / d)
-        End Operator
-
-        Public Shared Operator *(ByVal v As Vector2d, ByVal d As Double) As Vector2d
-            Return New Vector2d(v.X * d, v.Y * d)
         End Operator
 
         Public Overrides Function ToString() As String
@@ -40,22 +30,8 @@ Namespace Autodesk.AutoCAD.Geometry
             Me.Y = y
         End Sub
 
-        Public Shared ReadOnly Property Origin As Point2d
-            Get
-                Return New Point2d(0, 0)
-            End Get
-        End Property
-
-        Public Function GetVectorTo(ByVal p As Point2d) As Vector2d
-            Return New Vector2d(p.X - X, p.Y - Y)
-        End Function
-
         Public Shared Operator +(ByVal p As Point2d, ByVal v As Vector2d) As Point2d
             Return New Point2d(p.X + v.X, p.Y + v.Y)
-        End Operator
-
-        Public Shared Operator -(ByVal p As Point2d, ByVal v As Vector2d) As Point2d
-            Return New Point2d(p.X - v.X, p.Y - v.Y)
         End Operator
 
         Public Shared Operator -(ByVal p As Point2d, ByVal q As Point2d) As Vector2d
@@ -109,10 +85,6 @@ Namespace Autodesk.AutoCAD.Geometry
 
         Public Shared Operator *(ByVal v As Vector3d, ByVal d As Double) As Vector3d
             Return New Vector3d(v.X * d, v.Y * d, v.Z * d)
-        End Operator
-
-        Public Shared Operator /(ByVal v As Vector3d, ByVal d As Double) As Vector3d
-            Return New Vector3d(v.X / d, v.Y / d, v.Z / d)
         End Operator
 
         Public Shared Operator -(ByVal v As Vector3d) As Vector3d
@@ -367,24 +339,10 @@ Namespace Autodesk.AutoCAD.Geometry
 
     Public Class Point3dCollection
         Inherits List(Of Point3d)
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal points As Point3d())
-            MyBase.New(points)
-        End Sub
     End Class
 
     Public Class Point2dCollection
         Inherits List(Of Point2d)
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal points As Point2d())
-            MyBase.New(points)
-        End Sub
     End Class
 
     ''' <summary>A 2D curve (a boundary edge): a line segment between two points.</summary>

@@ -16,40 +16,26 @@ Namespace Autodesk.Windows
     Public Enum RibbonItemResizeStyles
         NoResize = 0
         HideText = 1
-        ResizeWidth = 2
-        Collapse = 4
     End Enum
 
     Public Enum RibbonSeparatorStyle
         Line = 0
-        Invisible = 1
-        Spacer = 2
     End Enum
 
     Public Enum RibbonListButtonStyle
-        SplitButton = 0
         List = 1
-        Split = 2
     End Enum
 
     Public Class RibbonItemEventArgs
         Inherits EventArgs
-
-        Public ReadOnly Property Item As RibbonItem
-
-        Public Sub New(ByVal item As RibbonItem)
-            Me.Item = item
-        End Sub
     End Class
 
     Public Class RibbonPropertyChangedEventArgs
         Inherits EventArgs
 
-        Public ReadOnly Property OldValue As Object
         Public ReadOnly Property NewValue As Object
 
-        Public Sub New(ByVal oldValue As Object, ByVal newValue As Object)
-            Me.OldValue = oldValue
+        Public Sub New(ByVal newValue As Object)
             Me.NewValue = newValue
         End Sub
     End Class
@@ -102,17 +88,12 @@ Namespace Autodesk.Windows
         Inherits Collection(Of RibbonItem)
     End Class
 
-    ''' <summary>An item that runs a command: its handler is given the item when it executes.</summary>
+    ''' <summary>An item whose command handler the plug-in sets.</summary>
     Public Class RibbonCommandItem
         Inherits RibbonItem
 
         Public Property CommandHandler As System.Windows.Input.ICommand
         Public Property CommandParameter As Object
-
-        ''' <summary>Runs the item's command as a click would.</summary>
-        Public Sub Execute()
-            If CommandHandler IsNot Nothing AndAlso CommandHandler.CanExecute(Me) Then CommandHandler.Execute(Me)
-        End Sub
     End Class
 
     Public Class RibbonButton
@@ -183,9 +164,8 @@ Namespace Autodesk.Windows
             End Get
             Set(ByVal value As Object)
                 If value Is moCurrent Then Return
-                Dim oOld = moCurrent
                 moCurrent = value
-                RaiseEvent CurrentChanged(Me, New RibbonPropertyChangedEventArgs(oOld, value))
+                RaiseEvent CurrentChanged(Me, New RibbonPropertyChangedEventArgs(value))
             End Set
         End Property
     End Class
@@ -204,8 +184,6 @@ Namespace Autodesk.Windows
 
     Public Class RibbonPanel
         Public Property Source As RibbonPanelSource
-        Public Property IsVisible As Boolean = True
-        Public Property IsEnabled As Boolean = True
     End Class
 
     Public Class RibbonPanelCollection
@@ -349,7 +327,7 @@ Namespace Autodesk.Windows
         Friend Shared Sub CreateRibbon()
             If moRibbon IsNot Nothing Then Return
             moRibbon = New RibbonControl
-            RaiseEvent ItemInitialized(moRibbon, New RibbonItemEventArgs(Nothing))
+            RaiseEvent ItemInitialized(moRibbon, New RibbonItemEventArgs())
         End Sub
     End Class
 

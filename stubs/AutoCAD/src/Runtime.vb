@@ -6,19 +6,14 @@ Namespace Autodesk.AutoCAD.Runtime
 
     ''' <summary>Why a CAD call failed.</summary>
     Public Enum ErrorStatus
-        OK = 0
         NotImplementedYet = 1
         InvalidInput = 3
         KeyNotFound = 20
-        DuplicateKey = 21
         NullObjectId = 32
         WasErased = 33
-        WasOpenForRead = 34
         NotOpenForWrite = 36
-        InvalidDwgVersion = 41
         FileNotFound = 58
         NotInDatabase = 52
-        NoDatabase = 53
         FilerError = 90
         DuplicateRecordName = 110
         NoActiveTransactions = 190
@@ -32,27 +27,13 @@ Namespace Autodesk.AutoCAD.Runtime
     Public Class Exception
         Inherits System.Exception
 
-        Private ReadOnly meStatus As ErrorStatus
-
-        Public Sub New()
-            Me.New(ErrorStatus.InvalidInput)
-        End Sub
-
         Public Sub New(ByVal eStatus As ErrorStatus)
             MyBase.New(eStatus.ToString())
-            meStatus = eStatus
         End Sub
 
         Public Sub New(ByVal eStatus As ErrorStatus, ByVal sMessage As String)
             MyBase.New(eStatus.ToString() & ": " & sMessage)
-            meStatus = eStatus
         End Sub
-
-        Public ReadOnly Property ErrorStatus As ErrorStatus
-            Get
-                Return meStatus
-            End Get
-        End Property
     End Class
 
     ''' <summary>Base of the wrapped host objects; Dispose ends what the object holds open.</summary>
@@ -60,12 +41,6 @@ Namespace Autodesk.AutoCAD.Runtime
         Implements IDisposable
 
         Private mbDisposed As Boolean
-
-        Public ReadOnly Property IsDisposed As Boolean
-            Get
-                Return mbDisposed
-            End Get
-        End Property
 
         Public Sub Dispose() Implements IDisposable.Dispose
             If mbDisposed Then Return
@@ -91,12 +66,6 @@ Namespace Autodesk.AutoCAD.Runtime
             msName = sName
             msDxfName = sDxfName
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return msName
-            End Get
-        End Property
 
         Public ReadOnly Property DxfName As String
             Get
@@ -144,21 +113,7 @@ Namespace Autodesk.AutoCAD.Runtime
     <Flags>
     Public Enum CommandFlags
         Modal = 0
-        Transparent = 1
         UsePickSet = 2
-        Redraw = 4
-        NoPerspective = 8
-        NoMultiple = 16
-        NoTileMode = 32
-        NoPaperSpace = 64
-        NoOem = 256
-        Undefined = 512
-        InProgress = 1024
-        Defun = 2048
-        NoNewStack = 65536
-        NoInternalLock = 131072
-        DocReadLock = 524288
-        DocExclusiveLock = 1048576
         Session = 2097152
     End Enum
 

@@ -9,42 +9,18 @@ Imports RtException = Autodesk.AutoCAD.Runtime.Exception
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum DxfCode As Short
-        Invalid = -9999
-        [Operator] = -4
-        Start = 0
-        Text = 1
-        BlockName = 2
-        Handle = 5
-        LinetypeName = 6
-        TextStyleName = 7
-        LayerName = 8
-        XCoordinate = 10
-        Real = 40
-        Int16 = 70
-        Int32 = 90
         BinaryChunk = 310
         ExtendedDataAsciiString = 1000
         ExtendedDataRegAppName = 1001
-        ExtendedDataControlString = 1002
-        ExtendedDataLayerName = 1003
         ExtendedDataBinaryChunk = 1004
-        ExtendedDataHandle = 1005
-        ExtendedDataXCoordinate = 1010
         ExtendedDataReal = 1040
         ExtendedDataDist = 1041
-        ExtendedDataScale = 1042
-        ExtendedDataInteger16 = 1070
-        ExtendedDataInteger32 = 1071
     End Enum
 
     ''' <summary>One group code with its value.</summary>
     Public Structure TypedValue
         Public ReadOnly Property TypeCode As Short
         Public ReadOnly Property Value As Object
-
-        Public Sub New(ByVal typeCode As Integer)
-            Me.New(typeCode, Nothing)
-        End Sub
 
         Public Sub New(ByVal typeCode As Integer, ByVal value As Object)
             Me.TypeCode = CShort(typeCode)

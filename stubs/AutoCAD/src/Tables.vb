@@ -11,14 +11,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum CellAlignment
         TopLeft = 1
-        TopCenter = 2
-        TopRight = 3
         MiddleLeft = 4
         MiddleCenter = 5
         MiddleRight = 6
-        BottomLeft = 7
-        BottomCenter = 8
-        BottomRight = 9
     End Enum
 
     Public Enum CellMargins
@@ -30,7 +25,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     <Flags>
     Public Enum RowType
-        Unknown = 0
         DataRow = 1
         TitleRow = 2
         HeaderRow = 4
@@ -201,49 +195,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 moCell.ContentColor = value
             End Set
         End Property
-
-        Public Property TextString As String
-            Get
-                Return moCell.TextString
-            End Get
-            Set(ByVal value As String)
-                moCell.TextString = value
-            End Set
-        End Property
-
-        Public Property Value As Object
-            Get
-                Return moCell.Value
-            End Get
-            Set(ByVal value As Object)
-                moCell.Value = value
-            End Set
-        End Property
-
-        Public Property TextHeight As Double
-            Get
-                Return moCell.TextHeight
-            End Get
-            Set(ByVal value As Double)
-                moCell.TextHeight = value
-            End Set
-        End Property
     End Class
 
     Public Class CellContentsCollection
-        Implements IEnumerable
-
         Private ReadOnly moCell As Cell
 
         Friend Sub New(ByVal oCell As Cell)
             moCell = oCell
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return 1
-            End Get
-        End Property
 
         Default Public ReadOnly Property Item(ByVal index As Integer) As CellContent
             Get
@@ -251,10 +210,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return New CellContent(moCell)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New CellContent() {Item(0)}.GetEnumerator()
-        End Function
     End Class
 
     Public Class Row
@@ -263,16 +218,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New(ByVal oTable As Table, ByVal iRow As Integer)
             MyBase.New(oTable, iRow, -1, iRow, -1)
         End Sub
-
-        Public Property Height As Double
-            Get
-                Return Table.RowHeights(TopRow)
-            End Get
-            Set(ByVal value As Double)
-                Table.AssertWrite()
-                Table.RowHeights(TopRow) = value
-            End Set
-        End Property
     End Class
 
     Public Class Column
@@ -295,8 +240,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Class RowsCollection
-        Implements IEnumerable
-
         Private ReadOnly moTable As Table
 
         Friend Sub New(ByVal oTable As Table)
@@ -315,15 +258,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return New Row(moTable, index)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Enumerable.Range(0, Count).Select(Function(i) Item(i)).GetEnumerator()
-        End Function
     End Class
 
     Public Class ColumnsCollection
-        Implements IEnumerable
-
         Private ReadOnly moTable As Table
 
         Friend Sub New(ByVal oTable As Table)
@@ -343,9 +280,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Enumerable.Range(0, Count).Select(Function(i) Item(i)).GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>
@@ -492,26 +426,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             mRotation = Math.Atan2(x.Y, x.X)
         End Sub
 
-        Public Overrides Sub Explode(ByVal entitySet As DBObjectCollection)
-            Dim ux = New Vector3d(Math.Cos(mRotation), Math.Sin(mRotation), 0), uy = New Vector3d(-Math.Sin(mRotation), Math.Cos(mRotation), 0)
-            Dim y = 0.0
-            For r = 0 To RowCount - 1
-                Dim x = 0.0
-                For c = 0 To ColumnCount - 1
-                    Dim oCell = New Cell(Me, r, c)
-                    If oCell.Value IsNot Nothing Then
-                        Dim t As New DBText With {.TextString = oCell.TextString, .Height = oCell.TextHeight, .Rotation = mRotation,
-                            .Position = mPosition + ux * (x + 0.06) - uy * (y + RowHeights(r) / 2 + oCell.TextHeight / 2)}
-                        t.CopyPropsFrom(Me)
-                        entitySet.Add(t)
-                    End If
-                    x += ColumnWidths(c)
-                Next
-                entitySet.Add(New Line(mPosition - uy * y, mPosition + ux * ColumnWidths.Sum() - uy * y))
-                y += RowHeights(r)
-            Next
-        End Sub
-
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
             x.SetAttributeValue("style", DwgXml.IdText(TableStyle))
@@ -581,12 +495,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return If(eRow = RowType.TitleRow, "_TITLE", If(eRow = RowType.HeaderRow, "_HEADER", "_DATA"))
         End Function
 
-        Public ReadOnly Property TextStyle(ByVal rowType As RowType) As ObjectId
-            Get
-                Return TextStyle(StyleName(rowType))
-            End Get
-        End Property
-
         Public ReadOnly Property TextStyle(ByVal cellStyle As String) As ObjectId
             Get
                 Dim id As ObjectId = ObjectId.Null
@@ -594,12 +502,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return id
             End Get
         End Property
-
-        Public Sub SetTextStyle(ByVal id As ObjectId, ByVal rowTypes As Integer)
-            For Each e In {RowType.DataRow, RowType.TitleRow, RowType.HeaderRow}
-                If (rowTypes And e) <> 0 Then moTextStyles(StyleName(e)) = id
-            Next
-        End Sub
 
         Public Sub SetTextStyle(ByVal id As ObjectId, ByVal cellStyle As String)
             moTextStyles(cellStyle) = id
@@ -614,10 +516,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each e In {RowType.DataRow, RowType.TitleRow, RowType.HeaderRow}
                 If (rowTypes And e) <> 0 Then moHeights(StyleName(e)) = height
             Next
-        End Sub
-
-        Public Sub SetTextHeight(ByVal height As Double, ByVal cellStyle As String)
-            moHeights(cellStyle) = height
         End Sub
 
         Public Function Margin(ByVal nMargin As CellMargins, Optional ByVal cellStyle As String = "_DATA") As Double

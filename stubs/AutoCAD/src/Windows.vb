@@ -7,16 +7,12 @@ Namespace Autodesk.AutoCAD.Windows
     <Flags>
     Public Enum DockSides
         None = 0
-        Top = &H1000
-        Bottom = &H4000
-        Left = &H8000
         Right = &H2000
     End Enum
 
     Public Enum StateEventIndex
         Show = 0
         Hide = 1
-        ThemeChange = 2
     End Enum
 
     Public Class PaletteSetStateEventArgs
@@ -34,11 +30,9 @@ Namespace Autodesk.AutoCAD.Windows
     ''' <summary>A palette of a palette set: a named page holding one control.</summary>
     Public Class Palette
         Public ReadOnly Property Name As String
-        Public ReadOnly Property PaletteSet As PaletteSet
 
-        Friend Sub New(ByVal sName As String, ByVal oSet As PaletteSet)
+        Friend Sub New(ByVal sName As String)
             Name = sName
-            PaletteSet = oSet
         End Sub
     End Class
 
@@ -51,7 +45,6 @@ Namespace Autodesk.AutoCAD.Windows
 
         Private ReadOnly moForm As Form
         Private ReadOnly moTabs As New TabControl With {.Dock = DockStyle.Fill}
-        Private ReadOnly moPalettes As New List(Of Palette)
         Private meDock As DockSides = DockSides.None
 
         Public Event StateChanged As PaletteSetStateEventHandler
@@ -65,8 +58,6 @@ Namespace Autodesk.AutoCAD.Windows
         End Sub
 
         Public Sub New(ByVal name As String, ByVal cmd As String, ByVal toolId As Guid)
-            Me.Name = name
-            Me.ToolId = toolId
             moForm = New Form With {.Text = name, .ShowInTaskbar = False, .FormBorderStyle = FormBorderStyle.SizableToolWindow, .Size = New Drawing.Size(300, 600)}
             moForm.Controls.Add(moTabs)
             mbVisible = False
@@ -78,8 +69,6 @@ Namespace Autodesk.AutoCAD.Windows
                                            End Sub
         End Sub
 
-        Public Property Name As String
-        Public ReadOnly Property ToolId As Guid
         Public Property RolledUp As Boolean
 
         ''' <summary>The form the palette set is shown in.</summary>
@@ -113,9 +102,7 @@ Namespace Autodesk.AutoCAD.Windows
             control.Dock = DockStyle.Fill
             oPage.Controls.Add(control)
             moTabs.TabPages.Add(oPage)
-            Dim oPalette As New Palette(name, Me)
-            moPalettes.Add(oPalette)
-            Return oPalette
+            Return New Palette(name)
         End Function
 
         Friend Overrides Function GetVisible() As Boolean
@@ -171,16 +158,6 @@ Namespace Autodesk.AutoCAD.Customization
             msFile = fileName
         End Sub
 
-        Public Sub New(ByVal fileName As String)
-            Me.New(fileName, False)
-        End Sub
-
-        Public ReadOnly Property CUIFileName As String
-            Get
-                Return msFile
-            End Get
-        End Property
-
         Public ReadOnly Property CUIFileBaseName As String
             Get
                 Return IO.Path.GetFileNameWithoutExtension(msFile)
@@ -195,28 +172,16 @@ Namespace Autodesk.AutoCAD.Customization
     End Class
 
     Public Class PartialCuiFileCollection
-        Implements IEnumerable
-
         Private ReadOnly moFiles As List(Of String)
 
         Friend Sub New(ByVal oFiles As IEnumerable(Of String))
             moFiles = oFiles.ToList()
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moFiles.Count
-            End Get
-        End Property
-
         ''' <summary>True when a loaded partial menu has this path (or this file name).</summary>
         Public Function Contains(ByVal fileName As String) As Boolean
             Return moFiles.Any(Function(f) String.Equals(f, fileName, StringComparison.OrdinalIgnoreCase) OrElse
                                    String.Equals(IO.Path.GetFileName(f), IO.Path.GetFileName(fileName), StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return moFiles.GetEnumerator()
         End Function
     End Class
 
