@@ -460,10 +460,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
         End Property
 
-        Friend Shared Function PeekPending() As String
-            Return If(moPending.Count = 0, Nothing, moPending.First.Value)
-        End Function
-
         ''' <summary>The next queued item, else the next typed line.</summary>
         Friend Shared Function NextLine() As String
             If moPending.Count > 0 Then
@@ -522,19 +518,11 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
             {"BACKGROUNDPLOT", CShort(2)}, {"BLOCKEDITOR", CShort(0)}, {"COLORTHEME", CShort(0)},
             {"GRIDMAJOR", CShort(5)}, {"GRIDMODE", CShort(0)}, {"GRIDUNIT", New Geometry.Point2d(0.5, 0.5)},
             {"MENUNAME", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "acad")},
-            {"MIRRTEXT", CShort(0)}, {"NAVVCUBEDISPLAY", CShort(3)}, {"PICKADD", CShort(2)}, {"PICKFIRST", CShort(1)},
-            {"SNAPMODE", CShort(0)}, {"SNAPUNIT", New Geometry.Point2d(0.5, 0.5)}, {"VPCONTROL", CShort(1)},
-            {"WSCURRENT", "Drafting & Annotation"}, {"FILEDIA", CShort(1)}, {"CMDECHO", CShort(1)}, {"LOCALE", "ENU"}}
+            {"MIRRTEXT", CShort(0)}, {"NAVVCUBEDISPLAY", CShort(3)}, {"PICKADD", CShort(2)},
+            {"SNAPMODE", CShort(0)}, {"SNAPUNIT", New Geometry.Point2d(0.5, 0.5)}, {"VPCONTROL", CShort(1)}}
 
-        ''' <summary>A system variable's value; DWGNAME, DWGPREFIX, CLAYER and CTAB follow the active drawing.</summary>
+        ''' <summary>A system variable's value.</summary>
         Public Shared Function GetSystemVariable(ByVal name As String) As Object
-            Dim oDoc = moDocs.MdiActiveDocument
-            Select Case name.ToUpperInvariant()
-                Case "DWGNAME" : Return If(oDoc Is Nothing, "", IO.Path.GetFileName(oDoc.Name))
-                Case "DWGPREFIX" : Return If(oDoc Is Nothing, "", IO.Path.GetDirectoryName(IO.Path.GetFullPath(oDoc.Name)) & IO.Path.DirectorySeparatorChar)
-                Case "CLAYER" : Return If(oDoc Is Nothing, "0", oDoc.Database.Clayer)
-                Case "CTAB" : Return "Model"
-            End Select
             Dim o As Object = Nothing
             If Not moVars.TryGetValue(name, o) Then Throw New RtException(ErrorStatus.InvalidInput, "unknown system variable " & name)
             Return o
@@ -543,9 +531,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ''' <summary>Sets a system variable (the value takes the variable's type) and raises SystemVariableChanged.</summary>
         Public Shared Sub SetSystemVariable(ByVal name As String, ByVal value As Object)
             Dim oOld As Object = Nothing
-            If name.Equals("CLAYER", StringComparison.OrdinalIgnoreCase) AndAlso moDocs.MdiActiveDocument IsNot Nothing Then
-                moDocs.MdiActiveDocument.Database.Clayer = CStr(value)
-            ElseIf moVars.TryGetValue(name, oOld) Then
+            If moVars.TryGetValue(name, oOld) Then
                 moVars(name) = If(oOld Is Nothing OrElse value Is Nothing, value, Convert.ChangeType(value, oOld.GetType(), Globalization.CultureInfo.InvariantCulture))
             Else
                 Throw New RtException(ErrorStatus.InvalidInput, "unknown system variable " & name)

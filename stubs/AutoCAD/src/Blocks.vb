@@ -164,12 +164,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property UseBackgroundColor As Boolean
         Public Property BackgroundScaleFactor As Double = 1.5
 
-        Friend ReadOnly Property Text As String
-            Get
-                Return String.Join(vbLf, Lines())
-            End Get
-        End Property
-
         Friend Function Lines() As String()
             Dim s = Text_(Contents)
             Return s.Split({"\P"}, StringSplitOptions.None)
@@ -295,12 +289,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Sub New()
         End Sub
-
-        Friend Overrides ReadOnly Property Kind As String
-            Get
-                Return "BlockReference"
-            End Get
-        End Property
 
         Public Property BlockTableRecord As ObjectId
             Get
@@ -486,12 +474,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Origin As Point3d
         Public Property Units As UnitsValue = UnitsValue.Undefined
-
-        Friend ReadOnly Property IsLayout As Boolean
-            Get
-                Return msName.StartsWith("*Model_Space", StringComparison.OrdinalIgnoreCase) OrElse msName.StartsWith("*Paper_Space", StringComparison.OrdinalIgnoreCase)
-            End Get
-        End Property
 
         Public ReadOnly Property HasAttributeDefinitions As Boolean
             Get

@@ -205,7 +205,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend mExtDictId As ObjectId
 
         ''' <summary>The XML element name of the kind in drawing files.</summary>
-        Friend Overridable ReadOnly Property Kind As String
+        Friend ReadOnly Property Kind As String
             Get
                 Return [GetType]().Name
             End Get
@@ -584,9 +584,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     ''' <summary>The source-to-copy id pairs of a clone operation.</summary>
     Public Class IdMapping
         Inherits DisposableWrapper
-        Implements IEnumerable(Of IdPair)
 
-        Friend ReadOnly Pairs As New Dictionary(Of ObjectId, IdPair)
+        Private ReadOnly Pairs As New Dictionary(Of ObjectId, IdPair)
 
         Default Public ReadOnly Property Item(ByVal key As ObjectId) As IdPair
             Get
@@ -603,14 +602,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub Add(ByVal pair As IdPair)
             Pairs(pair.Key) = pair
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of IdPair) Implements IEnumerable(Of IdPair).GetEnumerator
-            Return Pairs.Values.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
 End Namespace

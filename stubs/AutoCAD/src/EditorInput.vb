@@ -75,21 +75,18 @@ Namespace Autodesk.AutoCAD.EditorInput
         Inherits PromptOptions
 
         Public Property AllowNone As Boolean
-        Public Property UseBasePoint As Boolean
-        Public Property BasePoint As Point3d
 
         Public Sub New(ByVal message As String)
             MyBase.New(message)
         End Sub
     End Class
 
+    ''' <summary>A point prompt from a base corner; typed answers need no base point.</summary>
     Public Class PromptCornerOptions
         Inherits PromptPointOptions
 
         Public Sub New(ByVal message As String, ByVal basePoint As Point3d)
             MyBase.New(message)
-            Me.BasePoint = basePoint
-            UseBasePoint = True
         End Sub
     End Class
 
@@ -170,7 +167,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public ReadOnly Property ObjectId As ObjectId
         Public ReadOnly Property SelectionMethod As SelectionMethod
 
-        Public Sub New(ByVal id As ObjectId, ByVal method As SelectionMethod, ByVal gsMarker As IntPtr)
+        Friend Sub New(ByVal id As ObjectId, ByVal method As SelectionMethod)
             ObjectId = id
             SelectionMethod = method
         End Sub
@@ -380,7 +377,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         Private Shared Function Result(ByVal ids As IEnumerable(Of ObjectId), ByVal eMethod As SelectionMethod) As PromptSelectionResult
             Dim a = ids.Distinct().ToList()
             If a.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
-            Return New PromptSelectionResult(PromptStatus.OK, New SelectionSet(a.Select(Function(i) New SelectedObject(i, eMethod, IntPtr.Zero))))
+            Return New PromptSelectionResult(PromptStatus.OK, New SelectionSet(a.Select(Function(i) New SelectedObject(i, eMethod))))
         End Function
 
         Public Function SelectAll(ByVal filter As SelectionFilter) As PromptSelectionResult

@@ -32,19 +32,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
     End Structure
 
-    Public Class ResultBufferEnumerator
+    ''' <summary>Walks the items taken when the walk starts: the one body of the typed enumerators below.</summary>
+    Public MustInherit Class ArrayEnumerator(Of T)
         Implements IEnumerator
 
-        Private ReadOnly maValues As TypedValue()
+        Private ReadOnly maItems As T()
         Private miPos As Integer = -1
 
-        Friend Sub New(ByVal aValues As TypedValue())
-            maValues = aValues
+        Friend Sub New(ByVal aItems As T())
+            maItems = aItems
         End Sub
 
-        Public ReadOnly Property Current As TypedValue
+        Public ReadOnly Property Current As T
             Get
-                Return maValues(miPos)
+                Return maItems(miPos)
             End Get
         End Property
 
@@ -56,11 +57,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
             miPos += 1
-            Return miPos < maValues.Length
+            Return miPos < maItems.Length
         End Function
 
         Public Sub Reset() Implements IEnumerator.Reset
             miPos = -1
+        End Sub
+    End Class
+
+    Public Class ResultBufferEnumerator
+        Inherits ArrayEnumerator(Of TypedValue)
+
+        Friend Sub New(ByVal aValues As TypedValue())
+            MyBase.New(aValues)
         End Sub
     End Class
 
@@ -101,34 +110,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>Walks the ids of a symbol table or a block's entities.</summary>
     Public Class SymbolTableEnumerator
-        Implements IEnumerator
-
-        Private ReadOnly maIds As ObjectId()
-        Private miPos As Integer = -1
+        Inherits ArrayEnumerator(Of ObjectId)
 
         Friend Sub New(ByVal aIds As ObjectId())
-            maIds = aIds
-        End Sub
-
-        Public ReadOnly Property Current As ObjectId
-            Get
-                Return maIds(miPos)
-            End Get
-        End Property
-
-        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
-            Get
-                Return Current
-            End Get
-        End Property
-
-        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-            miPos += 1
-            Return miPos < maIds.Length
-        End Function
-
-        Public Sub Reset() Implements IEnumerator.Reset
-            miPos = -1
+            MyBase.New(aIds)
         End Sub
     End Class
 
@@ -368,34 +353,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Structure
 
     Public Class DbDictionaryEnumerator
-        Implements IEnumerator
-
-        Private ReadOnly maEntries As DBDictionaryEntry()
-        Private miPos As Integer = -1
+        Inherits ArrayEnumerator(Of DBDictionaryEntry)
 
         Friend Sub New(ByVal aEntries As DBDictionaryEntry())
-            maEntries = aEntries
-        End Sub
-
-        Public ReadOnly Property Current As DBDictionaryEntry
-            Get
-                Return maEntries(miPos)
-            End Get
-        End Property
-
-        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
-            Get
-                Return Current
-            End Get
-        End Property
-
-        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-            miPos += 1
-            Return miPos < maEntries.Length
-        End Function
-
-        Public Sub Reset() Implements IEnumerator.Reset
-            miPos = -1
+            MyBase.New(aEntries)
         End Sub
     End Class
 

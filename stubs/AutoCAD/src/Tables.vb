@@ -298,12 +298,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub New()
         End Sub
 
-        Friend Overrides ReadOnly Property Kind As String
-            Get
-                Return "Table"
-            End Get
-        End Property
-
         Friend ReadOnly Property RowCount As Integer
             Get
                 Return RowHeights.Count

@@ -71,13 +71,6 @@ Namespace Autodesk.AutoCAD.Windows
 
         Public Property RolledUp As Boolean
 
-        ''' <summary>The form the palette set is shown in.</summary>
-        Friend ReadOnly Property Form As Form
-            Get
-                Return moForm
-            End Get
-        End Property
-
         Public Property Dock As DockSides
             Get
                 Return meDock
