@@ -241,7 +241,7 @@ Friend NotInheritable Class Session
         Dim oDoc = Core.Application.DocumentManager.MdiActiveDocument
         Select Case sName.ToUpperInvariant()
             Case "QUIT", "EXIT"
-                Quit(oDoc)
+                Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
             Case Else
@@ -320,7 +320,7 @@ Friend NotInheritable Class Session
     End Sub
 
     ''' <summary>QUIT: closes the documents, ends each extension application (Terminate) and the session.</summary>
-    Private Shared Sub Quit(ByVal oDoc As Document)
+    Private Shared Sub Quit()
         If mbQuit Then Return
         mbQuit = True
         For Each d As Document In Core.Application.DocumentManager

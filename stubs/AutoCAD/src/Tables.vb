@@ -236,50 +236,46 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Table.ColumnWidths(LeftColumn) = value
             End Set
         End Property
+    End Class
 
+    ''' <summary>The rows or the columns of a table, made when asked for: the one body of both collections.</summary>
+    Public MustInherit Class TableLineCollection(Of T)
+        Private ReadOnly mfCount As Func(Of Integer)
+        Private ReadOnly mfItem As Func(Of Integer, T)
+
+        Friend Sub New(ByVal fCount As Func(Of Integer), ByVal fItem As Func(Of Integer, T))
+            mfCount = fCount
+            mfItem = fItem
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return mfCount()
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                If index < 0 OrElse index >= Count Then Throw New RtException(ErrorStatus.InvalidIndex)
+                Return mfItem(index)
+            End Get
+        End Property
     End Class
 
     Public Class RowsCollection
-        Private ReadOnly moTable As Table
+        Inherits TableLineCollection(Of Row)
 
         Friend Sub New(ByVal oTable As Table)
-            moTable = oTable
+            MyBase.New(Function() oTable.RowCount, Function(i) New Row(oTable, i))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moTable.RowCount
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Row
-            Get
-                If index < 0 OrElse index >= Count Then Throw New RtException(ErrorStatus.InvalidIndex)
-                Return New Row(moTable, index)
-            End Get
-        End Property
     End Class
 
     Public Class ColumnsCollection
-        Private ReadOnly moTable As Table
+        Inherits TableLineCollection(Of Column)
 
         Friend Sub New(ByVal oTable As Table)
-            moTable = oTable
+            MyBase.New(Function() oTable.ColumnCount, Function(i) New Column(oTable, i))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moTable.ColumnCount
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Column
-            Get
-                If index < 0 OrElse index >= Count Then Throw New RtException(ErrorStatus.InvalidIndex)
-                Return New Column(moTable, index)
-            End Get
-        End Property
-
     End Class
 
     ''' <summary>
