@@ -13,12 +13,9 @@ Imports HyDrawSystem
 ''' BaseModel, PartNumber, ComponentType, one column per model property (named by its internal
 ''' name) and DataSheet last.
 ''' </summary>
-Public Class ComponentData : Implements IDisposable
+Public Class ComponentData
+    Inherits OdbcDataManager
 
-    ''' <summary>
-    ''' The open connection to the data database in DataPath; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' True when the data database could not be opened; the message is in ErrorMessage.
@@ -1583,16 +1580,5 @@ Public Class ComponentData : Implements IDisposable
     End Function
 
 #End Region
-
-    ''' <summary>
-    ''' Closes the connection.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class

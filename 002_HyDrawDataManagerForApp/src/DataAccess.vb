@@ -3,6 +3,25 @@ Imports System.IO
 Imports System.Reflection
 
 ''' <summary>
+''' The open connection that a data manager class works on; Dispose closes it.
+''' </summary>
+Public MustInherit Class OdbcDataManager : Implements IDisposable
+
+    ''' <summary>
+    ''' Connection to the class's database (004 reads ConnectionLineData.oConn).
+    ''' </summary>
+    Public oConn As OdbcConnection
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If oConn IsNot Nothing Then
+            oConn.Dispose()
+            oConn = Nothing
+        End If
+    End Sub
+
+End Class
+
+''' <summary>
 ''' Opens the data manager's SQLite database files through ODBC (driver SQLite3) and runs
 ''' parameterised SQL on them. A database file that is missing is made from its schema script,
 ''' which ships inside this assembly (folder Schema).
@@ -10,11 +29,44 @@ Imports System.Reflection
 Friend Module DataAccess
 
     ''' <summary>
+    ''' File name of the data database in the folder DataPath (see Schema/HyDrawData.1.Core.sql).
+    ''' </summary>
+    Friend Const DataDatabaseFileName As String = "HyDrawData.db"
+
+    ''' <summary>
+    ''' The path with this system's folder separator: the callers build paths with "\", which the
+    ''' ODBC driver, opening the file itself, would otherwise take as part of a file name.
+    ''' </summary>
+    Friend Function LocalPath(ByVal sPath As String) As String
+        Return sPath.Replace("\"c, Path.DirectorySeparatorChar)
+    End Function
+
+    ''' <summary>
+    ''' An open connection to the data database in the folder dataPath, made from the HyDrawData
+    ''' scripts when the file is missing.
+    ''' </summary>
+    Friend Function OpenDataDatabaseIn(ByVal dataPath As String) As OdbcConnection
+        Return OpenDatabase(Path.Combine(dataPath, DataDatabaseFileName), "HyDrawData")
+    End Function
+
+    ''' <summary>
+    ''' An open connection to databaseFile (made from the scripts of scriptPrefix when missing)
+    ''' with the data database in the folder dataPath, made first when missing, attached as "HyData".
+    ''' </summary>
+    Friend Function OpenWithDataDatabase(ByVal databaseFile As String, ByVal scriptPrefix As String, ByVal dataPath As String) As OdbcConnection
+        OpenDataDatabaseIn(dataPath).Dispose()
+        Dim oConn As OdbcConnection = OpenDatabase(databaseFile, scriptPrefix)
+        Execute(oConn, "ATTACH DATABASE ? AS HyData", LocalPath(Path.Combine(dataPath, DataDatabaseFileName)))
+        Return oConn
+    End Function
+
+    ''' <summary>
     ''' An open connection to the database file; when the file is missing it is created and every
     ''' embedded script whose name starts with scriptPrefix (e.g. "HyDrawData" runs HyDrawData.1.Core.sql,
     ''' then HyDrawData.2.Connections.sql) is run on it first, in name order.
     ''' </summary>
     Friend Function OpenDatabase(ByVal databaseFile As String, ByVal scriptPrefix As String) As OdbcConnection
+        databaseFile = LocalPath(databaseFile)
         Dim bNew As Boolean = Not File.Exists(databaseFile)
         If bNew Then Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(databaseFile)))
         Dim oConn As New OdbcConnection("Driver=SQLite3;Database=" & databaseFile & ";FKSupport=1;")
@@ -93,6 +145,45 @@ Friend Module DataAccess
     ''' </summary>
     Friend Function LastInsertId(ByVal oConn As OdbcConnection) As Integer
         Return CInt(GetValue(oConn, "SELECT last_insert_rowid()"))
+    End Function
+
+    ''' <summary>
+    ''' "?, ?, ?" for an IN list of count values ("NULL" for none, which matches no row).
+    ''' </summary>
+    Friend Function InList(ByVal count As Integer) As String
+        If count <= 0 Then Return "NULL"
+        Return String.Join(", ", Enumerable.Repeat("?", count))
+    End Function
+
+    ''' <summary>
+    ''' The first value of the query as Integer, 0 when it returns no row or NULL.
+    ''' </summary>
+    Friend Function GetInteger(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Dim oValue As Object = GetValue(oConn, sql, values)
+        Return If(oValue Is Nothing, 0, CInt(oValue))
+    End Function
+
+    ''' <summary>
+    ''' The first value of the query as String, String.Empty when it returns no row or NULL.
+    ''' </summary>
+    Friend Function GetText(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As String
+        Dim oValue As Object = GetValue(oConn, sql, values)
+        Return If(oValue Is Nothing, String.Empty, oValue.ToString())
+    End Function
+
+    ''' <summary>
+    ''' True when the query returns a row whose first value is not NULL, 0 or False.
+    ''' </summary>
+    Friend Function GetFlag(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Boolean
+        Dim oValue As Object = GetValue(oConn, sql, values)
+        Return oValue IsNot Nothing AndAlso CBool(oValue)
+    End Function
+
+    ''' <summary>
+    ''' The first column of every row, as strings.
+    ''' </summary>
+    Friend Function GetColumn(ByVal oConn As OdbcConnection, ByVal sql As String, ByVal ParamArray values() As Object) As String()
+        Return GetTable(oConn, sql, values).Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray()
     End Function
 
 End Module

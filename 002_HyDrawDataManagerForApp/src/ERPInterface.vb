@@ -4,7 +4,8 @@ Imports System.Data.Odbc
 ''' Reads an ERP workbook (an Excel file) with SQL through the Excel ODBC driver: each worksheet
 ''' is a table, named as [Sheet1$] in the SQL.
 ''' </summary>
-Public Class ERPInterface : Implements IDisposable
+Public Class ERPInterface
+    Inherits OdbcDataManager
 
     ''' <summary>
     ''' The ODBC driver that reads Excel workbooks (.xls, .xlsx, .xlsm, .xlsb).
@@ -13,18 +14,13 @@ Public Class ERPInterface : Implements IDisposable
 
     Private ReadOnly sWorkbook As String
 
-    ''' <summary>
-    ''' The connection to the workbook, opened by the first read; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
-
     Public Sub New(ByVal excelPath As String)
         sWorkbook = excelPath
     End Sub
 
     ''' <summary>
-    ''' The rows that the query returns from the workbook (read only). Errors of the driver, such
-    ''' as a missing driver or workbook, reach the caller.
+    ''' The rows that the query returns from the workbook (read only), opened by the first read.
+    ''' Errors of the driver, such as a missing driver or workbook, reach the caller.
     ''' </summary>
     Public Function ReadExcel(ByVal sql As String) As DataTable
         If oConn Is Nothing Then
@@ -32,27 +28,11 @@ Public Class ERPInterface : Implements IDisposable
             oBuilder.Driver = ExcelDriver
             oBuilder("DBQ") = sWorkbook
             oBuilder("ReadOnly") = "1"
-            oConn = New OdbcConnection(oBuilder.ConnectionString)
-            Try
-                oConn.Open()
-            Catch
-                oConn.Dispose()
-                oConn = Nothing
-                Throw
-            End Try
+            Dim oWorkbook As New OdbcConnection(oBuilder.ConnectionString)
+            oWorkbook.Open()
+            oConn = oWorkbook
         End If
         Return GetTable(oConn, sql)
     End Function
-
-    ''' <summary>
-    ''' Closes the connection to the workbook.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class

@@ -5,12 +5,9 @@ Imports HyDrawCAD2022_Utility
 ''' The CAD geometry files of the data database (by category, in local or web folders) and the
 ''' ones linked to models.
 ''' </summary>
-Public Class GeometryData : Implements IDisposable
+Public Class GeometryData
+    Inherits OdbcDataManager
 
-    ''' <summary>
-    ''' The open connection to the data database in DataPath; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. The utility
@@ -79,16 +76,5 @@ Public Class GeometryData : Implements IDisposable
     Public Function GetLinkDataByModelCodeID(ByVal modelCodeID As Integer) As DataTable
         Return GetTable(oConn, GeometryColumns & "JOIN ModelGeometry mg ON mg.GeometryID = g.GeometryID WHERE mg.ModelCodeID = ? ORDER BY g.FileName", modelCodeID)
     End Function
-
-    ''' <summary>
-    ''' Closes the connection.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class

@@ -7,12 +7,9 @@ Imports HyDrawSystem
 ''' conversion factors, and the connection properties. Values are returned as stored; the callers
 ''' convert between unit systems.
 ''' </summary>
-Public Class HyDrawGenData : Implements IDisposable
+Public Class HyDrawGenData
+    Inherits OdbcDataManager
 
-    ''' <summary>
-    ''' The open connection to the data database in DataPath; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. The utility
@@ -348,16 +345,5 @@ Public Class HyDrawGenData : Implements IDisposable
     End Sub
 
 #End Region
-
-    ''' <summary>
-    ''' Closes the connection.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class

@@ -8,12 +8,8 @@ Imports HyDrawSystem
 ''' metric).
 ''' </summary>
 Public MustInherit Class KindPropertiesData
-    Implements IDisposable
+    Inherits OdbcDataManager
 
-    ''' <summary>
-    ''' Connection to the data database.
-    ''' </summary>
-    Public oConn As OdbcConnection
 
     ''' <summary>
     ''' The ObjectKind of the property rows this class works on.
@@ -159,21 +155,5 @@ Public MustInherit Class KindPropertiesData
         Return GetTable(oConn, "SELECT i.*, p.InternalName, p.DisplayName, p.PropertyDataType, p.UnitCategory FROM DisplayPropertyInfo i JOIN Property p ON p.PropertyID = i.PropertyID " &
                         "WHERE i.DisplayPropertyID IN (" & InList(oIDs.Length) & ") ORDER BY i.DisplayPropertyID, i.PropertyIndex", oIDs)
     End Function
-
-    Private disposedValue As Boolean = False
-
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        If Not disposedValue AndAlso oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-        disposedValue = True
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Dispose(True)
-        GC.SuppressFinalize(Me)
-    End Sub
 
 End Class

@@ -8,7 +8,7 @@ Imports HyDrawCAD2022_Utility
 ''' applications are named in the data database, which is attached as "HyData".
 ''' </summary>
 Public Class LibrariesData
-    Implements IDisposable
+    Inherits OdbcDataManager
 
     ''' <summary>
     ''' True once a LibrariesData of this process has given every symbol without a display order
@@ -16,19 +16,13 @@ Public Class LibrariesData
     ''' </summary>
     Public Shared IsDisplayOrderChecked As Boolean = False
 
-    ''' <summary>
-    ''' Connection to the library's menu database, with the data database attached.
-    ''' </summary>
-    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' Opens (or makes) the library's menu database at libraryPath and attaches the data database
     ''' under DataPath. The last argument is the caller's mode and is not used here.
     ''' </summary>
     Public Sub New(ByVal libraryPath As String, ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
-        OpenDataDatabaseIn(DataPath).Dispose()
-        oConn = OpenDatabase(DataFiles.LocalPath(libraryPath), "MenuData")
-        Execute(oConn, "ATTACH DATABASE ? AS HyData", DataFiles.DataDatabaseFile(DataPath))
+        oConn = OpenWithDataDatabase(libraryPath, "MenuData", DataPath)
         If Not IsDisplayOrderChecked Then
             Execute(oConn, "UPDATE SymbolData SET DisplayOrder = (SELECT COUNT(*) FROM SymbolData s WHERE s.NodeID = SymbolData.NodeID AND (s.DisplayOrder IS NOT NULL OR s.SymbolID < SymbolData.SymbolID)) + 1 WHERE DisplayOrder IS NULL")
             IsDisplayOrderChecked = True
@@ -265,22 +259,6 @@ Public Class LibrariesData
             Dim sName As String = sColumn.Split(" "c)(0)
             If oColumns.Select("name = '" & sName & "'").Length = 0 Then Execute(oConn, "ALTER TABLE SymbolData ADD COLUMN " & sColumn)
         Next
-    End Sub
-
-    Private disposedValue As Boolean = False
-
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        If Not disposedValue AndAlso oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-        disposedValue = True
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Dispose(True)
-        GC.SuppressFinalize(Me)
     End Sub
 
 End Class

@@ -10,12 +10,8 @@ Imports HyDrawSystem
 ''' applications come from the data database, attached as "HyData".
 ''' </summary>
 Public Class SubSystemsData
-    Implements IDisposable
+    Inherits OdbcDataManager
 
-    ''' <summary>
-    ''' Connection to the sub-systems database, with the data database attached.
-    ''' </summary>
-    Private oConn As OdbcConnection
 
     ''' <summary>
     ''' The base query of the sub-system lists: one row a sub-system with its mandatory properties.
@@ -29,9 +25,7 @@ Public Class SubSystemsData
     ''' in DataPath. The last argument is the caller's mode and is not used here.
     ''' </summary>
     Public Sub New(ByVal SubSystemDataPath As String, ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
-        OpenDataDatabaseIn(DataPath).Dispose()
-        oConn = OpenDatabase(DataFiles.SubSystemsDatabaseFile(SubSystemDataPath), "SubSystems")
-        Execute(oConn, "ATTACH DATABASE ? AS HyData", DataFiles.DataDatabaseFile(DataPath))
+        oConn = OpenWithDataDatabase(Path.Combine(SubSystemDataPath, "SubSystems.db"), "SubSystems", DataPath)
     End Sub
 
     Private Function PropertyID(ByVal InternalName As String) As Integer
@@ -586,21 +580,5 @@ Public Class SubSystemsData
         Next
         Return True
     End Function
-
-    Private disposedValue As Boolean = False
-
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        If Not disposedValue AndAlso oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-        disposedValue = True
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Dispose(True)
-        GC.SuppressFinalize(Me)
-    End Sub
 
 End Class
