@@ -14,7 +14,7 @@ Imports HyDrawSystem
 ''' name) and DataSheet last.
 ''' </summary>
 Public Class ComponentData
-    Inherits OdbcDataManager
+    Inherits KindPropertiesData
 
 
     ''' <summary>
@@ -30,6 +30,7 @@ Public Class ComponentData
     ''' last argument (0 from every caller) are taken as the callers pass them.
     ''' </summary>
     Public Sub New(ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iOption As Integer)
+        MyBase.New("Component")
         Try
             oConn = OpenDataDatabaseIn(DataPath)
         Catch ex As Exception When TypeOf ex Is OdbcException OrElse TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
@@ -871,67 +872,18 @@ Public Class ComponentData
         Return GetValue(oConn, "SELECT " & sColumn & " FROM Property p WHERE " & sKind & " AND p.InternalName = ?", InternalName)
     End Function
 
-    ''' <summary>
-    ''' The display name (unit text) of the default unit, in that unit system, of a unit category.
-    ''' </summary>
-    Private Function CategoryUnit(ByVal UnitCategoryID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return GetText(oConn, "SELECT u.DisplayName FROM UnitCategory c JOIN Unit u ON u.UnitID = CASE WHEN ? = ? THEN c.UnitIDImperial ELSE c.UnitIDMetric END WHERE c.UnitCategoryID = ?",
-                       CInt(UnitType), CInt(Utilities.EnumUnitType.Imperial), UnitCategoryID)
-    End Function
-
-    ''' <summary>
-    ''' The unit text of a model property in that unit system (empty when it has none).
-    ''' </summary>
-    Public Function GetPropertyUnits(ByVal InternalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return CategoryUnit(GetPropertyUnitCategoryID(InternalName), UnitType)
-    End Function
-
-    Public Function GetDesignPropertyUnits(ByVal InternalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return CategoryUnit(GetDesignPropertyUnitCategoryID(InternalName), UnitType)
-    End Function
-
-    Public Function GetPropertyUnitCategoryID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.UnitCategory FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    Public Function GetPropertyUnitCategoryID(ByVal PropertyID As Integer) As Integer
+    Public Overloads Function GetPropertyUnitCategoryID(ByVal PropertyID As Integer) As Integer
         Return GetInteger(oConn, "SELECT UnitCategory FROM Property WHERE PropertyID = ?", PropertyID)
-    End Function
-
-    Public Function GetDesignPropertyUnitCategoryID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.UnitCategory FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", InternalName)
     End Function
 
     ''' <summary>
     ''' The unit categories of the named component properties (model properties first): one row
     ''' per known name, InternalName, UnitCategory, DisplayName.
     ''' </summary>
-    Public Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
+    Public Overrides Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
         Dim oNames As Object() = If(InternalName, New String() {}).Where(Function(n) n IsNot Nothing).Distinct().Select(Function(n) CObj(n)).ToArray()
         Return GetTable(oConn, "SELECT p.InternalName, p.UnitCategory, p.DisplayName FROM Property p WHERE p.ObjectKind = 'Component' AND p.InternalName IN (" & InList(oNames.Length) & ") " &
                         "AND NOT EXISTS (SELECT 1 FROM Property q WHERE q.ObjectKind = 'Component' AND q.InternalName = p.InternalName AND q.IsDesignProperty < p.IsDesignProperty)" & PropertyOrder, oNames)
-    End Function
-
-    ''' <summary>
-    ''' The same for up to three names (as a display format names them).
-    ''' </summary>
-    Public Function GetUnitCategorywithInternalNameForDisplayFormat(ByVal prop1 As String, ByVal prop2 As String, ByVal prop3 As String) As DataTable
-        Return GetPropertyUnitCategoryIDFromInternalName({prop1, prop2, prop3})
-    End Function
-
-    Public Function GetPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyDataType FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    Public Function GetDesignPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyDataType FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    ''' <summary>
-    ''' True when the component property of that internal name is a design property.
-    ''' </summary>
-    Public Function isDesignProperty(ByVal internalName As String) As Boolean
-        Return GetFlag(oConn, "SELECT COUNT(*) FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", internalName)
     End Function
 
     Public Function IsPropertyCurencyType(ByVal InternalName As String) As Boolean
@@ -952,27 +904,16 @@ Public Class ComponentData
     ''' <summary>
     ''' The display name of a model property (the callers add the unit).
     ''' </summary>
-    Public Function GetPropertyDisplayname(ByVal internalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
+    Public Overloads Function GetPropertyDisplayname(ByVal internalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
         Return GetPropertyDisplayname(internalName)
     End Function
 
-    Public Function GetPropertyDisplayname(ByVal internalName As String) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", internalName)
-    End Function
-
-    Public Function GetPropertyDisplayname(ByVal propertyID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
+    Public Overloads Function GetPropertyDisplayname(ByVal propertyID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
         Return GetText(oConn, "SELECT DisplayName FROM Property WHERE PropertyID = ?", propertyID)
     End Function
 
-    Public Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
+    Public Overrides Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
         Return GetText(oConn, "SELECT InternalName FROM Property WHERE PropertyID = ?", PropertyID)
-    End Function
-
-    ''' <summary>
-    ''' The ID of the model property of that display name.
-    ''' </summary>
-    Public Function GetPropertyID(ByVal displayName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyID FROM Property p WHERE " & ModelProperty & " AND p.DisplayName = ?", displayName)
     End Function
 
     ''' <summary>
@@ -1001,22 +942,6 @@ Public Class ComponentData
     Public Function GetDesignPropLinkedModelPropertyID(ByVal DesignPropInternalName As String) As Integer
         Dim oValue As Object = PropertyValue("p.LinkedModelPropertyID", DesignProperty, DesignPropInternalName)
         Return If(oValue Is Nothing, 0, CInt(oValue))
-    End Function
-
-    Public Function GetDesignPropertyDisplayName(ByVal PropID As Integer) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & DesignProperty & " AND p.PropertyID = ?", PropID)
-    End Function
-
-    Public Function GetDesignPropertyDisplayName(ByVal OInternalName As String) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", OInternalName)
-    End Function
-
-    Public Function GetDesignPropertyInternalName(ByVal displayName As String) As String
-        Return GetText(oConn, "SELECT p.InternalName FROM Property p WHERE " & DesignProperty & " AND p.DisplayName = ?", displayName)
-    End Function
-
-    Public Function GetDesignPropertyInternalName(ByVal PropID As Integer) As String
-        Return GetText(oConn, "SELECT p.InternalName FROM Property p WHERE " & DesignProperty & " AND p.PropertyID = ?", PropID)
     End Function
 
     ''' <summary>
@@ -1391,15 +1316,6 @@ Public Class ComponentData
 
 #Region "Display properties"
 
-    Private Const DisplayColumns As String = "SELECT d.DisplayPropertyID, d.InternalName, d.DisplayName FROM DisplayProperty d "
-
-    ''' <summary>
-    ''' Every display property of components: DisplayPropertyID, InternalName, DisplayName.
-    ''' </summary>
-    Public Function GetDisplayProperties() As DataTable
-        Return GetTable(oConn, DisplayColumns & "WHERE d.ObjectKind = 'Component' ORDER BY d.DisplayName")
-    End Function
-
     ''' <summary>
     ''' The display properties of a component type, with IsVisible.
     ''' </summary>
@@ -1414,10 +1330,6 @@ Public Class ComponentData
 
     Public Function GetDisplayPropertyID(ByVal displayName As String) As Integer
         Return GetInteger(oConn, "SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = 'Component' AND DisplayName = ?", displayName)
-    End Function
-
-    Public Function GetDisplayPropertyIDByInternalName(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = 'Component' AND InternalName = ?", InternalName)
     End Function
 
     Public Function GetDisplayPropertyInternalName(ByVal displayName As String) As String
@@ -1505,19 +1417,11 @@ Public Class ComponentData
     Private Const InfoColumns As String = "SELECT i.DisplayPropertyID, i.PropertyIndex, i.PropertyID, i.IsDesignProperty, i.Prefix, i.Suffix, i.ShowUnit"
 
     ''' <summary>
-    ''' The parts of a display property's text in order: DisplayPropertyID, PropertyIndex,
-    ''' PropertyID, IsDesignProperty, Prefix, Suffix, ShowUnit.
-    ''' </summary>
-    Public Function GetDisplayPropertyInfo(ByVal displayPropID As Integer) As DataTable
-        Return GetTable(oConn, InfoColumns & " FROM DisplayPropertyInfo i WHERE i.DisplayPropertyID = ? ORDER BY i.PropertyIndex", displayPropID)
-    End Function
-
-    ''' <summary>
     ''' The parts of the display properties whose IDs are in the table (its column
     ''' DisplayPropertyID, else the first), each with its property's InternalName, DisplayName
     ''' (as PropertyName), UnitCategory and PropertyDataType.
     ''' </summary>
-    Public Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
+    Public Overrides Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
         Dim oIDs As New List(Of Object)
         If displayPropID IsNot Nothing AndAlso displayPropID.Columns.Count > 0 Then
             Dim iColumn As Integer = If(displayPropID.Columns.Contains("DisplayPropertyID"), displayPropID.Columns.IndexOf("DisplayPropertyID"), 0)

@@ -15,7 +15,8 @@ Public Class ConnectionLineData
     ''' not used here.
     ''' </summary>
     Public Sub New(ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
-        MyBase.New(DataPath, "Connection")
+        MyBase.New("Connection")
+        oConn = OpenDataDatabaseIn(DataPath)
     End Sub
 
     Private Const sConnectionTypeID As String = "(SELECT ConnectionTypeID FROM ConnectionType WHERE InternalName = ?)"
@@ -258,10 +259,6 @@ Public Class ConnectionLineData
         Return GetValue(oConn, "SELECT v.Value FROM PipeTubeValue v JOIN Property p ON p.PropertyID = v.PropertyID WHERE p.ObjectKind = 'Connection' AND p.InternalName = ? AND v.LineID = ?", TableName, LineID)
     End Function
 
-    Public Function GetDesignPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT PropertyDataType FROM Property WHERE ObjectKind = 'Connection' AND IsDesignProperty = 1 AND InternalName = ?", InternalName)
-    End Function
-
     ''' <summary>
     ''' The connection model properties shown in the connection form: PropertyID, InternalName,
     ''' DisplayName, PropertyDataType, UnitCategory.
@@ -279,10 +276,6 @@ Public Class ConnectionLineData
     ''' </summary>
     Public Function GetUnitCategorywithInternalName() As DataTable
         Return GetTable(oConn, "SELECT InternalName, MAX(UnitCategory) AS UnitCategory FROM Property WHERE ObjectKind = 'Connection' GROUP BY InternalName")
-    End Function
-
-    Public Function isDesignProperty(ByVal internalName As String) As Boolean
-        Return GetValue(oConn, "SELECT 1 FROM Property WHERE ObjectKind = 'Connection' AND IsDesignProperty = 1 AND InternalName = ?", internalName) IsNot Nothing
     End Function
 
 End Class

@@ -13,7 +13,8 @@ Public Class ExternalPortData
     ''' Opens (or makes) the data database in DataPath.
     ''' </summary>
     Public Sub New(ByVal DataPath As String, ByVal oUtility As CUtility)
-        MyBase.New(DataPath, "Port")
+        MyBase.New("Port")
+        oConn = OpenDataDatabaseIn(DataPath)
     End Sub
 
     Private Const sPortProperties As String = "FROM Property p WHERE p.ObjectKind = 'Port' AND p.IsDesignProperty = ? AND p.Displayable >= ? ORDER BY p.SortKey, p.PropertyID"

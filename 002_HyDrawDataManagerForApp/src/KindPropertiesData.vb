@@ -2,9 +2,9 @@ Imports System.Data.Odbc
 Imports HyDrawSystem
 
 ''' <summary>
-''' The look-ups that ConnectionLineData and ExternalPortData share over the data database's
-''' property, design-property and display-property tables, each for its own ObjectKind
-''' ('Connection' or 'Port'). Unit names are those of the unit system asked for (1 imperial, else
+''' The look-ups that ComponentData, ConnectionLineData and ExternalPortData share over the data
+''' database's property, design-property and display-property tables, each for its own ObjectKind
+''' ('Component', 'Connection' or 'Port'); each opens the connection itself. Unit names are those of the unit system asked for (1 imperial, else
 ''' metric).
 ''' </summary>
 Public MustInherit Class KindPropertiesData
@@ -16,9 +16,8 @@ Public MustInherit Class KindPropertiesData
     ''' </summary>
     Protected ReadOnly sKind As String
 
-    Protected Sub New(ByVal DataPath As String, ByVal ObjectKind As String)
+    Protected Sub New(ByVal ObjectKind As String)
         sKind = ObjectKind
-        oConn = OpenDataDatabaseIn(DataPath)
     End Sub
 
     ''' <summary>
@@ -69,7 +68,7 @@ Public MustInherit Class KindPropertiesData
         Return PropertyNumber("PropertyID", False, "DisplayName", displayName)
     End Function
 
-    Public Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
+    Public Overridable Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
         Return PropertyText("InternalName", False, "PropertyID", PropertyID)
     End Function
 
@@ -113,11 +112,22 @@ Public MustInherit Class KindPropertiesData
         Return Units(InternalName, True, UnitType)
     End Function
 
+    Public Function GetDesignPropertyDataTypeID(ByVal InternalName As String) As Integer
+        Return PropertyNumber("PropertyDataType", True, "InternalName", InternalName)
+    End Function
+
+    ''' <summary>
+    ''' True when the kind has a design property of that internal name.
+    ''' </summary>
+    Public Function isDesignProperty(ByVal internalName As String) As Boolean
+        Return PropertyValue("1", True, "InternalName", internalName) IsNot Nothing
+    End Function
+
     ''' <summary>
     ''' InternalName and UnitCategory of the kind's (model and design) properties of those names;
     ''' names that are no property have no row.
     ''' </summary>
-    Public Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
+    Public Overridable Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
         Dim oNames() As Object = InternalName.Where(Function(s) s IsNot Nothing).Cast(Of Object).ToArray()
         Return GetTable(oConn, "SELECT InternalName, MAX(UnitCategory) AS UnitCategory FROM Property WHERE ObjectKind = ? AND InternalName IN (" & InList(oNames.Length) & ") GROUP BY InternalName", {CObj(sKind)}.Concat(oNames).ToArray())
     End Function
@@ -149,7 +159,7 @@ Public MustInherit Class KindPropertiesData
     ''' first column), each with its property's InternalName, DisplayName, PropertyDataType and
     ''' UnitCategory.
     ''' </summary>
-    Public Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
+    Public Overridable Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
         Dim iColumn As Integer = If(displayPropID.Columns.Contains("DisplayPropertyID"), displayPropID.Columns("DisplayPropertyID").Ordinal, 0)
         Dim oIDs() As Object = displayPropID.Rows.Cast(Of DataRow).Select(Function(r) r(iColumn)).ToArray()
         Return GetTable(oConn, "SELECT i.*, p.InternalName, p.DisplayName, p.PropertyDataType, p.UnitCategory FROM DisplayPropertyInfo i JOIN Property p ON p.PropertyID = i.PropertyID " &
