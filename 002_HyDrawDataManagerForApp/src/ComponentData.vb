@@ -16,13 +16,10 @@ Imports HyDrawSystem
 Public Class ComponentData
     Inherits KindPropertiesData
 
-
     ''' <summary>
-    ''' True when the data database could not be opened; the message is in ErrorMessage.
+    ''' True when the data database could not be opened.
     ''' </summary>
     Public ReadOnly Property ErrorInDataConnection As Boolean
-
-    Public ReadOnly Property ErrorMessage As String = String.Empty
 
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. A failure to open
@@ -35,7 +32,6 @@ Public Class ComponentData
             oConn = OpenDataDatabaseIn(DataPath)
         Catch ex As Exception When TypeOf ex Is OdbcException OrElse TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
             _ErrorInDataConnection = True
-            _ErrorMessage = ex.Message
         End Try
     End Sub
 
