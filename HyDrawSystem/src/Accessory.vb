@@ -1,13 +1,9 @@
 ''' <summary>
-''' An accessory of a component: its model data, component type and application, and how many.
+''' An accessory of a component: its model data and component type.
 ''' </summary>
 Public Class Accessory
     Public Property ModelData As New ModelData
     Public Property ComponentType As String = String.Empty
-    Public Property Application As String = String.Empty
-    Public Property Quantity As Integer = 1
-    Public Property ItemID As String = String.Empty
-    Public Property NameID As String = String.Empty
 End Class
 
 ''' <summary>
@@ -20,12 +16,6 @@ Public Class Accessories : Implements IEnumerable
     Public Sub Add(ByVal oAccessory As Accessory)
         oList.Add(oAccessory)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return oList.GetEnumerator()

@@ -9,12 +9,6 @@ Public Class Properties : Implements IEnumerable
         oList.Add(oProperty)
     End Sub
 
-    Public ReadOnly Property PropertyCount As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
     ''' <summary>
     ''' The property at a position (from 0).
     ''' </summary>

@@ -5,14 +5,11 @@
 Public Class PropertySpec
 
     ''' <summary>
-    ''' Data type of a property; the values are the data database's PropertyDataType IDs. The
-    ''' files spell the numeric type three ways (Real, RealNumber, eNumber).
+    ''' Data type of a property; the values are the data database's PropertyDataType IDs.
     ''' </summary>
     Public Enum EnumDataType
         Text = 1
         Real = 2
-        RealNumber = 2
-        eNumber = 2
         YesNo = 3
         [Integer] = 4
         Currency = 5

@@ -9,18 +9,6 @@ Public Class Utilities
     Public Enum EnumUnitType
         Metric = 0
         Imperial = 1
-        ImperialUnit = 1
-    End Enum
-
-    ''' <summary>
-    ''' Data type of a custom property (the data database's PropertyDataType IDs).
-    ''' </summary>
-    Public Enum EnumCustomPropertyDataType
-        Text = 1
-        Real = 2
-        YesNo = 3
-        [Integer] = 4
-        Currency = 5
     End Enum
 
 End Class
