@@ -284,10 +284,10 @@ Public Class cCloudLicensingFuntions
 
     ''' <summary>
     ''' Asks the server at ServerURI what it has of the feature, without taking a seat, and keeps the
-    ''' answer: FeatureCount (seats) and FeatureCountAvailable (seats free), or with ReadBorrowLimit
-    ''' only MaxBorrowDays; VendorString gets the server's vendor string. A warning in the answer is
-    ''' shown when ShowWarnings is set, otherwise passed over (IgnoreWarnings tells so) and ResponseM
-    ''' stays Nothing. A failure is thrown to the caller.
+    ''' answer: MaxBorrowDays and, unless ReadBorrowLimit, FeatureCount (seats) and
+    ''' FeatureCountAvailable (seats free); VendorString gets the server's vendor string. ResponseM
+    ''' gets an answer without a warning; a warning is shown when ShowWarnings is set, otherwise
+    ''' passed over (IgnoreWarnings tells so). A failure is thrown to the caller.
     ''' </summary>
     Public Sub SendCapabilityRequestForPreview(ByVal ServerURI As String, ByVal oLicensing As ILicensing, ByVal FeatureName As String, ByVal FeatureVersion As String, ByRef VendorString As String, ByVal ReadBorrowLimit As Boolean, ByVal ShowWarnings As Boolean, ByRef IgnoreWarnings As Boolean)
         If oLicensing Is Nothing Then Throw New InvalidOperationException(emptyIdentity)

@@ -17,8 +17,8 @@ Partial Public Class CUtility
     End Property
 
     ''' <summary>
-    ''' Folder of the subsystem library (its MenuData database and Symbols folder). Setting
-    ''' "SubSystemDataPath"; default ProgramFolder\SubSystems.
+    ''' Folder of the sub-systems database (SubSystems.db) and of the subsystem library (its MenuData
+    ''' and Symbols folders). Setting "SubSystemDataPath"; default ProgramFolder\SubSystems.
     ''' </summary>
     Public ReadOnly Property SubSystemDataPath As String
         Get

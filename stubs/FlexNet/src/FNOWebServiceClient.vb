@@ -14,13 +14,12 @@ Namespace FNOWebServiceClient
     Public Class FNOWebService
 
         ''' <summary>
-        ''' The service's answer to every request; throwOnError raises it instead of returning it.
+        ''' The service's answer to every request, put in errorMessage; throwOnError raises it too.
         ''' </summary>
-        Private Shared Function Refuse(ByVal activationId As String, ByRef errorMessage As String, ByVal throwOnError As Boolean) As String
+        Private Shared Sub Refuse(ByVal activationId As String, ByRef errorMessage As String, ByVal throwOnError As Boolean)
             errorMessage = String.Format("The entitlement service refused the request for activation ID '{0}'.", activationId)
             If throwOnError Then Throw New System.Net.WebException(errorMessage)
-            Return errorMessage
-        End Function
+        End Sub
 
         ''' <summary>
         ''' The expiry of an activation ID; Nothing with the service's error.
