@@ -111,7 +111,7 @@ Public Class HyDrawGenData
     ''' system the database keeps its values in).
     ''' </summary>
     Public Function GetUnitCategoryWithUnitSetting() As DataTable
-        Return GetTable(oConn, CategoryColumns & "ORDER BY UnitCategoryID")
+        Return GetUnitCategories()
     End Function
 
     ''' <summary>
@@ -214,7 +214,7 @@ Public Class HyDrawGenData
     ''' Every unit with its precision (same columns as Units).
     ''' </summary>
     Public Function GetUnitWithUnitPrecision() As DataTable
-        Return GetTable(oConn, UnitColumns & "ORDER BY u.UnitID")
+        Return Units()
     End Function
 
     ''' <summary>
