@@ -5,11 +5,14 @@
 Public Class PropertySpec
 
     ''' <summary>
-    ''' Data type of a property; the values are the data database's PropertyDataType IDs.
+    ''' Data type of a property; the values are the data database's PropertyDataType IDs. The
+    ''' files spell the numeric type three ways (Real, RealNumber, eNumber).
     ''' </summary>
     Public Enum EnumDataType
         Text = 1
         Real = 2
+        RealNumber = 2
+        eNumber = 2
         YesNo = 3
         [Integer] = 4
         Currency = 5

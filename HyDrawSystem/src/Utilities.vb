@@ -9,6 +9,7 @@ Public Class Utilities
     Public Enum EnumUnitType
         Metric = 0
         Imperial = 1
+        ImperialUnit = 1
     End Enum
 
 End Class
