@@ -92,8 +92,7 @@ CREATE TABLE Cavity (
     DefinedBy TEXT NOT NULL DEFAULT ''
 );
 
--- Data upgrades already made on this database (e.g. '7.0.0', 'CAD2018', 'CAD2019').
+-- Data upgrades already made on this database ('CAD2018', 'CAD2019').
 CREATE TABLE DataMigration (
-    Version TEXT PRIMARY KEY,
-    MigratedOn TEXT NOT NULL DEFAULT (datetime('now'))
+    Version TEXT PRIMARY KEY
 );
