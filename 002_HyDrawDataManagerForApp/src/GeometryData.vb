@@ -8,7 +8,6 @@ Imports HyDrawCAD2022_Utility
 Public Class GeometryData
     Inherits OdbcDataManager
 
-
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. The utility
     ''' object and the last argument (0 from every caller) are taken as the callers pass them.

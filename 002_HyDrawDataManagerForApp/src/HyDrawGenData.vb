@@ -10,7 +10,6 @@ Imports HyDrawSystem
 Public Class HyDrawGenData
     Inherits OdbcDataManager
 
-
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. The utility
     ''' object and the last argument (0 from every caller) are taken as the callers pass them.

@@ -4,12 +4,11 @@ Imports HyDrawSystem
 ''' <summary>
 ''' The look-ups that ComponentData, ConnectionLineData and ExternalPortData share over the data
 ''' database's property, design-property and display-property tables, each for its own ObjectKind
-''' ('Component', 'Connection' or 'Port'); each opens the connection itself. Unit names are those of the unit system asked for (1 imperial, else
-''' metric).
+''' ('Component', 'Connection' or 'Port'); each opens the connection itself. Unit names are those
+''' of the unit system asked for (1 imperial, else metric).
 ''' </summary>
 Public MustInherit Class KindPropertiesData
     Inherits OdbcDataManager
-
 
     ''' <summary>
     ''' The ObjectKind of the property rows this class works on.

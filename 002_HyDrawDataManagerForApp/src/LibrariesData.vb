@@ -16,7 +16,6 @@ Public Class LibrariesData
     ''' </summary>
     Public Shared IsDisplayOrderChecked As Boolean = False
 
-
     ''' <summary>
     ''' Opens (or makes) the library's menu database at libraryPath and attaches the data database
     ''' under DataPath. The last argument is the caller's mode and is not used here.

@@ -12,7 +12,6 @@ Imports HyDrawSystem
 Public Class SubSystemsData
     Inherits OdbcDataManager
 
-
     ''' <summary>
     ''' The base query of the sub-system lists: one row a sub-system with its mandatory properties.
     ''' </summary>
