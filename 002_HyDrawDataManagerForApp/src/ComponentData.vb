@@ -211,6 +211,20 @@ Public Class ComponentData
     End Function
 
     ''' <summary>
+    ''' The filter of a model search: application, component types, manufacturers, the start of a
+    ''' code column and the property criteria.
+    ''' </summary>
+    Private Shared Function SearchFilter(ByVal ApplicationID As Integer, ByVal ComponentTypeIds As IEnumerable(Of Integer), ByVal manufacturers As String(), ByVal sColumn As String, ByVal sText As String, ByVal SearchCriteria As String(), ByVal SearchCondition As String()) As ModelFilter
+        Dim oFilter As New ModelFilter
+        oFilter.Application(ApplicationID)
+        oFilter.ComponentTypes(ComponentTypeIds)
+        oFilter.Manufacturers(manufacturers)
+        oFilter.StartsWith(sColumn, sText)
+        oFilter.Criteria(SearchCriteria, SearchCondition)
+        Return oFilter
+    End Function
+
+    ''' <summary>
     ''' The models of a component type (given as ID or name) in an application, with optional
     ''' manufacturer, model code (exact with bExactModelCode, else its start), model family and
     ''' part number.
@@ -273,13 +287,8 @@ Public Class ComponentData
     ''' follows as last column ComponentTypeId.
     ''' </summary>
     Public Function GetAcessoryList(ByVal ApplicationID As Integer, ByVal compTypeId As Integer, ByVal modelCode As String, ByVal manufacurer As String, ByVal SearchCriteria As String(), ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
+        Dim oFilter As ModelFilter = SearchFilter(ApplicationID, {compTypeId}, {manufacurer}, "m.ModelCode", modelCode, SearchCriteria, SearchCondition)
         oFilter.Add("ct.IsAccessory")
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({compTypeId})
-        oFilter.Manufacturers({manufacurer})
-        oFilter.StartsWith("m.ModelCode", modelCode)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter, True)
     End Function
 
@@ -328,13 +337,7 @@ Public Class ComponentData
     ''' that match the search criteria.
     ''' </summary>
     Public Function GetModelsLinkedByModelFamily(ByVal ComponentTypeIds As Integer(), ByVal manufacturer As String(), ByVal BaseModel As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes(ComponentTypeIds)
-        oFilter.Manufacturers(manufacturer)
-        oFilter.StartsWith("m.BaseModel", BaseModel)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
-        Return ModelTable(oFilter)
+        Return ModelTable(SearchFilter(ApplicationID, ComponentTypeIds, manufacturer, "m.BaseModel", BaseModel, SearchCriteria, SearchCondition))
     End Function
 
     Public Function GetModelsLinkedByModelFamily(ByVal ComponentTypeIds As Integer(), ByVal manufacturer As String, ByVal BaseModel As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
@@ -346,13 +349,7 @@ Public Class ComponentData
     ''' and that match the search criteria.
     ''' </summary>
     Public Function GetModelsLinkedByPartNumber(ByVal ComponentTypeId As Integer, ByVal manufacturer As String, ByVal PartNumber As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({ComponentTypeId})
-        oFilter.Manufacturers({manufacturer})
-        oFilter.StartsWith("m.PartNumber", PartNumber)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
-        Return ModelTable(oFilter)
+        Return ModelTable(SearchFilter(ApplicationID, {ComponentTypeId}, {manufacturer}, "m.PartNumber", PartNumber, SearchCriteria, SearchCondition))
     End Function
 
     ''' <summary>
@@ -373,13 +370,7 @@ Public Class ComponentData
         Dim oTable As DataTable = Nothing
         SearchBy = String.Empty
         For Each sColumn As String In {"ModelCode", "BaseModel", "PartNumber"}
-            Dim oFilter As New ModelFilter
-            oFilter.Application(ApplicationID)
-            oFilter.ComponentTypes(ComponentTypeIds)
-            oFilter.Manufacturers(manufacturers)
-            oFilter.StartsWith("m." & sColumn, sText)
-            oFilter.Criteria(SearchCriteria, SearchCondition)
-            oTable = ModelTable(oFilter)
+            oTable = ModelTable(SearchFilter(ApplicationID, ComponentTypeIds, manufacturers, "m." & sColumn, sText, SearchCriteria, SearchCondition))
             If oTable.Rows.Count > 0 Then
                 SearchBy = sColumn
                 Exit For
@@ -406,13 +397,8 @@ Public Class ComponentData
     ''' column.
     ''' </summary>
     Public Function GetAccessories(ByVal ComponentTypeId As Integer, ByVal manufacturer As String(), ByVal ModelCode As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String(), ByVal AsComponent As Boolean, ByVal ByModelCode As Boolean) As DataTable
-        Dim oFilter As New ModelFilter
+        Dim oFilter As ModelFilter = SearchFilter(ApplicationID, {ComponentTypeId}, manufacturer, If(ByModelCode, "m.ModelCode", "m.PartNumber"), ModelCode, SearchCriteria, SearchCondition)
         If Not AsComponent Then oFilter.Add("ct.IsAccessory")
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({ComponentTypeId})
-        oFilter.Manufacturers(manufacturer)
-        oFilter.StartsWith(If(ByModelCode, "m.ModelCode", "m.PartNumber"), ModelCode)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter, True)
     End Function
 
