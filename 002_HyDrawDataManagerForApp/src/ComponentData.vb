@@ -687,13 +687,9 @@ Public Class ComponentData
     ''' filled in, so isItalian changes nothing here.
     ''' </summary>
     Public Function SelectPumpMotorAdaptor(ByVal manufacturers As String(), ByVal modelCodeorpartnumber As String, ByVal FTFLength As Double, ByVal Framesize As String, ByVal pumpmount As String, ByVal SearchCriteria As String(), ByVal SearchCondition As String(), ByVal IsModelCodeSearch As Boolean, ByVal appid As Integer, ByVal isItalian As Boolean) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(appid)
-        oFilter.Manufacturers(manufacturers)
-        oFilter.StartsWith(If(IsModelCodeSearch, "m.ModelCode", "m.PartNumber"), modelCodeorpartnumber)
+        Dim oFilter As ModelFilter = SearchFilter(appid, Nothing, manufacturers, If(IsModelCodeSearch, "m.ModelCode", "m.PartNumber"), modelCodeorpartnumber, SearchCriteria, SearchCondition)
         oFilter.Add("EXISTS (SELECT 1 FROM ModelPropertyValue v3 JOIN Property p3 ON p3.PropertyID = v3.PropertyID WHERE v3.ModelCodeID = m.ModelCodeID AND p3.InternalName = 'PumpMount')")
         oFilter.Criteria({"PumpMount", If(pumpmount, ""), "", "FrameSize", If(Framesize, ""), "", "Length", If(FTFLength > 0, FTFLength.ToString(CultureInfo.InvariantCulture), ""), ""}, {"=", "=", "="})
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter)
     End Function
 
