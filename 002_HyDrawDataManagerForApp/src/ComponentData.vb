@@ -13,19 +13,13 @@ Imports HyDrawSystem
 ''' BaseModel, PartNumber, ComponentType, one column per model property (named by its internal
 ''' name) and DataSheet last.
 ''' </summary>
-Public Class ComponentData : Implements IDisposable
+Public Class ComponentData
+    Inherits KindPropertiesData
 
     ''' <summary>
-    ''' The open connection to the data database in DataPath; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
-
-    ''' <summary>
-    ''' True when the data database could not be opened; the message is in ErrorMessage.
+    ''' True when the data database could not be opened.
     ''' </summary>
     Public ReadOnly Property ErrorInDataConnection As Boolean
-
-    Public ReadOnly Property ErrorMessage As String = String.Empty
 
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. A failure to open
@@ -33,11 +27,11 @@ Public Class ComponentData : Implements IDisposable
     ''' last argument (0 from every caller) are taken as the callers pass them.
     ''' </summary>
     Public Sub New(ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iOption As Integer)
+        MyBase.New("Component")
         Try
             oConn = OpenDataDatabaseIn(DataPath)
         Catch ex As Exception When TypeOf ex Is OdbcException OrElse TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
             _ErrorInDataConnection = True
-            _ErrorMessage = ex.Message
         End Try
     End Sub
 
@@ -217,6 +211,20 @@ Public Class ComponentData : Implements IDisposable
     End Function
 
     ''' <summary>
+    ''' The filter of a model search: application, component types, manufacturers, the start of a
+    ''' code column and the property criteria.
+    ''' </summary>
+    Private Shared Function SearchFilter(ByVal ApplicationID As Integer, ByVal ComponentTypeIds As IEnumerable(Of Integer), ByVal manufacturers As String(), ByVal sColumn As String, ByVal sText As String, ByVal SearchCriteria As String(), ByVal SearchCondition As String()) As ModelFilter
+        Dim oFilter As New ModelFilter
+        oFilter.Application(ApplicationID)
+        oFilter.ComponentTypes(ComponentTypeIds)
+        oFilter.Manufacturers(manufacturers)
+        oFilter.StartsWith(sColumn, sText)
+        oFilter.Criteria(SearchCriteria, SearchCondition)
+        Return oFilter
+    End Function
+
+    ''' <summary>
     ''' The models of a component type (given as ID or name) in an application, with optional
     ''' manufacturer, model code (exact with bExactModelCode, else its start), model family and
     ''' part number.
@@ -279,13 +287,8 @@ Public Class ComponentData : Implements IDisposable
     ''' follows as last column ComponentTypeId.
     ''' </summary>
     Public Function GetAcessoryList(ByVal ApplicationID As Integer, ByVal compTypeId As Integer, ByVal modelCode As String, ByVal manufacurer As String, ByVal SearchCriteria As String(), ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
+        Dim oFilter As ModelFilter = SearchFilter(ApplicationID, {compTypeId}, {manufacurer}, "m.ModelCode", modelCode, SearchCriteria, SearchCondition)
         oFilter.Add("ct.IsAccessory")
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({compTypeId})
-        oFilter.Manufacturers({manufacurer})
-        oFilter.StartsWith("m.ModelCode", modelCode)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter, True)
     End Function
 
@@ -334,13 +337,7 @@ Public Class ComponentData : Implements IDisposable
     ''' that match the search criteria.
     ''' </summary>
     Public Function GetModelsLinkedByModelFamily(ByVal ComponentTypeIds As Integer(), ByVal manufacturer As String(), ByVal BaseModel As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes(ComponentTypeIds)
-        oFilter.Manufacturers(manufacturer)
-        oFilter.StartsWith("m.BaseModel", BaseModel)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
-        Return ModelTable(oFilter)
+        Return ModelTable(SearchFilter(ApplicationID, ComponentTypeIds, manufacturer, "m.BaseModel", BaseModel, SearchCriteria, SearchCondition))
     End Function
 
     Public Function GetModelsLinkedByModelFamily(ByVal ComponentTypeIds As Integer(), ByVal manufacturer As String, ByVal BaseModel As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
@@ -352,13 +349,7 @@ Public Class ComponentData : Implements IDisposable
     ''' and that match the search criteria.
     ''' </summary>
     Public Function GetModelsLinkedByPartNumber(ByVal ComponentTypeId As Integer, ByVal manufacturer As String, ByVal PartNumber As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String()) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({ComponentTypeId})
-        oFilter.Manufacturers({manufacturer})
-        oFilter.StartsWith("m.PartNumber", PartNumber)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
-        Return ModelTable(oFilter)
+        Return ModelTable(SearchFilter(ApplicationID, {ComponentTypeId}, {manufacturer}, "m.PartNumber", PartNumber, SearchCriteria, SearchCondition))
     End Function
 
     ''' <summary>
@@ -379,13 +370,7 @@ Public Class ComponentData : Implements IDisposable
         Dim oTable As DataTable = Nothing
         SearchBy = String.Empty
         For Each sColumn As String In {"ModelCode", "BaseModel", "PartNumber"}
-            Dim oFilter As New ModelFilter
-            oFilter.Application(ApplicationID)
-            oFilter.ComponentTypes(ComponentTypeIds)
-            oFilter.Manufacturers(manufacturers)
-            oFilter.StartsWith("m." & sColumn, sText)
-            oFilter.Criteria(SearchCriteria, SearchCondition)
-            oTable = ModelTable(oFilter)
+            oTable = ModelTable(SearchFilter(ApplicationID, ComponentTypeIds, manufacturers, "m." & sColumn, sText, SearchCriteria, SearchCondition))
             If oTable.Rows.Count > 0 Then
                 SearchBy = sColumn
                 Exit For
@@ -412,13 +397,8 @@ Public Class ComponentData : Implements IDisposable
     ''' column.
     ''' </summary>
     Public Function GetAccessories(ByVal ComponentTypeId As Integer, ByVal manufacturer As String(), ByVal ModelCode As String, ByVal SearchCriteria As String(), ByVal ApplicationID As Integer, ByVal UnitType As Utilities.EnumUnitType, ByVal SearchCondition As String(), ByVal AsComponent As Boolean, ByVal ByModelCode As Boolean) As DataTable
-        Dim oFilter As New ModelFilter
+        Dim oFilter As ModelFilter = SearchFilter(ApplicationID, {ComponentTypeId}, manufacturer, If(ByModelCode, "m.ModelCode", "m.PartNumber"), ModelCode, SearchCriteria, SearchCondition)
         If Not AsComponent Then oFilter.Add("ct.IsAccessory")
-        oFilter.Application(ApplicationID)
-        oFilter.ComponentTypes({ComponentTypeId})
-        oFilter.Manufacturers(manufacturer)
-        oFilter.StartsWith(If(ByModelCode, "m.ModelCode", "m.PartNumber"), ModelCode)
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter, True)
     End Function
 
@@ -707,13 +687,9 @@ Public Class ComponentData : Implements IDisposable
     ''' filled in, so isItalian changes nothing here.
     ''' </summary>
     Public Function SelectPumpMotorAdaptor(ByVal manufacturers As String(), ByVal modelCodeorpartnumber As String, ByVal FTFLength As Double, ByVal Framesize As String, ByVal pumpmount As String, ByVal SearchCriteria As String(), ByVal SearchCondition As String(), ByVal IsModelCodeSearch As Boolean, ByVal appid As Integer, ByVal isItalian As Boolean) As DataTable
-        Dim oFilter As New ModelFilter
-        oFilter.Application(appid)
-        oFilter.Manufacturers(manufacturers)
-        oFilter.StartsWith(If(IsModelCodeSearch, "m.ModelCode", "m.PartNumber"), modelCodeorpartnumber)
+        Dim oFilter As ModelFilter = SearchFilter(appid, Nothing, manufacturers, If(IsModelCodeSearch, "m.ModelCode", "m.PartNumber"), modelCodeorpartnumber, SearchCriteria, SearchCondition)
         oFilter.Add("EXISTS (SELECT 1 FROM ModelPropertyValue v3 JOIN Property p3 ON p3.PropertyID = v3.PropertyID WHERE v3.ModelCodeID = m.ModelCodeID AND p3.InternalName = 'PumpMount')")
         oFilter.Criteria({"PumpMount", If(pumpmount, ""), "", "FrameSize", If(Framesize, ""), "", "Length", If(FTFLength > 0, FTFLength.ToString(CultureInfo.InvariantCulture), ""), ""}, {"=", "=", "="})
-        oFilter.Criteria(SearchCriteria, SearchCondition)
         Return ModelTable(oFilter)
     End Function
 
@@ -874,67 +850,18 @@ Public Class ComponentData : Implements IDisposable
         Return GetValue(oConn, "SELECT " & sColumn & " FROM Property p WHERE " & sKind & " AND p.InternalName = ?", InternalName)
     End Function
 
-    ''' <summary>
-    ''' The display name (unit text) of the default unit, in that unit system, of a unit category.
-    ''' </summary>
-    Private Function CategoryUnit(ByVal UnitCategoryID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return GetText(oConn, "SELECT u.DisplayName FROM UnitCategory c JOIN Unit u ON u.UnitID = CASE WHEN ? = ? THEN c.UnitIDImperial ELSE c.UnitIDMetric END WHERE c.UnitCategoryID = ?",
-                       CInt(UnitType), CInt(Utilities.EnumUnitType.Imperial), UnitCategoryID)
-    End Function
-
-    ''' <summary>
-    ''' The unit text of a model property in that unit system (empty when it has none).
-    ''' </summary>
-    Public Function GetPropertyUnits(ByVal InternalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return CategoryUnit(GetPropertyUnitCategoryID(InternalName), UnitType)
-    End Function
-
-    Public Function GetDesignPropertyUnits(ByVal InternalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
-        Return CategoryUnit(GetDesignPropertyUnitCategoryID(InternalName), UnitType)
-    End Function
-
-    Public Function GetPropertyUnitCategoryID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.UnitCategory FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    Public Function GetPropertyUnitCategoryID(ByVal PropertyID As Integer) As Integer
+    Public Overloads Function GetPropertyUnitCategoryID(ByVal PropertyID As Integer) As Integer
         Return GetInteger(oConn, "SELECT UnitCategory FROM Property WHERE PropertyID = ?", PropertyID)
-    End Function
-
-    Public Function GetDesignPropertyUnitCategoryID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.UnitCategory FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", InternalName)
     End Function
 
     ''' <summary>
     ''' The unit categories of the named component properties (model properties first): one row
     ''' per known name, InternalName, UnitCategory, DisplayName.
     ''' </summary>
-    Public Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
+    Public Overrides Function GetPropertyUnitCategoryIDFromInternalName(ByVal InternalName() As String) As DataTable
         Dim oNames As Object() = If(InternalName, New String() {}).Where(Function(n) n IsNot Nothing).Distinct().Select(Function(n) CObj(n)).ToArray()
         Return GetTable(oConn, "SELECT p.InternalName, p.UnitCategory, p.DisplayName FROM Property p WHERE p.ObjectKind = 'Component' AND p.InternalName IN (" & InList(oNames.Length) & ") " &
                         "AND NOT EXISTS (SELECT 1 FROM Property q WHERE q.ObjectKind = 'Component' AND q.InternalName = p.InternalName AND q.IsDesignProperty < p.IsDesignProperty)" & PropertyOrder, oNames)
-    End Function
-
-    ''' <summary>
-    ''' The same for up to three names (as a display format names them).
-    ''' </summary>
-    Public Function GetUnitCategorywithInternalNameForDisplayFormat(ByVal prop1 As String, ByVal prop2 As String, ByVal prop3 As String) As DataTable
-        Return GetPropertyUnitCategoryIDFromInternalName({prop1, prop2, prop3})
-    End Function
-
-    Public Function GetPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyDataType FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    Public Function GetDesignPropertyDataTypeID(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyDataType FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", InternalName)
-    End Function
-
-    ''' <summary>
-    ''' True when the component property of that internal name is a design property.
-    ''' </summary>
-    Public Function isDesignProperty(ByVal internalName As String) As Boolean
-        Return GetFlag(oConn, "SELECT COUNT(*) FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", internalName)
     End Function
 
     Public Function IsPropertyCurencyType(ByVal InternalName As String) As Boolean
@@ -955,27 +882,16 @@ Public Class ComponentData : Implements IDisposable
     ''' <summary>
     ''' The display name of a model property (the callers add the unit).
     ''' </summary>
-    Public Function GetPropertyDisplayname(ByVal internalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
+    Public Overloads Function GetPropertyDisplayname(ByVal internalName As String, ByVal UnitType As Utilities.EnumUnitType) As String
         Return GetPropertyDisplayname(internalName)
     End Function
 
-    Public Function GetPropertyDisplayname(ByVal internalName As String) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & ModelProperty & " AND p.InternalName = ?", internalName)
-    End Function
-
-    Public Function GetPropertyDisplayname(ByVal propertyID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
+    Public Overloads Function GetPropertyDisplayname(ByVal propertyID As Integer, ByVal UnitType As Utilities.EnumUnitType) As String
         Return GetText(oConn, "SELECT DisplayName FROM Property WHERE PropertyID = ?", propertyID)
     End Function
 
-    Public Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
+    Public Overrides Function GetPropertyInternalName(ByVal PropertyID As Integer) As String
         Return GetText(oConn, "SELECT InternalName FROM Property WHERE PropertyID = ?", PropertyID)
-    End Function
-
-    ''' <summary>
-    ''' The ID of the model property of that display name.
-    ''' </summary>
-    Public Function GetPropertyID(ByVal displayName As String) As Integer
-        Return GetInteger(oConn, "SELECT p.PropertyID FROM Property p WHERE " & ModelProperty & " AND p.DisplayName = ?", displayName)
     End Function
 
     ''' <summary>
@@ -1004,22 +920,6 @@ Public Class ComponentData : Implements IDisposable
     Public Function GetDesignPropLinkedModelPropertyID(ByVal DesignPropInternalName As String) As Integer
         Dim oValue As Object = PropertyValue("p.LinkedModelPropertyID", DesignProperty, DesignPropInternalName)
         Return If(oValue Is Nothing, 0, CInt(oValue))
-    End Function
-
-    Public Function GetDesignPropertyDisplayName(ByVal PropID As Integer) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & DesignProperty & " AND p.PropertyID = ?", PropID)
-    End Function
-
-    Public Function GetDesignPropertyDisplayName(ByVal OInternalName As String) As String
-        Return GetText(oConn, "SELECT p.DisplayName FROM Property p WHERE " & DesignProperty & " AND p.InternalName = ?", OInternalName)
-    End Function
-
-    Public Function GetDesignPropertyInternalName(ByVal displayName As String) As String
-        Return GetText(oConn, "SELECT p.InternalName FROM Property p WHERE " & DesignProperty & " AND p.DisplayName = ?", displayName)
-    End Function
-
-    Public Function GetDesignPropertyInternalName(ByVal PropID As Integer) As String
-        Return GetText(oConn, "SELECT p.InternalName FROM Property p WHERE " & DesignProperty & " AND p.PropertyID = ?", PropID)
     End Function
 
     ''' <summary>
@@ -1394,15 +1294,6 @@ Public Class ComponentData : Implements IDisposable
 
 #Region "Display properties"
 
-    Private Const DisplayColumns As String = "SELECT d.DisplayPropertyID, d.InternalName, d.DisplayName FROM DisplayProperty d "
-
-    ''' <summary>
-    ''' Every display property of components: DisplayPropertyID, InternalName, DisplayName.
-    ''' </summary>
-    Public Function GetDisplayProperties() As DataTable
-        Return GetTable(oConn, DisplayColumns & "WHERE d.ObjectKind = 'Component' ORDER BY d.DisplayName")
-    End Function
-
     ''' <summary>
     ''' The display properties of a component type, with IsVisible.
     ''' </summary>
@@ -1417,10 +1308,6 @@ Public Class ComponentData : Implements IDisposable
 
     Public Function GetDisplayPropertyID(ByVal displayName As String) As Integer
         Return GetInteger(oConn, "SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = 'Component' AND DisplayName = ?", displayName)
-    End Function
-
-    Public Function GetDisplayPropertyIDByInternalName(ByVal InternalName As String) As Integer
-        Return GetInteger(oConn, "SELECT DisplayPropertyID FROM DisplayProperty WHERE ObjectKind = 'Component' AND InternalName = ?", InternalName)
     End Function
 
     Public Function GetDisplayPropertyInternalName(ByVal displayName As String) As String
@@ -1508,19 +1395,11 @@ Public Class ComponentData : Implements IDisposable
     Private Const InfoColumns As String = "SELECT i.DisplayPropertyID, i.PropertyIndex, i.PropertyID, i.IsDesignProperty, i.Prefix, i.Suffix, i.ShowUnit"
 
     ''' <summary>
-    ''' The parts of a display property's text in order: DisplayPropertyID, PropertyIndex,
-    ''' PropertyID, IsDesignProperty, Prefix, Suffix, ShowUnit.
-    ''' </summary>
-    Public Function GetDisplayPropertyInfo(ByVal displayPropID As Integer) As DataTable
-        Return GetTable(oConn, InfoColumns & " FROM DisplayPropertyInfo i WHERE i.DisplayPropertyID = ? ORDER BY i.PropertyIndex", displayPropID)
-    End Function
-
-    ''' <summary>
     ''' The parts of the display properties whose IDs are in the table (its column
     ''' DisplayPropertyID, else the first), each with its property's InternalName, DisplayName
     ''' (as PropertyName), UnitCategory and PropertyDataType.
     ''' </summary>
-    Public Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
+    Public Overrides Function GetDisplayPropertyInfoWithPropDetails(ByVal displayPropID As DataTable) As DataTable
         Dim oIDs As New List(Of Object)
         If displayPropID IsNot Nothing AndAlso displayPropID.Columns.Count > 0 Then
             Dim iColumn As Integer = If(displayPropID.Columns.Contains("DisplayPropertyID"), displayPropID.Columns.IndexOf("DisplayPropertyID"), 0)
@@ -1583,16 +1462,5 @@ Public Class ComponentData : Implements IDisposable
     End Function
 
 #End Region
-
-    ''' <summary>
-    ''' Closes the connection.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class

@@ -7,12 +7,8 @@ Imports HyDrawSystem
 ''' conversion factors, and the connection properties. Values are returned as stored; the callers
 ''' convert between unit systems.
 ''' </summary>
-Public Class HyDrawGenData : Implements IDisposable
-
-    ''' <summary>
-    ''' The open connection to the data database in DataPath; Dispose closes it.
-    ''' </summary>
-    Private oConn As OdbcConnection
+Public Class HyDrawGenData
+    Inherits OdbcDataManager
 
     ''' <summary>
     ''' Opens (and on first use makes) the data database in the folder DataPath. The utility
@@ -114,7 +110,7 @@ Public Class HyDrawGenData : Implements IDisposable
     ''' system the database keeps its values in).
     ''' </summary>
     Public Function GetUnitCategoryWithUnitSetting() As DataTable
-        Return GetTable(oConn, CategoryColumns & "ORDER BY UnitCategoryID")
+        Return GetUnitCategories()
     End Function
 
     ''' <summary>
@@ -217,7 +213,7 @@ Public Class HyDrawGenData : Implements IDisposable
     ''' Every unit with its precision (same columns as Units).
     ''' </summary>
     Public Function GetUnitWithUnitPrecision() As DataTable
-        Return GetTable(oConn, UnitColumns & "ORDER BY u.UnitID")
+        Return Units()
     End Function
 
     ''' <summary>
@@ -348,16 +344,5 @@ Public Class HyDrawGenData : Implements IDisposable
     End Sub
 
 #End Region
-
-    ''' <summary>
-    ''' Closes the connection.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If oConn IsNot Nothing Then
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-        End If
-    End Sub
 
 End Class
