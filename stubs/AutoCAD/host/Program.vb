@@ -2,7 +2,8 @@
 ' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
 ' extension application or command methods, registers their commands and initialises them, then runs
 ' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
-' command read their answers from the following lines. Host commands: QUIT and SAVEAS.
+' command read their answers from the following lines. Host commands: QUIT, SAVEAS and the editing
+' commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT).
 '
 ' Usage: acad.exe [plug-in folder] [drawing file]   (default folder: ../plugins next to this program)
 
@@ -244,6 +245,9 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
+            Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT"
+                Dim sHost = sName.ToUpperInvariant()
+                RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc))
             Case Else
                 Dim oEntry As CommandEntry = Nothing
                 If Not moCommands.TryGetValue(sName, oEntry) Then
@@ -280,7 +284,8 @@ Friend NotInheritable Class Session
             Try
                 oBody()
             Catch ex As System.Exception
-                Console.WriteLine("; error: " & Inner(ex).Message)
+                ' A prompt answered with ^C has already said *Cancel*.
+                If Not TypeOf ex Is OperationCanceledException Then Console.WriteLine("; error: " & Inner(ex).Message)
                 oDoc.RaiseCommandCancelled(sName)
                 Return
             End Try

@@ -402,11 +402,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim t = m * BlockTransform * Matrix3d.Displacement(Point3d.Origin.GetVectorTo(oOrigin))
             Dim x = t.ApplyVector(New Vector3d(1, 0, 0)), y = t.ApplyVector(New Vector3d(0, 1, 0)), z = t.ApplyVector(New Vector3d(0, 0, 1))
             mPosition = t.ApplyPoint(Point3d.Origin)
-            mRotation = Math.Atan2(x.Y, x.X)
-            Dim det = x.X * y.Y - x.Y * y.X
-            mScale = New Scale3d(x.Length, Math.Sign(If(det = 0, 1, det)) * y.Length, z.Length)
+            ' As the host: a mirrored reference has a negative X scale, its rotation turns the
+            ' negated X axis, and rotations lie in [0, 2pi).
+            Dim sx = If(x.X * y.Y - x.Y * y.X < 0, -1, 1)
+            mRotation = Angle(x.X * sx, x.Y * sx)
+            mScale = New Scale3d(sx * x.Length, y.Length, z.Length)
             MoveAttributes(m)
         End Sub
+
+        ''' <summary>The direction's angle in [0, 2pi); a hair from 0 or 2pi is 0.</summary>
+        Friend Shared Function Angle(ByVal dx As Double, ByVal dy As Double) As Double
+            Dim a = Math.Atan2(dy, dx)
+            If a < 0 Then a += 2 * Math.PI
+            Return If(a < 0.000000000001 OrElse 2 * Math.PI - a < 0.000000000001, 0, a)
+        End Function
 
         ''' <summary>Copies of the block's entities placed by the reference, in no database.</summary>
         Public Overrides Sub Explode(ByVal entitySet As DBObjectCollection)

@@ -346,18 +346,28 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ' ---- cloning ----
 
         ''' <summary>Copies an object (and what it owns) into this database under the owner; ids it refers to are mapped.</summary>
-        Friend Function CloneIn(ByVal src As DBObject, ByVal ownerId As ObjectId, ByVal map As IdMapping) As DBObject
+        Friend Function CloneIn(ByVal src As DBObject, ByVal ownerId As ObjectId, ByVal map As IdMapping, Optional ByVal oNew As List(Of DBObject) = Nothing) As DBObject
+            Dim bTop = oNew Is Nothing
+            If bTop Then oNew = New List(Of DBObject)
             Dim oState = src.WriteState()
             Dim oCopy = CType(Activator.CreateInstance(src.GetType(), True), DBObject)
             AddObject(oCopy, ownerId, False)
+            oNew.Add(oCopy)
             map.Add(New IdPair(src.ObjectId, oCopy.ObjectId))
             For Each oId In src.OwnedIds().ToList()
-                If Not oId.IsNull AndAlso Not oId.IsErased AndAlso Not map.Contains(oId) Then CloneIn(oId.Target, oCopy.ObjectId, map)
+                If Not oId.IsNull AndAlso Not oId.IsErased AndAlso Not map.Contains(oId) Then CloneIn(oId.Target, oCopy.ObjectId, map, oNew)
             Next
             oCopy.ReadState(oState, New DwgXml.Reader(Me, map, src.Database))
             oCopy.mExtDictId = If(src.mExtDictId.IsNull OrElse Not map.Contains(src.mExtDictId), ObjectId.Null, map(src.mExtDictId).Value)
-            oCopy.CloseOpen()
-            RaiseEvent ObjectAppended(Me, New ObjectEventArgs(oCopy))
+            If bTop Then
+                ' As the host: each copy is announced as appended (an owner before what it owns), then closed (modified).
+                For Each o In oNew
+                    RaiseEvent ObjectAppended(Me, New ObjectEventArgs(o))
+                Next
+                For Each o In oNew
+                    o.CloseOpen()
+                Next
+            End If
             Return oCopy
         End Function
 
