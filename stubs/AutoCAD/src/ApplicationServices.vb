@@ -373,10 +373,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End If
         End Sub
 
-        ''' <summary>Opens a drawing file of the stand-in's format as a new active document.</summary>
+        ''' <summary>Opens a drawing file of the stand-in's format (DWG or DXF) as a new active document.</summary>
         Public Function Open(ByVal fileName As String, ByVal forReadOnly As Boolean) As Document
             Dim oDb As New Database(False, False)
-            oDb.ReadDwgFile(fileName, IO.FileShare.Read, True, "")
+            DwgXml.Load(oDb, fileName, Nothing)
             Return AddDocument(oDb, IO.Path.GetFullPath(fileName))
         End Function
 

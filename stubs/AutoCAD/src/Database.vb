@@ -304,9 +304,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Filename = fileName
         End Sub
 
-        ''' <summary>Writes the drawing in the stand-in's one file format (whatever the extension).</summary>
+        ''' <summary>Writes the drawing in the stand-in's one file format (whatever the extension), marked as DXF: ReadDwgFile refuses it, as the host does.</summary>
         Public Sub DxfOut(ByVal fileName As String, ByVal precision As Integer, ByVal dwgVer As DwgVersion)
-            DwgXml.Save(Me, fileName, dwgVer)
+            DwgXml.Save(Me, fileName, dwgVer, True)
+        End Sub
+
+        ''' <summary>Reads a DXF file written by DxfOut into this (empty) database.</summary>
+        Public Sub DxfIn(ByVal fileName As String, ByVal logFilename As String)
+            DwgXml.Load(Me, fileName, True)
         End Sub
 
         ' ---- extents, linetypes ----
@@ -359,6 +364,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
             oCopy.ReadState(oState, New DwgXml.Reader(Me, map, src.Database))
             oCopy.mExtDictId = If(src.mExtDictId.IsNull OrElse Not map.Contains(src.mExtDictId), ObjectId.Null, map(src.mExtDictId).Value)
+            If src.Database IsNot Me Then
+                ' As the host: the registered applications of the copy's xdata come along.
+                For Each v In oCopy.mXData.Where(Function(t) t.TypeCode = DxfCode.ExtendedDataRegAppName).ToList()
+                    Dim oApp = src.Database.RegAppTable.Find(CStr(v.Value))
+                    If Not oApp.IsNull Then ForeignId(oApp, map)
+                Next
+            End If
             If bTop Then
                 ' As the host: each copy is announced as appended (an owner before what it owns), then closed (modified).
                 For Each o In oNew

@@ -220,10 +220,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             oDb.mNamedObjectsId = ReadId(oHeader.Element("NamedObjectsId").Value, oReader)
         End Sub
 
-        Friend Shared Sub Save(ByVal oDb As Database, ByVal sFile As String, ByVal eVersion As DwgVersion)
+        ''' <summary>Writes the file; a DXF file (DxfOut) is marked as one, as only DxfIn reads it back.</summary>
+        Friend Shared Sub Save(ByVal oDb As Database, ByVal sFile As String, ByVal eVersion As DwgVersion, Optional ByVal bDxf As Boolean = False)
             Try
                 Using oWriter As New IO.StreamWriter(sFile, False, New Text.UTF8Encoding(False))
-                    Write(oDb, eVersion).Save(oWriter)
+                    Dim oDoc = Write(oDb, eVersion)
+                    If bDxf Then oDoc.Root.SetAttributeValue("format", "dxf")
+                    oDoc.Save(oWriter)
                 End Using
             Catch ex As IO.IOException
                 Throw New RtException(ErrorStatus.FilerError, ex.Message)
@@ -232,7 +235,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Try
         End Sub
 
-        Friend Shared Sub Load(ByVal oDb As Database, ByVal sFile As String)
+        ''' <summary>Reads the file: a DWG (bDxf False), a DXF (True) or either (Nothing, as opening a drawing).</summary>
+        Friend Shared Sub Load(ByVal oDb As Database, ByVal sFile As String, Optional ByVal bDxf As Boolean? = False)
             If Not IO.File.Exists(sFile) Then Throw New RtException(ErrorStatus.FileNotFound, sFile)
             Dim oDoc As XDocument
             Try
@@ -240,6 +244,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Catch ex As Xml.XmlException
                 Throw New RtException(ErrorStatus.FilerError, sFile & ": " & ex.Message)
             End Try
+            If bDxf.HasValue AndAlso bDxf.Value <> (CStr(oDoc.Root?.Attribute("format")) = "dxf") Then
+                Throw New RtException(ErrorStatus.FilerError, sFile & ": not a " & If(bDxf.Value, "DXF", "DWG") & " file")
+            End If
             Read(oDb, oDoc)
             oDb.Filename = sFile
         End Sub
