@@ -61,10 +61,15 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
         End Property
 
-        ''' <summary>Loads a partial menu file: the stand-in has no menus, so it records the file.</summary>
+        ''' <summary>
+        ''' Loads a partial menu file (the stand-in's plain form, see CustomizationSection): records
+        ''' it and adds its tabs to the ribbon, now or when the ribbon is made.
+        ''' </summary>
         Public Shared Sub LoadPartialMenu(ByVal file As String)
             If Not IO.File.Exists(file) Then Throw New RtException(ErrorStatus.FileNotFound, file)
-            If Not moMenus.Contains(file, StringComparer.OrdinalIgnoreCase) Then moMenus.Add(file)
+            If moMenus.Contains(file, StringComparer.OrdinalIgnoreCase) Then Return
+            moMenus.Add(file)
+            If Autodesk.Windows.ComponentManager.Ribbon IsNot Nothing Then Call New Customization.CustomizationSection(file, True).AddToRibbon(Autodesk.Windows.ComponentManager.Ribbon)
         End Sub
 
         ''' <summary>Raised when the host's message loop becomes idle.</summary>
@@ -517,7 +522,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
             {"ACTRECPATH", IO.Path.Combine(IO.Path.GetTempPath(), "ActionRecorder")},
             {"BACKGROUNDPLOT", CShort(2)}, {"BLOCKEDITOR", CShort(0)}, {"COLORTHEME", CShort(0)},
             {"GRIDMAJOR", CShort(5)}, {"GRIDMODE", CShort(0)}, {"GRIDUNIT", New Geometry.Point2d(0.5, 0.5)},
-            {"MENUNAME", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "acad")},
+            {"MENUNAME", IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Document).Assembly.Location), "acad")},
             {"MIRRTEXT", CShort(0)}, {"NAVVCUBEDISPLAY", CShort(3)}, {"PICKADD", CShort(2)},
             {"SNAPMODE", CShort(0)}, {"SNAPUNIT", New Geometry.Point2d(0.5, 0.5)}, {"VPCONTROL", CShort(1)}}
 

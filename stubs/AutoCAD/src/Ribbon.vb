@@ -323,10 +323,13 @@ Namespace Autodesk.Windows
 
         Public Shared Event ItemInitialized As EventHandler(Of RibbonItemEventArgs)
 
-        ''' <summary>Makes the ribbon (called by the start program once its message loop runs).</summary>
+        ''' <summary>Makes the ribbon with the partial menus' tabs (called by the start program once its message loop runs).</summary>
         Friend Shared Sub CreateRibbon()
             If moRibbon IsNot Nothing Then Return
             moRibbon = New RibbonControl
+            For Each sMenu In AutoCAD.ApplicationServices.Application.PartialMenus
+                Call New AutoCAD.Customization.CustomizationSection(sMenu, True).AddToRibbon(moRibbon)
+            Next
             RaiseEvent ItemInitialized(moRibbon, New RibbonItemEventArgs())
         End Sub
     End Class

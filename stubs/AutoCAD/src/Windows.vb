@@ -143,7 +143,14 @@ End Namespace
 
 Namespace Autodesk.AutoCAD.Customization
 
-    ''' <summary>A menu customization file: its base name and the partial menus loaded with it.</summary>
+    ''' <summary>
+    ''' A menu customization file: its base name and the partial menus loaded with it. The stand-in's
+    ''' menu files are plain XML of its own: a PartialMenu root holding Tab elements (Id, Name,
+    ''' Contextual="true" for a tab hidden until shown), each with Panel elements (Id, Name, Title)
+    ''' in ribbon order, whose items are Button (Id, Text, Command), RowBreak and Row (a row panel
+    ''' of such items); and a QuickAccessToolbar element with the Buttons of the quick access
+    ''' toolbar. "\n" in a text is a line break.
+    ''' </summary>
     Public Class CustomizationSection
         Private ReadOnly msFile As String
 
@@ -162,6 +169,49 @@ Namespace Autodesk.AutoCAD.Customization
                 Return New PartialCuiFileCollection(ApplicationServices.Application.PartialMenus)
             End Get
         End Property
+
+        ''' <summary>Adds the file's tabs that the ribbon lacks, and its toolbar buttons, in file order.</summary>
+        Friend Sub AddToRibbon(ByVal oRibbon As Autodesk.Windows.RibbonControl)
+            Dim xRoot = Xml.Linq.XDocument.Load(msFile).Root
+            For Each xTab In xRoot.Elements("Tab")
+                If oRibbon.FindTab(Text(xTab, "Id")) IsNot Nothing Then Continue For
+                Dim oTab As New Autodesk.Windows.RibbonTab With {.Id = Text(xTab, "Id"), .Name = Text(xTab, "Name"),
+                    .IsVisible = Not String.Equals(Text(xTab, "Contextual"), "true", StringComparison.OrdinalIgnoreCase)}
+                For Each xPanel In xTab.Elements("Panel")
+                    Dim oSource As New Autodesk.Windows.RibbonPanelSource With {.Id = Text(xPanel, "Id"), .Name = Text(xPanel, "Name"), .Title = Text(xPanel, "Title")}
+                    AddItems(xPanel, oSource.Items)
+                    oTab.Panels.Add(New Autodesk.Windows.RibbonPanel With {.Source = oSource})
+                Next
+                oRibbon.Tabs.Add(oTab)
+            Next
+            Dim oQat = Autodesk.Windows.ComponentManager.QuickAccessToolBar.Items
+            For Each xQat In xRoot.Elements("QuickAccessToolbar")
+                Dim oItems As New Autodesk.Windows.RibbonItemCollection
+                AddItems(xQat, oItems)
+                For Each oItem In oItems.Where(Function(i) Not oQat.Any(Function(q) q.Id = i.Id))
+                    oQat.Add(oItem)
+                Next
+            Next
+        End Sub
+
+        Private Shared Sub AddItems(ByVal xParent As Xml.Linq.XElement, ByVal oItems As Autodesk.Windows.RibbonItemCollection)
+            For Each x In xParent.Elements()
+                Select Case x.Name.LocalName
+                    Case "Button"
+                        oItems.Add(New Autodesk.Windows.RibbonButton With {.Id = Text(x, "Id"), .Name = Text(x, "Text"), .Text = Text(x, "Text"), .CommandParameter = Text(x, "Command")})
+                    Case "RowBreak"
+                        oItems.Add(New Autodesk.Windows.RibbonRowBreak)
+                    Case "Row"
+                        Dim oRow As New Autodesk.Windows.RibbonRowPanel With {.Id = Text(x, "Id")}
+                        AddItems(x, oRow.Items)
+                        oItems.Add(oRow)
+                End Select
+            Next
+        End Sub
+
+        Private Shared Function Text(ByVal x As Xml.Linq.XElement, ByVal sName As String) As String
+            Return If(CStr(x.Attribute(sName)), "").Replace("\n", Environment.NewLine)
+        End Function
     End Class
 
     Public Class PartialCuiFileCollection
