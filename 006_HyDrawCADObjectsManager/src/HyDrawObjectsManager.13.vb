@@ -129,7 +129,7 @@ Partial Public Class HyDrawObjectsManager
             ' Commit is needed even though everything was opened for read; an aborted transaction
             ' would be the only alternative.
             acTrans.Commit()
-        Catch ex As Exception
+        Catch ex As System.Exception
             acTrans.Abort()
             Return Nothing
         Finally
@@ -219,7 +219,7 @@ Partial Public Class HyDrawObjectsManager
                 Next
             End If
             acTrans.Commit()
-        Catch ex As Exception
+        Catch ex As System.Exception
             acTrans.Abort()
             Return Nothing
         Finally
@@ -423,7 +423,7 @@ Partial Public Class HyDrawObjectsManager
                 End If
             End If
             acTrans.Commit()
-        Catch ex As Exception
+        Catch ex As System.Exception
             acTrans.Abort()
         Finally
             acTrans.Dispose()

@@ -2,7 +2,6 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.ApplicationServices
-Imports Autodesk.AutoCAD.ApplicationServices.Core
 Imports HyDrawCAD2022_Utility
 Imports HyDrawCAD_InsertSymbol
 Imports HyDrawCAD_Connections

@@ -95,7 +95,6 @@ Partial Public Class HyDrawObjectsManager
     ''' time.
     ''' </summary>
     Public Shared WithEvents ActiveHydrawSystem As HyDSystem
-    Private Shared WithEvents ActiveDWGDocument As Document
     Private Shared ModelSpaceObjectIDs As Dictionary(Of IntPtr, ObjectId)
 
     ''' <summary>

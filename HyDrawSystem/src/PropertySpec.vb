@@ -17,6 +17,16 @@ Public Class PropertySpec
         [Integer] = 4
         Currency = 5
         eFeet_Inch_Fraction_Length = 6
+        ' The objects manager's spellings of the numeric types.
+        Float = 2
+        fltNumber = 2
+        [Double] = 2
+        Numeric = 2
+        dtDoubleNumber = 2
+        dtPassThruNumber = 2
+        DblWithQty = 2
+        OnCounting = 2
+        dtInteger = 4
     End Enum
 
     Public Property InternalName As String = String.Empty

@@ -1,0 +1,137 @@
+''' <summary>
+''' The in-memory model of one schematic (a drawing or a sub-system): its components, envelopes,
+''' ports, connections and system accessories. Items are found by the handle of their drawing
+''' entity (their NameID and Symbol.ShapeID hold its value in decimal). The change events tell
+''' listeners (the objects manager, the property palette) of edits to an item's properties.
+''' </summary>
+Public Class HyDSystem
+
+    Public ReadOnly Property Components As New Items(Of Component)
+    Public ReadOnly Property Envelopes As New Items(Of Envelope)
+    Public ReadOnly Property Ports As New Items(Of Port)
+    Public ReadOnly Property Connections As New Items(Of Connection)
+    Public ReadOnly Property Accessories As New Accessories
+
+    Public Event ObjectItemIDChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectAssemblyIDChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectBalloonTypeChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectModelDataValeChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectDesignDataValeChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectPhysicalConnectionChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectSymbolTypeChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
+    Public Event ObjectDisplayStateChanged(ByVal sender As Object, ByVal e As ObjectDiaplayStateChangedEventArgs)
+    Public Event ObjectAccesryItemIDChanged(ByVal sender As Object, ByVal e As ObjectAccesryChangedEventArgs)
+    Public Event ObjectAccesryModelDataChanged(ByVal sender As Object, ByVal e As ObjectAccesryChangedEventArgs)
+    Public Event SystemAccesryItemIDChanged(ByVal sender As Object, ByVal e As AccesryPropertyChangedEventArgs)
+    Public Event SystemAccesryModelDataChanged(ByVal sender As Object, ByVal e As AccesryPropertyChangedEventArgs)
+
+    ''' <summary>
+    ''' The component, envelope, port or connection of the entity with that handle value, or
+    ''' Nothing.
+    ''' </summary>
+    Public Function GetItembyID(ByVal handleValue As Long) As Object
+        Dim nameID As String = handleValue.ToString()
+        For Each oItems As IItems In AllItems()
+            Dim oItem As ComponentBase = oItems.Find(nameID)
+            If oItem IsNot Nothing Then Return oItem
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Drops the item of the entity with that handle value from whichever collection holds it.
+    ''' </summary>
+    Public Sub RemoveItembyID(ByVal handleValue As Long)
+        Dim nameID As String = handleValue.ToString()
+        For Each oItems As IItems In AllItems()
+            oItems.RemoveItembyNameID(nameID)
+        Next
+    End Sub
+
+    Private Function AllItems() As IItems()
+        Return New IItems() {Components, Envelopes, Ports, Connections}
+    End Function
+
+End Class
+
+''' <summary>
+''' The look-ups HyDSystem makes over its four item collections.
+''' </summary>
+Friend Interface IItems
+    Function Find(ByVal nameID As String) As ComponentBase
+    Sub RemoveItembyNameID(ByVal nameID As String)
+End Interface
+
+''' <summary>
+''' The components, envelopes, ports or connections of a HyDSystem, in the order added.
+''' </summary>
+Public Class Items(Of T As ComponentBase) : Implements IEnumerable, IItems
+
+    Private ReadOnly oList As New List(Of T)
+
+    Public Sub Add(ByVal oItem As T)
+        oList.Add(oItem)
+    End Sub
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return oList.Count
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The item of that NameID (the entity's handle value in decimal), or Nothing.
+    ''' </summary>
+    Public Function ItembyNameID(ByVal nameID As String) As T
+        Return oList.FirstOrDefault(Function(i) i.NameID = nameID)
+    End Function
+
+    Public Sub RemoveItembyNameID(ByVal nameID As String) Implements IItems.RemoveItembyNameID
+        oList.RemoveAll(Function(i) i.NameID = nameID)
+    End Sub
+
+    Private Function Find(ByVal nameID As String) As ComponentBase Implements IItems.Find
+        Return ItembyNameID(nameID)
+    End Function
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return oList.GetEnumerator()
+    End Function
+
+End Class
+
+''' <summary>
+''' A change of one property's value: the property (holding its new value) and its value before.
+''' </summary>
+Public Class PropertyValueChangedEventArgs : Inherits EventArgs
+    Public Property PropertyChanged As PropertySpec
+    Public Property OldValue As String
+End Class
+
+''' <summary>
+''' A change of a property of a schematic object.
+''' </summary>
+Public Class ObjectPropertyChangedEventArgs : Inherits PropertyValueChangedEventArgs
+    Public Property ObjectChanged As ComponentBase
+End Class
+
+''' <summary>
+''' A change of a property of an accessory attached to a schematic object.
+''' </summary>
+Public Class ObjectAccesryChangedEventArgs : Inherits ObjectPropertyChangedEventArgs
+    Public Property AccessryChanged As Accessory
+End Class
+
+''' <summary>
+''' A change of a property of a system accessory.
+''' </summary>
+Public Class AccesryPropertyChangedEventArgs : Inherits PropertyValueChangedEventArgs
+    Public Property AccessryChanged As Accessory
+End Class
+
+''' <summary>
+''' A schematic object shown or hidden.
+''' </summary>
+Public Class ObjectDiaplayStateChangedEventArgs : Inherits EventArgs
+    Public Property ObjectChanged As ComponentBase
+End Class
