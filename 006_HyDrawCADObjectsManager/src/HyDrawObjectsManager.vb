@@ -425,7 +425,7 @@ Partial Public Class HyDrawObjectsManager
                         Dim oSymProperties As New SymbolProperty(ActiveDWGDocument)
                         Using tr As Transaction = ActiveDWGDocument.Database.TransactionManager.StartTransaction
                             Try
-                                Dim oent As Entity = tr.GetObject(e.DBObject.ObjectId, OpenMode.ForRead)
+                                Dim oent As Entity = tr.GetObject(e.DBObject.ObjectId, OpenMode.ForRead, True)
                                 ' The component type picks which tables to refresh. Ports
                                 ' refresh the port and connector lists, connectors only the
                                 ' connector list, hoses the hose and connector lists, and

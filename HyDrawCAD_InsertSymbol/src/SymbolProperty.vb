@@ -511,11 +511,12 @@ Public Class SymbolProperty
 #Region "Helpers"
 
     ''' <summary>
-    ''' Runs a reader or writer on the object in a transaction of its own (nested in the caller's).
+    ''' Runs a reader or writer on the object in a transaction of its own (nested in the caller's);
+    ''' an erased object is opened too (the erase handlers read what they erase).
     ''' </summary>
     Private Function WithEntity(Of T)(ByVal oID As ObjectId, ByVal oWork As Func(Of Transaction, DBObject, T)) As T
         Using acTrans As Transaction = acDocument.Database.TransactionManager.StartTransaction()
-            Dim oResult As T = oWork(acTrans, acTrans.GetObject(oID, OpenMode.ForRead))
+            Dim oResult As T = oWork(acTrans, acTrans.GetObject(oID, OpenMode.ForRead, True))
             acTrans.Commit()
             Return oResult
         End Using
