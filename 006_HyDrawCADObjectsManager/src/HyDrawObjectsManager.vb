@@ -95,7 +95,6 @@ Partial Public Class HyDrawObjectsManager
     ''' time.
     ''' </summary>
     Public Shared WithEvents ActiveHydrawSystem As HyDSystem
-    Private Shared WithEvents ActiveDWGDocument As Document
     Private Shared ModelSpaceObjectIDs As Dictionary(Of IntPtr, ObjectId)
 
     ''' <summary>
@@ -426,7 +425,7 @@ Partial Public Class HyDrawObjectsManager
                         Dim oSymProperties As New SymbolProperty(ActiveDWGDocument)
                         Using tr As Transaction = ActiveDWGDocument.Database.TransactionManager.StartTransaction
                             Try
-                                Dim oent As Entity = tr.GetObject(e.DBObject.ObjectId, OpenMode.ForRead)
+                                Dim oent As Entity = tr.GetObject(e.DBObject.ObjectId, OpenMode.ForRead, True)
                                 ' The component type picks which tables to refresh. Ports
                                 ' refresh the port and connector lists, connectors only the
                                 ' connector list, hoses the hose and connector lists, and
