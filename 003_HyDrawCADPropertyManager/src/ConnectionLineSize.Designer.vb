@@ -36,7 +36,7 @@ Partial Class ConnectionLineSize
         Me.lblID = New System.Windows.Forms.Label()
         Me.TxtVelocity = New System.Windows.Forms.TextBox()
         Me.txtID = New System.Windows.Forms.TextBox()
-        Me.DGVSearchResults = New HyDrawCAD_PropertyManager.SafeDataGridView()
+        Me.DGVSearchResults = New HyDrawCAD_DataInterface.SafeDataGridView()
         Me.GroupLine2 = New HyDrawControls.GroupLine()
         Me.GroupLine1 = New HyDrawControls.GroupLine()
         Me.lblResultStatus = New System.Windows.Forms.Label()
@@ -331,7 +331,7 @@ Partial Class ConnectionLineSize
     Friend WithEvents lblID As System.Windows.Forms.Label
     Friend WithEvents TxtVelocity As System.Windows.Forms.TextBox
     Friend WithEvents txtID As System.Windows.Forms.TextBox
-    Friend WithEvents DGVSearchResults As HyDrawCAD_PropertyManager.SafeDataGridView
+    Friend WithEvents DGVSearchResults As HyDrawCAD_DataInterface.SafeDataGridView
     Friend WithEvents GroupLine2 As HyDrawControls.GroupLine
     Friend WithEvents GroupLine1 As HyDrawControls.GroupLine
     Friend WithEvents lblResultStatus As System.Windows.Forms.Label

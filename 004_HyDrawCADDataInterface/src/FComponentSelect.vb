@@ -1308,7 +1308,7 @@ Public Class FComponentSelect
         Next
 
         Dim ownerFrm As New SelectProperty
-        Dim RetVal As Integer = ownerFrm.SetProperies(Properties)
+        Dim RetVal As Integer = ownerFrm.SelectPropert(Properties)
         ownerFrm = Nothing
         If RetVal < 0 Then Return Nothing
         Return PropertiesValue(RetVal)

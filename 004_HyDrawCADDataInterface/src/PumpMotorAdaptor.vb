@@ -597,16 +597,16 @@ Public Class PumpMotorAdaptor
                 If IsSavedNodeExists Then
                     If i = 0 Then
                         ComManufacturer.Items.Add(resManager.GetString("All"))
-                    ElseIf mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames.Item(i).IsChecked Then
-                        ComManufacturer.Items.Add(mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames.Item(i).Name)
+                    ElseIf mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(i).IsChecked Then
+                        ComManufacturer.Items.Add(mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(i).Name)
                     End If
                 Else
-                    ComManufacturer.Items.Add(mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames.Item(i).Name)
+                    ComManufacturer.Items.Add(mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(i).Name)
                 End If
             Next
 
             If IsSavedNodeExists Then
-                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames.Item(0).IsChecked = False And ComManufacturer.Items.Count > 1 Then
+                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(0).IsChecked = False And ComManufacturer.Items.Count > 1 Then
                     ComManufacturer.Items.Insert(0, resManager.GetString("All"))
                 End If
                 ComManufacturer.SetItemChecked(0, True)

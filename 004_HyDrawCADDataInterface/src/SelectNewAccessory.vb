@@ -106,7 +106,7 @@ Public Class SelectNewAccessory
     ''' AppID must be resolved before the list is populated, because both queries take it.
     ''' </summary>
     Private Sub SelectAccessory_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim GenData As New HyDrawCAD2022_Utility.HyDrawGenData
+        Dim GenData As New HyDrawGenData
         AppID = GenData.GetApplicationID(appType)
         GenData.Dispose()
         GenData = Nothing

@@ -27,6 +27,29 @@ Public Class Properties : Implements IEnumerable
         End Get
     End Property
 
+    ''' <summary>
+    ''' The number of properties (Count and PropertyCount are the same).
+    ''' </summary>
+    Public ReadOnly Property Count As Integer
+        Get
+            Return oList.Count
+        End Get
+    End Property
+
+    Public ReadOnly Property PropertyCount As Integer
+        Get
+            Return oList.Count
+        End Get
+    End Property
+
+    Public Function PropertyExists(ByVal internalName As String) As Boolean
+        Return Item(internalName) IsNot Nothing
+    End Function
+
+    Public Function GetPropertyByInternalName(ByVal internalName As String) As PropertySpec
+        Return Item(internalName)
+    End Function
+
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return oList.GetEnumerator()
     End Function

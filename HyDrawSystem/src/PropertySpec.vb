@@ -17,6 +17,10 @@ Public Class PropertySpec
         [Integer] = 4
         Currency = 5
         eFeet_Inch_Fraction_Length = 6
+        ' Not kept in the database: a value picked from a list (spelled two ways), and a unit.
+        PICKLIST_TYPE = 7
+        DotNetList = 7
+        UnitType = 8
     End Enum
 
     Public Property InternalName As String = String.Empty
@@ -29,5 +33,12 @@ Public Class PropertySpec
     Public Property DesignProperty As Boolean
     Public Property Displayable As Boolean = True
     Public Property Visible As Boolean = True
+    Public Property IsReadonly As Boolean
+    ''' <summary>
+    ''' True when the value is picked from SelectionList (a master list of the catalogue).
+    ''' </summary>
+    Public Property ShowList As Boolean
+    Public Property SelectionList As String() = {}
+    Public Property ValueFromMasterList As Boolean
 
 End Class

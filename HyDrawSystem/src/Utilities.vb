@@ -10,6 +10,15 @@ Public Class Utilities
         Metric = 0
         Imperial = 1
         ImperialUnit = 1
+        UnitImperial = 1
+    End Enum
+
+    ''' <summary>
+    ''' Data type of a custom property; the values are those of PropertySpec.EnumDataType.
+    ''' </summary>
+    Public Enum EnumCustomPropertyDataType
+        Real = 2
+        YesNo = 3
     End Enum
 
 End Class
