@@ -16,8 +16,18 @@ Public Class ConnectionLineData
     ''' </summary>
     Public Sub New(ByVal DataPath As String, ByVal oUtility As CUtility, ByVal iMode As Integer)
         MyBase.New("Connection")
-        oConn = OpenDataDatabaseIn(DataPath)
+        MyBase.oConn = OpenDataDatabaseIn(DataPath)
     End Sub
+
+    ''' <summary>
+    ''' The connection as part 004 reads it (CheckIfTableExists asks its GetSchema for a table);
+    ''' inside this class it stands for the data database's connection.
+    ''' </summary>
+    Public Shadows ReadOnly Property oConn As SchemaConnection
+        Get
+            Return New SchemaConnection(MyBase.oConn)
+        End Get
+    End Property
 
     Private Const sConnectionTypeID As String = "(SELECT ConnectionTypeID FROM ConnectionType WHERE InternalName = ?)"
     Private Const sLineTypeID As String = "(SELECT LineTypeID FROM LineType WHERE LineType = ? OR InternalName = ?)"
@@ -276,6 +286,33 @@ Public Class ConnectionLineData
     ''' </summary>
     Public Function GetUnitCategorywithInternalName() As DataTable
         Return GetTable(oConn, "SELECT InternalName, MAX(UnitCategory) AS UnitCategory FROM Property WHERE ObjectKind = 'Connection' GROUP BY InternalName")
+    End Function
+
+End Class
+
+''' <summary>
+''' A connection to a data manager's database whose GetSchema answers the "Tables" collection
+''' from the database's own catalogue (Mono's ODBC connection does not implement GetSchema).
+''' </summary>
+Public Class SchemaConnection
+
+    Private ReadOnly oConnection As Odbc.OdbcConnection
+
+    Friend Sub New(ByVal oConnection As Odbc.OdbcConnection)
+        Me.oConnection = oConnection
+    End Sub
+
+    Public Shared Widening Operator CType(ByVal oSchema As SchemaConnection) As Odbc.OdbcConnection
+        Return oSchema.oConnection
+    End Operator
+
+    ''' <summary>
+    ''' The tables (TABLE_NAME) that meet the restrictions {catalog, schema, table name, table
+    ''' type}; only the table name restricts here.
+    ''' </summary>
+    Public Function GetSchema(ByVal collectionName As String, ByVal restrictionValues As String()) As DataTable
+        Dim sName As String = If(restrictionValues IsNot Nothing AndAlso restrictionValues.Length > 2, restrictionValues(2), Nothing)
+        Return GetTable(oConnection, "SELECT name AS TABLE_NAME, 'TABLE' AS TABLE_TYPE FROM sqlite_master WHERE type = 'table' AND (? IS NULL OR name = ?)", sName, sName)
     End Function
 
 End Class

@@ -534,7 +534,7 @@ Public Class HyDrawGenData
                 ' factor looked up is property unit to default unit.
                 Return GetConvertedValue(oValue, ValueInputUnitID, CurrentUnitID)
             Else
-
+                Return oValue
             End If
 
         Else
@@ -552,7 +552,7 @@ Public Class HyDrawGenData
             If ValueInputUnitID <> CurrentUnitID Then
                 Return GetConvertedValue(oValue, ValueInputUnitID, CurrentUnitID)
             Else
-
+                Return oValue
             End If
 
         Else
@@ -571,7 +571,7 @@ Public Class HyDrawGenData
             If ValueInputUnitID <> CurrentUnitID Then
                 Return GetConvertedValue(oValue, ValueInputUnitID, CurrentUnitID, UnitTableRow)
             Else
-
+                Return oValue
             End If
 
         Else

@@ -751,7 +751,7 @@ Module MDataInterface
 
     End Sub
     ''' <summary>
-    ''' Converts feet-inch-fraction properties to the drawing's primary unit for UnitType and
+    ''' Converts real-number and feet-inch-fraction properties to the drawing's primary unit for UnitType and
     ''' appends the unit's display name to each converted property's Name. It checks categories
     ''' against the database's unit-setting table instead of the drawing's own category list. Any
     ''' category not found there is counted and triggers the one-time warning.
@@ -779,9 +779,9 @@ Module MDataInterface
         ' Each PropertySpec is changed in place, and the same oProp object is returned at the end.
         For Each oPropSpec As HyDrawSystem.PropertySpec In oProp
 
-            ' Only the feet-inch-fraction length data type carries unit-aware values here. Every
-            ' other data type keeps its value.
-            If oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.eFeet_Inch_Fraction_Length Then
+            ' Real numbers and feet-inch-fraction lengths carry unit-aware values here (saving
+            ' converts real numbers back). Every other data type keeps its value.
+            If oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.eFeet_Inch_Fraction_Length OrElse oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.RealNumber Then
                 oUnitCategoryID = oPropSpec.UnitCategory
                 ' A category of 0 or less means the property has no unit, so its value stays as it
                 ' is.
@@ -894,9 +894,9 @@ Module MDataInterface
 
         For Each oPropSpec As HyDrawSystem.PropertySpec In oProp
 
-            ' Only feet-inch-fraction length properties are converted. All others are returned
-            ' unchanged.
-            If oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.eFeet_Inch_Fraction_Length Then
+            ' Real-number and feet-inch-fraction length properties are converted. All others are
+            ' returned unchanged.
+            If oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.eFeet_Inch_Fraction_Length OrElse oPropSpec.Datatype = HyDrawSystem.PropertySpec.EnumDataType.RealNumber Then
                 oUnitCategoryID = oPropSpec.UnitCategory
                 If oUnitCategoryID > 0 Then
 

@@ -26,7 +26,8 @@ CREATE TABLE Unit (
 );
 
 -- A value in FromUnitID times MultiplicationFactor gives the value in ToUnitID. Temperature
--- has no rows: its scales are converted by formula.
+-- scales are converted by formula; their rows hold the ratio of their degrees (part 004 looks
+-- the pair up before it applies the formula).
 CREATE TABLE UnitConversion (
     FromUnitID INTEGER NOT NULL REFERENCES Unit (UnitID),
     ToUnitID INTEGER NOT NULL REFERENCES Unit (UnitID),
@@ -227,6 +228,12 @@ INSERT INTO UnitConversion (FromUnitID, ToUnitID, MultiplicationFactor) VALUES
 (12, 13, 0.08333333331),
 (13, 11, 1.355817948),
 (13, 12, 12.0),
+(14, 15, 1.8),
+(14, 16, 1.0),
+(15, 14, 0.5555555556),
+(15, 16, 0.5555555556),
+(16, 14, 1.0),
+(16, 15, 1.8),
 (17, 18, 1.340482574),
 (18, 17, 0.746),
 (19, 20, 0.06102374409),
