@@ -27,6 +27,10 @@ Public Class PropertySpec
         DblWithQty = 2
         OnCounting = 2
         dtInteger = 4
+        ' Not kept in the database: a value picked from a list (spelled two ways), and a unit.
+        PICKLIST_TYPE = 7
+        DotNetList = 7
+        UnitType = 8
     End Enum
 
     Public Property InternalName As String = String.Empty
@@ -39,5 +43,12 @@ Public Class PropertySpec
     Public Property DesignProperty As Boolean
     Public Property Displayable As Boolean = True
     Public Property Visible As Boolean = True
+    Public Property IsReadonly As Boolean
+    ''' <summary>
+    ''' True when the value is picked from SelectionList (a master list of the catalogue).
+    ''' </summary>
+    Public Property ShowList As Boolean
+    Public Property SelectionList As String() = {}
+    Public Property ValueFromMasterList As Boolean
 
 End Class
