@@ -8,17 +8,6 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Partial Public Class CUtility
 
     ''' <summary>
-    ''' The settings of a drawing: its unit system is that of its insertion units (INSUNITS),
-    ''' imperial for inches, metric otherwise. With no drawing, those of the active one.
-    ''' </summary>
-    Public Shared Function ReadData(ByVal oDocument As Document) As Settings
-        If oDocument Is Nothing Then oDocument = getCurrentDocument()
-        Dim oSettings As New Settings
-        If oDocument IsNot Nothing AndAlso oDocument.Database.Insunits = UnitsValue.Inches Then oSettings.DrawingUnit = Settings.EnumUnitType.Imperial
-        Return oSettings
-    End Function
-
-    ''' <summary>
     ''' The active drawing, or Nothing when none is open.
     ''' </summary>
     Public Shared Function getCurrentDocument() As Document

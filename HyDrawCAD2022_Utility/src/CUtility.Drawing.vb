@@ -14,13 +14,20 @@ Partial Public Class CUtility
     Private Const SettingsRecordName As String = "HyDrawSettings"
 
     ''' <summary>
-    ''' The settings of the drawing; the defaults for no drawing or a drawing that keeps none.
+    ''' The settings of the drawing (with no drawing given, of the active one); the defaults for no
+    ''' drawing. A drawing that keeps none gets the defaults with the unit system of its insertion
+    ''' units (INSUNITS): imperial for inches, metric otherwise.
     ''' </summary>
     Public Shared Function ReadData(Optional ByVal oDocument As Document = Nothing) As Settings
+        If oDocument Is Nothing Then oDocument = getCurrentDocument()
         If oDocument Is Nothing Then Return New Settings
         Using acTrans As Transaction = oDocument.Database.TransactionManager.StartTransaction()
             Dim oNod As DBDictionary = acTrans.GetObject(oDocument.Database.NamedObjectsDictionaryId, OpenMode.ForRead)
-            If Not oNod.Contains(SettingsRecordName) Then Return New Settings
+            If Not oNod.Contains(SettingsRecordName) Then
+                Dim oDefaults As New Settings
+                If oDocument.Database.Insunits = UnitsValue.Inches Then oDefaults.DrawingUnit = Settings.EnumUnitType.Imperial
+                Return oDefaults
+            End If
             Dim oRecord As Xrecord = acTrans.GetObject(oNod.GetAt(SettingsRecordName), OpenMode.ForRead)
             Dim oBytes As New List(Of Byte)
             For Each oValue As TypedValue In oRecord.Data

@@ -9,7 +9,6 @@ Public Class Accessory
     Public Property ComponentCode As String = String.Empty
     Public Property Application As String = String.Empty
     Public Property NameID As String = String.Empty
-    Public Property ItemID As String = String.Empty
     Public Property Quantity As New PropertySpec
     Public Property LinkedData As New LinkedData
 End Class

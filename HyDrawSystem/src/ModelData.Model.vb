@@ -1,24 +1,7 @@
 ''' <summary>
-''' What the drawing model (HyDSystem) needs of the property and accessory types: look-ups by
-''' internal name or position, and an accessory's identity, item ID and component code.
+''' What the drawing model (HyDSystem) needs of the property and accessory types: the design data
+''' and internal properties of an item, an accessory's item ID, accessories by NameID.
 ''' </summary>
-Partial Public Class Properties
-
-    ''' <summary>
-    ''' True when a property of that internal name is in the collection (any case).
-    ''' </summary>
-    Public Function PropertyExists(ByVal internalName As String) As Boolean
-        Return Item(internalName) IsNot Nothing
-    End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
-End Class
-
 ''' <summary>
 ''' The design data of a component (pressures, sizes and other values of the circuit design).
 ''' </summary>
@@ -32,42 +15,16 @@ End Class
 Public Class InternalProperties : Inherits Properties
 End Class
 
-Partial Public Class PropertySpec
-
-    ''' <summary>
-    ''' The value may not be edited (e.g. an accessory ID that the numbering has cleared).
-    ''' </summary>
-    Public Property IsReadonly As Boolean
-
-End Class
-
 Partial Public Class Accessory
 
     ''' <summary>
     ''' The accessory's identity within its owner (a symbol or the system).
     ''' </summary>
-    Public Property NameID As String = String.Empty
     Public Property ItemID As New PropertySpec With {.InternalName = "ItemID", .Name = "Item ID"}
-    Public Property ComponentCode As String = String.Empty
 
 End Class
 
 Partial Public Class Accessories
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
-    ''' <summary>
-    ''' The accessory at a position (from 0).
-    ''' </summary>
-    Default Public ReadOnly Property Item(ByVal index As Integer) As Accessory
-        Get
-            Return oList(index)
-        End Get
-    End Property
 
     ''' <summary>
     ''' The accessory of that NameID, or Nothing.
