@@ -15,7 +15,7 @@ Imports System.Globalization
 Imports System.ServiceModel
 Imports HyDrawDataManagerForApp
 Imports HyDrawSystem.Utilities
-Imports Contract = HyDrawDataService.IHyDrawDataService
+Imports Contract = HyDrawCAD_DataInterface.HyDrawDataService.IHyDrawDataService
 
 <ServiceBehavior(InstanceContextMode:=InstanceContextMode.Single)>
 Public Class OnlineCatalogueService

@@ -36,7 +36,7 @@ Module Program
         End Using
 
         Dim oHost As New ServiceHost(New OnlineCatalogueService(sFolder))
-        oHost.AddServiceEndpoint(GetType(HyDrawDataService.IHyDrawDataService), ServiceBinding(), System.Configuration.ConfigurationManager.AppSettings("Address"))
+        oHost.AddServiceEndpoint(GetType(HyDrawCAD_DataInterface.HyDrawDataService.IHyDrawDataService), ServiceBinding(), System.Configuration.ConfigurationManager.AppSettings("Address"))
         oHost.Credentials.ServiceCertificate.Certificate = ServiceCertificate(sFolder)
         oHost.Credentials.UserNameAuthentication.UserNamePasswordValidationMode = Security.UserNamePasswordValidationMode.Custom
         oHost.Credentials.UserNameAuthentication.CustomUserNamePasswordValidator = New ServiceUser
