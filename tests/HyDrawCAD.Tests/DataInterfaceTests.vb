@@ -1,0 +1,83 @@
+Imports HyDrawCAD_DataInterface
+Imports HyDrawSystem
+Imports Xunit
+Imports Unit = HyDrawSystem.Utilities.EnumUnitType
+
+''' <summary>
+''' Part 004's data calls in local mode over part 002 on SQLite, as parts 001, 003 and 007 make
+''' them, with the drawing's units; and the saves to the library with their prompts.
+''' </summary>
+<Collection("Catalogue")>
+Public Class DataInterfaceTests
+
+    Private Shared Function Rows(ByVal oTable As DataTable, ByVal ParamArray columns() As String) As String()
+        Return oTable.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", columns.Select(Function(c) r(c).ToString()))).OrderBy(Function(s) s).ToArray()
+    End Function
+
+    Private Shared Function Model(ByVal sCode As String, ByVal sPressure As String, ByVal sTemperature As String) As ModelData
+        Dim oModel As New ModelData
+        oModel.AddProperty(New PropertySpec With {.InternalName = "ModelCode", .Name = "Model Code", .Value = sCode})
+        oModel.AddProperty(New PropertySpec With {.InternalName = "Manufacturer", .Name = "Manufacturer", .Value = "Acme Hydraulics"})
+        oModel.AddProperty(New PropertySpec With {.InternalName = "RatedPressure", .Name = "Rated Pressure", .Value = sPressure, .Datatype = PropertySpec.EnumDataType.RealNumber, .UnitCategory = 1})
+        oModel.AddProperty(New PropertySpec With {.InternalName = "MaxTemperature", .Name = "Max Temperature", .Value = sTemperature, .Datatype = PropertySpec.EnumDataType.RealNumber, .UnitCategory = 5})
+        Return oModel
+    End Function
+
+    <Fact>
+    Public Sub LibrarySearchFiltersAndConvertsToTheDrawingsUnits()
+        Using oData As New ComponentData
+            Dim sBoth() As String = {"Acme Hydraulics", "Brook Fluid"}
+            Assert.Equal({"GX-20|160|60", "PV-100-A|210|80", "PV-100-B|350|90"}, Rows(oData.GetLinkedCompData("1", sBoth, "", "PUMP_FIXED", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "RatedPressure", "MaxTemperature"))
+            Assert.Equal({"PV-100-A|3046|176", "PV-100-B|5076|194"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "", "PUMP_FIXED", 1, Nothing, Nothing, Unit.Imperial), "ModelCode", "RatedPressure", "MaxTemperature"))
+            ' The criteria come in database units (the dialogs convert them).
+            Assert.Equal({"PV-100-A|3046"}, Rows(oData.GetLinkedCompData("1", sBoth, "", "PUMP_FIXED", 1, {"RatedPressure", "200", "300"}, {"="}, Unit.Imperial), "ModelCode", "RatedPressure"))
+            Assert.Equal({"GX-20"}, Rows(oData.GetLinkedCompDataByPartNumber("1", sBoth, "BF", "PUMP_FIXED", 1, Nothing, Nothing, Unit.Metric), "ModelCode"))
+            Assert.Equal({"Acme Hydraulics", "Brook Fluid"}, Rows(oData.GetManufacturersWithComponentData(), "Manufacturer"))
+            Dim oProps As Properties = oData.GetModelProperties("PV-100-A", Unit.Imperial)
+            Assert.Equal({"Rated Pressure {psi}=3046", "Max Temperature {degF}=176", "Description=Piston pump"}, oProps.Cast(Of PropertySpec).Select(Function(p) p.Name & "=" & p.Value))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConversionsGoBothWaysAndKeepAValueAlreadyInDatabaseUnits()
+        Using oGen As New HyDrawGenData
+            Assert.Equal({"3046", "176", "210", "80"}, {oGen.GetConvertedValueFromDBUnit("210", "poundspersquareinch", 1), oGen.GetConvertedValueFromDBUnit("80", "degreefahrenheit", 5),
+                                                      oGen.GetConvertedValueToDBUnit("3046", "poundspersquareinch", 1), oGen.GetConvertedValueToDBUnit("176", "degreefahrenheit", 5)})
+            Assert.Equal("210", oGen.GetConvertedValueToDBUnit("210", "bar", 1))
+            Assert.Equal(41, oGen.GetApplicationID("Hydraulic"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingAModelInsertsItOrOverwritesItOnYes()
+        Using oData As New ComponentData
+            Assert.Empty(CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("PV-200", "4351", "212"), "Pump", "ISO Hydraulic", "Hydraulic", Unit.Imperial)))
+            Assert.Equal({"PV-200|300|100"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "PV-200", "PUMP_VAR", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "RatedPressure", "MaxTemperature"))
+            Dim oShown = CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("PV-200", "250", "90"), "Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("No"))
+            Assert.EndsWith("|Model code already exists. Do you want to overwrite it?", Assert.Single(oShown))
+            Assert.Equal({"PV-200|300"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "PV-200", "PUMP_VAR", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "RatedPressure"))
+            CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("PV-200", "250", "90"), "Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("Yes"))
+            Assert.Equal({"PV-200|250"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "PV-200", "PUMP_VAR", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "RatedPressure"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingAModelOfAnUnknownTypeAsksForAnEquivalentType()
+        SelectComponentType.SetResourceManager(New VestLocalization.ResManager)
+        Dim PickPump As Action(Of Form) = Sub(f)
+                                              Dim oList = CatalogueFixture.Controls(f).OfType(Of ComboBox)().First()
+                                              oList.SelectedIndex = oList.FindStringExact("Pump")
+                                              CatalogueFixture.Press("butOK")(f)
+                                          End Sub
+        Using oData As New ComponentData
+            Dim oShown = CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("HX-1", "100", "50"), "Hydro Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("Yes"), PickPump, CatalogueFixture.Press("Yes"))
+            Assert.Equal(3, oShown.Count)
+            Assert.StartsWith("SelectComponentType|", oShown(1))
+            Assert.Equal({"HX-1|Pump|100"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "HX", "PUMP_VAR", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "ComponentType", "RatedPressure"))
+            ' No to the question: nothing is saved.
+            CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("HX-2", "100", "50"), "Hydro Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("No"))
+            Assert.Equal(0, oData.getModelCodeIDbyModelCode("HX-2"))
+        End Using
+    End Sub
+
+End Class
