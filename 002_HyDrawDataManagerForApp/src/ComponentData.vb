@@ -1228,10 +1228,10 @@ Public Class ComponentData
 
     ''' <summary>
     ''' The accessories linked to a model: ModelCode, ComponentType, Manufacturer, ModelCodeID,
-    ''' ComponentTypeID, Quantity (all of the accessory).
+    ''' ComponentTypeID (all of the accessory) and the quantity linked, Qty.
     ''' </summary>
     Public Function GetLinkAccessoryData(ByVal modelCodeID As Integer) As DataTable
-        Return GetTable(oConn, "SELECT m.ModelCode, ct.ComponentType, mf.Manufacturer, m.ModelCodeID, m.ComponentTypeID, a.Quantity FROM ModelAccessory a " &
+        Return GetTable(oConn, "SELECT m.ModelCode, ct.ComponentType, mf.Manufacturer, m.ModelCodeID, m.ComponentTypeID, a.Quantity AS Qty FROM ModelAccessory a " &
                         "JOIN ModelCode m ON m.ModelCodeID = a.AccessoryModelCodeID JOIN ComponentType ct ON ct.ComponentTypeID = m.ComponentTypeID " &
                         "LEFT JOIN Manufacturer mf ON mf.ManufacturerID = m.ManufacturerID WHERE a.ModelCodeID = ? ORDER BY m.ModelCode", modelCodeID)
     End Function
@@ -1247,13 +1247,18 @@ Public Class ComponentData
 
     ''' <summary>
     ''' The accessory models linked to any model of the same component type as this model, with
-    ''' ComponentTypeId last.
+    ''' ComponentTypeId and the largest quantity linked, Qty, last.
     ''' </summary>
     Public Function GetLinkedAccessoryofSameComponentType(ByVal modelCodeID As Integer) As DataTable
+        Const sLinks As String = "FROM ModelAccessory a JOIN ModelCode o ON o.ModelCodeID = a.ModelCodeID WHERE o.ComponentTypeID = (SELECT ComponentTypeID FROM ModelCode WHERE ModelCodeID = ?)"
         Dim oFilter As New ModelFilter
-        oFilter.Add("m.ModelCodeID IN (SELECT a.AccessoryModelCodeID FROM ModelAccessory a JOIN ModelCode o ON o.ModelCodeID = a.ModelCodeID " &
-                    "WHERE o.ComponentTypeID = (SELECT ComponentTypeID FROM ModelCode WHERE ModelCodeID = ?))", modelCodeID)
-        Return ModelTable(oFilter, True)
+        oFilter.Add("m.ModelCodeID IN (SELECT a.AccessoryModelCodeID " & sLinks & ")", modelCodeID)
+        Dim oTable As DataTable = ModelTable(oFilter, True)
+        oTable.Columns.Add("Qty", GetType(Integer))
+        For Each oRow As DataRow In oTable.Rows
+            oRow("Qty") = GetInteger(oConn, "SELECT MAX(a.Quantity) " & sLinks & " AND a.AccessoryModelCodeID = ?", modelCodeID, oRow("ModelCodeID"))
+        Next
+        Return oTable
     End Function
 
     Private Const DocumentColumns As String = "SELECT d.DocumentID, d.FileName, d.Description, f.FolderName, f.FolderPath, f.isWebFolder, d.DocCategory FROM Document d LEFT JOIN DocumentFolder f ON f.FolderID = d.FolderID "

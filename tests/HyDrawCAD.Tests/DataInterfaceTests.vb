@@ -34,7 +34,7 @@ Public Class DataInterfaceTests
             Assert.Equal({"GX-20"}, Rows(oData.GetLinkedCompDataByPartNumber("1", sBoth, "BF", "PUMP_FIXED", 1, Nothing, Nothing, Unit.Metric), "ModelCode"))
             Assert.Equal({"Acme Hydraulics", "Brook Fluid"}, Rows(oData.GetManufacturersWithComponentData(), "Manufacturer"))
             Dim oProps As Properties = oData.GetModelProperties("PV-100-A", Unit.Imperial)
-            Assert.Equal({"Rated Pressure {psi}=3046", "Max Temperature {degF}=176", "Description=Piston pump"}, oProps.Cast(Of PropertySpec).Select(Function(p) p.Name & "=" & p.Value))
+            Assert.Equal({"Model Code=PV-100-A", "Manufacturer=Acme Hydraulics", "Rated Pressure {psi}=3046", "Max Temperature {degF}=176", "Description=Piston pump"}, oProps.Cast(Of PropertySpec).Select(Function(p) p.Name & "=" & p.Value))
         End Using
     End Sub
 
@@ -70,7 +70,9 @@ Public Class DataInterfaceTests
                                               CatalogueFixture.Press("butOK")(f)
                                           End Sub
         Using oData As New ComponentData
-            Dim oShown = CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", Model("HX-1", "100", "50"), "Hydro Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("Yes"), PickPump, CatalogueFixture.Press("Yes"))
+            Dim oHX1 As ModelData = Model("HX-1", "100", "50")
+            oHX1.AddProperty(New PropertySpec With {.InternalName = "Weight", .Name = "Weight", .Value = "12"})
+            Dim oShown = CatalogueFixture.Answering(Sub() oData.SaveCompData("PUMP_VAR", oHX1, "Hydro Pump", "ISO Hydraulic", "Hydraulic", Unit.Metric), CatalogueFixture.Press("Yes"), PickPump, CatalogueFixture.Press("Yes"))
             Assert.Equal(3, oShown.Count)
             Assert.StartsWith("SelectComponentType|", oShown(1))
             Assert.Equal({"HX-1|Pump|100"}, Rows(oData.GetLinkedCompData("1", {"Acme Hydraulics"}, "HX", "PUMP_VAR", 1, Nothing, Nothing, Unit.Metric), "ModelCode", "ComponentType", "RatedPressure"))
