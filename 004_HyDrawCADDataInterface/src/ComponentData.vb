@@ -1427,8 +1427,8 @@ Public Class ComponentData : Implements IDisposable
     ''' <summary>
     ''' Saves a set of accessories. In service mode each accessory goes to SaveAccessory one at a
     ''' time. An exception that reaches this loop stops it, shows a message and returns False, and
-    ''' any accessories already saved stay saved. In local mode the whole collection goes to the
-    ''' manager in one call.
+    ''' any accessories already saved stay saved. In local mode each accessory goes to SaveAccessory
+    ''' too (it converts a copy of its values to database units).
     ''' </summary>
     Public Function SaveAccessories(ByVal oAccesris As Accessories, ByVal Application As String, ByVal UnitType As EnumUnitType) As Boolean
         If UseWCFService() = True Then
@@ -1448,8 +1448,10 @@ Public Class ComponentData : Implements IDisposable
             End Try
 
         Else
-            oAccesris = CType(ChangePropValueToDataBaseUnit(oAccesris, UnitType), Accessories)
-            Return oDataComponent.SaveAccessories(oAccesris, Application, UnitType)
+            For Each OneAccesory As Accessory In oAccesris
+                SaveAccessory(OneAccesory, Application, UnitType)
+            Next
+            Return True
         End If
 
     End Function

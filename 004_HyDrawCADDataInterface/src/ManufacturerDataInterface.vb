@@ -47,7 +47,7 @@ Public Class ManufacturerDataInterface
         If Value = "" Then
             Return String.Empty
         Else
-            Dim RetValue As String = String.Empty
+            Dim RetValue As String = Value
             Dim ValueLen As Integer = Value.Length
             ' Example: "210 bar" uppercases to "210 BAR", so the last three characters are
             ' removed at index 4, leaving "210 ", which the trim turns into "210".
@@ -61,8 +61,7 @@ Public Class ManufacturerDataInterface
                 Dim i As Integer = ValueLen - 2
                 RetValue = Value.Remove(i, 2)
             End If
-            ' When no listed suffix matches, RetValue is still empty, so the result is an
-            ' empty string, not the input.
+            ' When no listed suffix matches, the value is given back as it is.
             Return RetValue.Trim
         End If
 

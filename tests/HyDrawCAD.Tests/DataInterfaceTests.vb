@@ -82,4 +82,38 @@ Public Class DataInterfaceTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SavingAccessoriesAndAPortConvertsToDatabaseUnits()
+        Dim oAccessory As New Accessory With {.ComponentType = "Filter Element", .ModelData = Model("FE-20", "1450", "212")}
+        Dim oAccessories As New Accessories
+        oAccessories.Add(New Accessory With {.ComponentType = "Filter Element", .ModelData = Model("FE-21", "100", "50")})
+        Using oData As New ComponentData
+            oData.SaveAccessory(oAccessory, "Hydraulic", Unit.Imperial)
+            Assert.True(oData.SaveAccessories(oAccessories, "Hydraulic", Unit.Metric))
+            Assert.Equal({"FE-20|100|100", "FE-21|100|50"}, {"FE-20", "FE-21"}.Select(Function(c) c & "|" & String.Join("|", oData.GetModelProperties(c, Unit.Metric).Cast(Of PropertySpec).Where(Function(p) p.UnitCategory > 0).Select(Function(p) p.Value))))
+        End Using
+        Dim oPort As New ModelData
+        oPort.AddProperty(New PropertySpec With {.InternalName = "PortType", .Value = "SAE"})
+        oPort.AddProperty(New PropertySpec With {.InternalName = "PortSize", .Value = "SAE-8"})
+        oPort.AddProperty(New PropertySpec With {.InternalName = "RatedPressure", .Value = "5076", .Datatype = PropertySpec.EnumDataType.RealNumber, .UnitCategory = 1})
+        Using oPorts As New ExternalPortData
+            Assert.True(oPorts.SavePortDataToLibrary(oPort, Unit.Imperial))
+            Assert.Equal({"SAE-8|350"}, Rows(oPorts.GetPortSizeData("SAE", "SAE-8", Unit.Metric), "PortSize", "RatedPressure"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OtherDataAreasAnswerFromTheirDatabases()
+        Using oLines As New ConnectionLineData
+            Assert.Equal({True, False}, {oLines.CheckIfTableExists("PipeTube"), oLines.CheckIfTableExists("NoSuchTable")})
+        End Using
+        Dim oModel As New ModelData
+        For Each sPair In {({"ModelCode", "PV-100-A"}), ({"BaseModel", "PV-100"}), ({"Manufacturer", "Acme Hydraulics"})}
+            oModel.AddProperty(New PropertySpec With {.InternalName = sPair(0), .Value = sPair(1)})
+        Next
+        Dim oMaker As New ManufacturerDataInterface(oModel)
+        Assert.Equal("http://localhost/catalogue/Acme Hydraulics/PV-100/PV-100-A?symbol=PUMP_FIXED", oMaker.GetUrl("PUMP_FIXED"))
+        Assert.Equal({"210", "45", "12 kW"}, {oMaker.RemoveUnit("210 bar"), oMaker.RemoveUnit("45 Nm"), oMaker.RemoveUnit("12 kW")})
+    End Sub
+
 End Class
