@@ -7,23 +7,27 @@ Imports HyDrawCAD_DataInterface
 ''' <summary>
 ''' A data database made by part 002 from its scripts, in a folder of its own (the program's
 ''' folders follow XDG_DATA_HOME here), with catalogue rows of two pump makers, and an open
-''' drawing in the host stand-in. Shared by the tests of part 004.
+''' drawing in the host stand-in. Shared by the tests of part 004. Part 004 keeps the data
+''' database it opens first for the whole process, so every test uses this one folder.
 ''' </summary>
 Public Class CatalogueFixture
     Implements IDisposable
 
-    Private ReadOnly sOldHome As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "hydraw004-" & Guid.NewGuid().ToString("N"))
+    Public Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "hydraw004-" & Guid.NewGuid().ToString("N"))
+
+    Public Shared Sub UseTestFolders()
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Folder)
+    End Sub
 
     Public Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Folder)
+        UseTestFolders()
         Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Add("")
         Using New HyDrawGenData()
         End Using
         Using oConn As New OdbcConnection("Driver=SQLite3;Database=" & Path.Combine(New HyDrawCAD2022_Utility.CUtility().DataPath, "HyDrawData.db") & ";")
             oConn.Open()
             For Each sRow As String In Catalogue
-                Using oCommand As New OdbcCommand("INSERT INTO " & sRow, oConn)
+                Using oCommand As New OdbcCommand("INSERT OR IGNORE INTO " & sRow, oConn)
                     oCommand.ExecuteNonQuery()
                 End Using
             Next
@@ -44,7 +48,6 @@ Public Class CatalogueFixture
         "ModelAccessory (ModelCodeID, AccessoryModelCodeID, Quantity) VALUES (1, 4, 2)"}
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", sOldHome)
     End Sub
 
     ''' <summary>

@@ -21,6 +21,7 @@ Public Class OnlineCatalogue
                                Path.Combine(sRoot, "stubs", "HyDrawDataService", "sample", "catalogue.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim sLine As String = Server.StandardOutput.ReadLine()
         If sLine Is Nothing OrElse Not sLine.Contains("listening on http://localhost:") Then Throw New InvalidOperationException("The catalogue service did not start: " & sLine)
+        CatalogueFixture.UseTestFolders()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
