@@ -2,8 +2,8 @@
 ' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
 ' extension application or command methods, registers their commands and initialises them, then runs
 ' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
-' command read their answers from the following lines. Host commands: QUIT, SAVEAS and the editing
-' commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT).
+' command read their answers from the following lines. Host commands: QUIT, SAVEAS, OPEN, NEW and the
+' editing commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT).
 '
 ' Usage: acad.exe [plug-in folder] [drawing file]   (default folder: ../plugins next to this program)
 
@@ -245,6 +245,9 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
+            Case "OPEN", "NEW"
+                Dim sHost = sName.ToUpperInvariant()
+                RunCommand(oDoc, sHost, CommandFlags.Session, Sub() OpenOrNew(sHost, sRest))
             Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT"
                 Dim sHost = sName.ToUpperInvariant()
                 RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc))
@@ -322,6 +325,29 @@ Friend NotInheritable Class Session
         oDoc.Database.SaveAs(sFile, DwgVersion.Current)
         oDoc.Rename(Path.GetFullPath(sFile))
         Console.WriteLine("Saved " & sFile)
+    End Sub
+
+    ''' <summary>
+    ''' OPEN [file]: opens a drawing; NEW [template, "." for none]: makes a new drawing. The file name
+    ''' follows or is asked for; the drawing becomes the active one.
+    ''' </summary>
+    Private Shared Sub OpenOrNew(ByVal sName As String, ByVal sFile As String)
+        If sFile = "" Then
+            Console.Write(If(sName = "OPEN", "Enter name of drawing to open: ", "Enter template file name or [. (for none)] <.>: "))
+            sFile = CommandInput.NextLine()
+            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "^C" Then
+                Console.WriteLine("*Cancel*")
+                Throw New OperationCanceledException()
+            End If
+            Console.WriteLine(sFile)
+            sFile = sFile.Trim()
+        End If
+        If sName = "NEW" Then
+            Core.Application.DocumentManager.Add(If(sFile = ".", "", sFile))
+        Else
+            Core.Application.DocumentManager.Open(sFile, False)
+        End If
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
     End Sub
 
     ''' <summary>QUIT: closes the documents, ends each extension application (Terminate) and the session.</summary>

@@ -401,8 +401,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Private Function AddDocument(ByVal oDb As Database, ByVal sName As String) As Document
             Dim oDoc As New Document(oDb, sName)
             moDocs.Add(oDoc)
-            RaiseEvent DocumentCreated(Me, New DocumentCollectionEventArgs(oDoc))
+            ' As the host: the new drawing becomes the current (and active) one first, so that
+            ' DocumentCreated finds it as MdiActiveDocument.
             Activate(oDoc)
+            RaiseEvent DocumentCreated(Me, New DocumentCollectionEventArgs(oDoc))
             Return oDoc
         End Function
 
