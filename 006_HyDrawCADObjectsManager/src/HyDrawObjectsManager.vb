@@ -37,7 +37,8 @@ Partial Public Class HyDrawObjectsManager
     ''' <summary>
     ''' Commands in this list mark their new symbols with isPasteClip False when they reach
     ''' AddNewItemsToActiveHyDrawSystem. Every other handled command passes True. For example,
-    ''' INSERTSYMBOL gives False and COPY gives True.
+    ''' INSERTSYMBOL gives False and COPY gives True. Names are matched whole, so the host's
+    ''' INSERT (handled through CommandstoHandle) numbers its new symbols.
     ''' </summary>
     Private Const commandsWithItemID As String = "INSERTSYMBOL|FINDNINSERTSYMBOL|HYDRAWINSERTORIFICEDISC|ENVELOPE|INSERTGAUGEPORT|INSERTSUBSYS|INSERTEXTPORT|INSERTFROMPARTSLIST|CONVERTTOHYDRAW|"
     '' Handle only , If These commands are Active 
@@ -234,7 +235,7 @@ Partial Public Class HyDrawObjectsManager
                 ' and then removed within the same command.
                 If NewSymbols.Count > 0 Then
                     Dim isPasteClip As Boolean = True
-                    If commandsWithItemID.Contains(e.GlobalCommandName.ToUpperInvariant) Then
+                    If ("|" & commandsWithItemID).Contains("|" & e.GlobalCommandName.ToUpperInvariant & "|") Then
                         isPasteClip = False
                     End If
                     Log("11")

@@ -234,10 +234,15 @@ Friend NotInheritable Class EditCommands
     ''' <summary>
     ''' INSERT: a block of the drawing or a drawing file (its model space becomes a block named after
     ''' the file), insertion point, X and Y scale, rotation in degrees, then each attribute's value.
+    ''' As the host, the new block reference carries no xdata and no extension dictionary of its own. A
+    ''' name starting with "*" inserts the block exploded: copies of its entities (with their xdata and
+    ''' extension dictionaries) at the insertion point, one scale factor, rotation.
     ''' </summary>
     Private Shared Sub Insert(ByVal oDoc As Document)
         Dim oDb = oDoc.Database
         Dim sName = Ask("Enter block name: ")
+        Dim bExplode = sName.StartsWith("*")
+        If bExplode Then sName = sName.Substring(1).Trim()
         If sName = "" Then Return
         Dim oBlockId = oDb.BlockTable.Find(sName)
         If oBlockId.IsNull Then
@@ -256,6 +261,13 @@ Friend NotInheritable Class EditCommands
         End If
         Dim sKey As String = Nothing
         Dim p = AskPoint(oDoc.Editor, "Specify insertion point", False, sKey).Value
+        If bExplode Then
+            Dim dScale = AskNumber("Specify scale factor for XYZ axes <1>: ", 1)
+            Dim dAngle = AskNumber("Specify rotation angle <0>: ", 0) * Math.PI / 180
+            Dim m = New BlockReference(p, oBlockId) With {.Rotation = dAngle, .ScaleFactors = New Scale3d(dScale)}.BlockTransform
+            CopyAll(oDb, CType(oBlockId.Target, BlockTableRecord).Entities.Where(Function(i) Not i.IsErased).ToArray(), m)
+            Return
+        End If
         Dim sx = AskNumber("Enter X scale factor <1>: ", 1)
         Dim sy = AskNumber("Enter Y scale factor <use X scale factor>: ", sx)
         Dim dRotation = AskNumber("Specify rotation angle <0>: ", 0) * Math.PI / 180
