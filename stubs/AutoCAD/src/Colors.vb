@@ -72,7 +72,7 @@ Namespace Autodesk.AutoCAD.Colors
             Dim iBest As Short = 7, dBest = Double.MaxValue
             For i As Short = 1 To CShort(maAci.Length - 1)
                 Dim a = maAci(i)
-                Dim d = CDbl(a.R - c.R) ^ 2 + CDbl(a.G - c.G) ^ 2 + CDbl(a.B - c.B) ^ 2
+                Dim d = (CDbl(a.R) - c.R) ^ 2 + (CDbl(a.G) - c.G) ^ 2 + (CDbl(a.B) - c.B) ^ 2
                 If d < dBest Then dBest = d : iBest = i
             Next
             Return iBest

@@ -138,9 +138,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
+        ''' <summary>The custom data of the first cell; as the host, a key it does not hold is an error.</summary>
         Public Function GetCustomData(ByVal key As String) As Object
             Dim o As Object = Nothing
-            First.Custom.TryGetValue(key, o)
+            If Not First.Custom.TryGetValue(key, o) Then Throw New RtException(ErrorStatus.KeyNotFound, key)
             Return o
         End Function
     End Class
