@@ -31,11 +31,11 @@ Partial Public Class HyDrawObjectsManager
         drgSettings = HyDrawCAD2022_Utility.CUtility.ReadData(mDocument)
         Dim partListIDs() As ObjectId
 
-        ' A one-item filter on the extended-data string "VESTHyDrawPartsList" selects only
+        ' A one-item filter on the registered application "VESTHyDrawPartsList" selects only
         ' entities that carry this marker, which is the same marker written back to a changed
         ' table below.
         Dim ftb(0) As TypedValue
-        ftb.SetValue(New TypedValue(DxfCode.ExtendedDataAsciiString, "VESTHyDrawPartsList"), 0)
+        ftb.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawPartsList"), 0)
         Dim filter As New SelectionFilter(ftb)
         Dim pr As PromptSelectionResult = mDocument.Editor.SelectAll(filter)
         Dim ss As SelectionSet = pr.Value
@@ -465,12 +465,12 @@ Partial Public Class HyDrawObjectsManager
                                 Next
                                 ' Once the table has changed, the app name is registered and the
                                 ' table's XData is replaced. The new XData starts with the same
-                                ' marker string, so the table is still found by the SelectAll
+                                ' application name, so the table is still found by the SelectAll
                                 ' filter next time.
                                 If cssVerify Then
                                     RegisterXDataApp(mDocument, tr, "VESTHyDrawPartsList")
                                     Dim rcbCo As New ResultBuffer
-                                    rcbCo.Add(New TypedValue(CType(DxfCode.ExtendedDataAsciiString, Integer), "VESTHyDrawPartsList"))
+                                    rcbCo.Add(New TypedValue(CType(DxfCode.ExtendedDataRegAppName, Integer), "VESTHyDrawPartsList"))
                                     rcbCo.Add(New TypedValue(CType(DxfCode.ExtendedDataReal, Integer), False))
                                     mPartListTable.XData = rcbCo
 

@@ -6,10 +6,10 @@
 ''' </summary>
 Public Class HyDSystem
 
-    Public ReadOnly Property Components As New Items(Of Component)
-    Public ReadOnly Property Envelopes As New Items(Of Envelope)
-    Public ReadOnly Property Ports As New Items(Of Port)
-    Public ReadOnly Property Connections As New Items(Of Connection)
+    Public ReadOnly Property Components As New Items(Of Component)(Me)
+    Public ReadOnly Property Envelopes As New Items(Of Envelope)(Me)
+    Public ReadOnly Property Ports As New Items(Of Port)(Me)
+    Public ReadOnly Property Connections As New Items(Of Connection)(Me)
     Public ReadOnly Property Accessories As New Accessories
 
     Public Event ObjectItemIDChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
@@ -48,6 +48,23 @@ Public Class HyDSystem
         Next
     End Sub
 
+    ''' <summary>
+    ''' From now on a change of the item's item ID, assembly ID, model data or design data value
+    ''' raises the matching change event of this model.
+    ''' </summary>
+    Friend Sub Watch(ByVal oItem As ComponentBase)
+        Watch(oItem, {oItem.Symbol.ItemID}, Sub(e) RaiseEvent ObjectItemIDChanged(Me, e))
+        Watch(oItem, {oItem.Symbol.AssemblyID}, Sub(e) RaiseEvent ObjectAssemblyIDChanged(Me, e))
+        Watch(oItem, oItem.ModelData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectModelDataValeChanged(Me, e))
+        Watch(oItem, oItem.DesignData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectDesignDataValeChanged(Me, e))
+    End Sub
+
+    Private Shared Sub Watch(ByVal oItem As ComponentBase, ByVal oProperties As IEnumerable(Of PropertySpec), ByVal oRaise As Action(Of ObjectPropertyChangedEventArgs))
+        For Each oProperty As PropertySpec In oProperties
+            oProperty.ValueChanged = Sub(p, sOld) oRaise(New ObjectPropertyChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = p, .OldValue = sOld})
+        Next
+    End Sub
+
     Private Function AllItems() As IItems()
         Return New IItems() {Components, Envelopes, Ports, Connections}
     End Function
@@ -68,9 +85,15 @@ End Interface
 Public Class Items(Of T As ComponentBase) : Implements IEnumerable, IItems
 
     Private ReadOnly oList As New List(Of T)
+    Private ReadOnly oSystem As HyDSystem
+
+    Friend Sub New(ByVal oSystem As HyDSystem)
+        Me.oSystem = oSystem
+    End Sub
 
     Public Sub Add(ByVal oItem As T)
         oList.Add(oItem)
+        oSystem.Watch(oItem)
     End Sub
 
     Public ReadOnly Property Count As Integer

@@ -39,6 +39,20 @@ Partial Public Class PropertySpec
     ''' </summary>
     Public Property IsReadonly As Boolean
 
+    Private msValue As String = String.Empty
+
+    ''' <summary>
+    ''' Told of each change of Value, with the property and its value before (set by the HyDSystem
+    ''' that holds the property's object, which raises its change event).
+    ''' </summary>
+    Friend Property ValueChanged As Action(Of PropertySpec, String)
+
+    Private Sub SetValue(ByVal sValue As String)
+        Dim sOld As String = msValue
+        msValue = sValue
+        If sOld <> sValue AndAlso ValueChanged IsNot Nothing Then ValueChanged.Invoke(Me, sOld)
+    End Sub
+
 End Class
 
 Partial Public Class Accessory

@@ -31,7 +31,14 @@ Public Class PropertySpec
 
     Public Property InternalName As String = String.Empty
     Public Property Name As String = String.Empty
-    Public Property Value As String = String.Empty
+    Public Property Value As String
+        Get
+            Return msValue
+        End Get
+        Set(ByVal value As String)
+            SetValue(value)
+        End Set
+    End Property
     Public Property InitalValue As String = String.Empty
     Public Property SortKey As Integer
     Public Property Datatype As EnumDataType = EnumDataType.Text
