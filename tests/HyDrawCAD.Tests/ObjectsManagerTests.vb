@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Reflection
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
 Imports HyDrawCAD_ObjectsManager
 Imports HyDrawCAD2022_Utility
 Imports Xunit
@@ -21,31 +20,34 @@ Public Class ObjectsManagerTests
         oManager.Terminate()
     End Sub
 
+    Private Shared ReadOnly sSample As String = Path.Combine(Path.GetDirectoryName(GetType(ObjectsManagerTests).Assembly.Location), "..", "..", "006_HyDrawCADObjectsManager", "sample")
+
+    Private Shared Function CopyOfSample() As String
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
+        File.Copy(Path.Combine(sSample, "schematic.dwg"), sFile)
+        Return sFile
+    End Function
+
     ''' <summary>
-    ''' A copy of the sample opened as the active drawing, and the objects manager started on it as
-    ''' the start program starts it (the stand-in raises DocumentCreated before it makes an opened
-    ''' drawing active, so the manager hooks only the drawing open when it starts).
+    ''' A copy of the sample opened as the active drawing (with the settings given), and the objects
+    ''' manager started on it as the start program starts it.
     ''' </summary>
     Private Function OpenSample(Optional ByVal oSettings As Settings = Nothing) As Document
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(ObjectsManagerTests).Assembly.Location), "..", "..", "006_HyDrawCADObjectsManager", "sample", "schematic.dwg"), sFile)
-        Dim oDoc As Document = Acad.DocumentManager.Open(sFile, False)
+        Dim oDoc As Document = Acad.DocumentManager.Open(CopyOfSample(), False)
         If oSettings IsNot Nothing Then CUtility.SaveData(oSettings, oDoc)
         oManager.Initialize()
         Return oDoc
     End Function
 
     ''' <summary>
-    ''' Runs the work between CommandWillStart and CommandEnded, the command in progress, as the
-    ''' start program runs a command.
+    ''' Types a command line and its prompts' answers at the start program (its host commands run
+    ''' between CommandWillStart and CommandEnded on the active drawing).
     ''' </summary>
-    Private Shared Sub RunCommand(ByVal oDoc As Document, ByVal sName As String, ByVal oWork As Action)
-        Dim oField As FieldInfo = GetType(Document).GetField("msCommand", BindingFlags.NonPublic Or BindingFlags.Instance)
-        oField.SetValue(oDoc, sName)
-        GetType(Document).GetMethod("RaiseCommandWillStart", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oDoc, {sName})
-        oWork()
-        GetType(Document).GetMethod("RaiseCommandEnded", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oDoc, {sName})
-        oField.SetValue(oDoc, "")
+    Private Shared Sub Typed(ByVal sCommand As String, ParamArray asAnswers As String())
+        Dim oInput As Type = GetType(Document).Assembly.GetType("Autodesk.AutoCAD.ApplicationServices.CommandInput")
+        oInput.GetProperty("Reader", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Func(Of String)(Function() Nothing))
+        oInput.GetMethod("Queue", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {String.Join(vbLf, asAnswers) & vbLf})
+        Assembly.Load("acad").GetType("Host.Session").GetMethod("Execute", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {sCommand, False})
     End Sub
 
     Private Shared Function ItemLabel(ByVal oDoc As Document, ByVal lHandle As Long) As String
@@ -56,28 +58,21 @@ Public Class ObjectsManagerTests
         End Using
     End Function
 
-    ''' <summary>
-    ''' What COPY does to the database: a new symbol like valve 26 (its block, ITEM# label and data).
-    ''' </summary>
-    Private Shared Function CopyValve(ByVal oDoc As Document) As Long
-        Dim oDb As Database = oDoc.Database
-        Using oTrans As Transaction = oDb.TransactionManager.StartTransaction()
-            Dim oSource As BlockReference = oTrans.GetObject(oDb.GetObjectId(False, New Handle(26), 0), OpenMode.ForRead)
-            Dim oSpace As BlockTableRecord = oTrans.GetObject(oDb.CurrentSpaceId, OpenMode.ForWrite)
-            Dim oCopy As New BlockReference(New Point3d(100, 20, 0), oSource.BlockTableRecord)
-            oSpace.AppendEntity(oCopy)
-            oTrans.AddNewlyCreatedDBObject(oCopy, True)
-            Dim oLabel As New AttributeReference With {.Tag = "ITEM#", .TextString = "1"}
-            oCopy.AttributeCollection.AppendAttribute(oLabel)
-            oTrans.AddNewlyCreatedDBObject(oLabel, True)
-            oCopy.XData = oSource.GetXDataForApplication("VESTHyDraw")
-            oCopy.CreateExtensionDictionary()
-            Dim oSourceData As Xrecord = oTrans.GetObject(CType(oTrans.GetObject(oSource.ExtensionDictionary, OpenMode.ForRead), DBDictionary).GetAt("VESTHyDraw"), OpenMode.ForRead)
-            Dim oData As New Xrecord With {.Data = oSourceData.Data}
-            CType(oTrans.GetObject(oCopy.ExtensionDictionary, OpenMode.ForWrite), DBDictionary).SetAt("VESTHyDraw", oData)
-            oTrans.AddNewlyCreatedDBObject(oData, True)
-            oTrans.Commit()
-            Return oCopy.Handle.Value
+    ''' <summary>The ITEM# labels of valve 26 and of the newest symbol of the model, and its item ID.</summary>
+    Private Shared Function Labels(ByVal oDoc As Document) As String()
+        Dim oNew = HyDrawObjectsManager.ActiveHydrawSystem.Components.Cast(Of HyDrawSystem.Component)().Last()
+        Return {ItemLabel(oDoc, 26), ItemLabel(oDoc, CLng(oNew.NameID)), oNew.Symbol.ItemID.Value}
+    End Function
+
+    ''' <summary>The parts list's custom data of a row (column -1) or cell, Nothing where it has none.</summary>
+    Private Shared Function Mark(ByVal oDoc As Document, ByVal iRow As Integer, ByVal iColumn As Integer, ByVal sKey As String) As Object
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oTable As Table = oTrans.GetObject(oDoc.Database.GetObjectId(False, New Handle(34), 0), OpenMode.ForRead)
+            Try
+                Return If(iColumn < 0, oTable.Rows(iRow), oTable.Cells(iRow, iColumn)).GetCustomData(sKey)
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Return Nothing
+            End Try
         End Using
     End Function
 
@@ -90,37 +85,74 @@ Public Class ObjectsManagerTests
         Assert.Same(oSystem, HyDrawObjectsManager.ActiveHydrawSystem)
     End Sub
 
+    <Fact>
+    Public Sub DrawingOpenedLaterGetsItsOwnModelAndItsEditsAreTracked()
+        Dim oFirst As Document = OpenSample()
+        Typed("OPEN", CopyOfSample())
+        Dim oDoc As Document = Acad.DocumentManager.MdiActiveDocument
+        Assert.NotSame(oFirst, oDoc)
+        Assert.Same(HyDrawObjectsManager.HyDSystemCol(oDoc.Window.Handle), HyDrawObjectsManager.ActiveHydrawSystem)
+        Typed("COPY", "1A", "0,0", "50,-40", "")
+        Assert.Equal({"1.1", "1.2", "1.2"}, Labels(oDoc))
+    End Sub
+
     ''' <summary>
     ''' COPY numbers the copy by the drawing's naming style: the next number, or with identical
-    ''' models grouped the source's number with counts (the source relabelled too).
+    ''' models grouped the source's number with counts (the source relabelled too), joined by the
+    ''' component separator (AlphaSequential relabels the source without one).
     ''' </summary>
     <Theory>
-    <InlineData(Settings.EnumNamingStyle.Sequential, False, "1", "3")>
-    <InlineData(Settings.EnumNamingStyle.DotBased, True, "1.1", "1.2")>
-    <InlineData(Settings.EnumNamingStyle.DotBased, False, "1", "3")>
-    Public Sub CopyNumbersTheCopy(ByVal eStyle As Settings.EnumNamingStyle, ByVal bGroup As Boolean, ByVal sSource As String, ByVal sCopy As String)
-        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = eStyle, .CompGroupIdenticalItems = bGroup, .LastItemIDUsed = "2"})
-        Dim lCopy As Long
-        RunCommand(oDoc, "COPY", Sub() lCopy = CopyValve(oDoc))
-        Assert.Equal({sSource, sCopy}, {ItemLabel(oDoc, 26), ItemLabel(oDoc, lCopy)})
-        Assert.Equal(sCopy, HyDrawObjectsManager.ActiveHydrawSystem.Components.ItembyNameID(lCopy.ToString()).Symbol.ItemID.Value)
+    <InlineData(Settings.EnumNamingStyle.Sequential, False, Settings.EnumItemIDSeparator.Dot, "1", "3")>
+    <InlineData(Settings.EnumNamingStyle.DotBased, True, Settings.EnumItemIDSeparator.Dot, "1.1", "1.2")>
+    <InlineData(Settings.EnumNamingStyle.DotBased, False, Settings.EnumItemIDSeparator.Dot, "1", "3")>
+    <InlineData(Settings.EnumNamingStyle.HyphenBased, True, Settings.EnumItemIDSeparator.Dash, "1-1", "1-2")>
+    <InlineData(Settings.EnumNamingStyle.AlphaSequential, True, Settings.EnumItemIDSeparator.None, "1A", "1B")>
+    Public Sub CopyNumbersTheCopy(ByVal eStyle As Settings.EnumNamingStyle, ByVal bGroup As Boolean, ByVal eSeparator As Settings.EnumItemIDSeparator, ByVal sSource As String, ByVal sCopy As String)
+        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = eStyle, .CompGroupIdenticalItems = bGroup, .ComponentItemIDSeparator = eSeparator, .LastItemIDUsed = "2"})
+        Typed("COPY", "1A", "0,0", "50,-40", "")
+        Assert.Equal({sSource, sCopy, sCopy}, Labels(oDoc))
+    End Sub
+
+    ''' <summary>
+    ''' INSERT of a symbol drawing file exploded ("*file") brings the symbol in with its data, and
+    ''' it is numbered as a copy; the parts-list row of the relabelled source is marked changed.
+    ''' </summary>
+    <Fact>
+    Public Sub InsertNumbersTheInsertedSymbol()
+        Dim oDoc As Document = OpenSample()
+        Typed("INSERT", "*" & Path.Combine(sSample, "dv10.dwg"), "100,0", "", "")
+        Assert.Equal({"1.1", "1.2", "1.2"}, Labels(oDoc))
+        Assert.Equal({"True", "1.1"}, {Mark(oDoc, 1, -1, "IsChanged"), Mark(oDoc, 1, 0, "ITEMID")})
     End Sub
 
     <Fact>
     Public Sub EraseMarksThePartsListRow()
         Dim oDoc As Document = OpenSample()
-        RunCommand(oDoc, "ERASE",
-            Sub()
-                Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
-                    oTrans.GetObject(oDoc.Database.GetObjectId(False, New Handle(30), 0), OpenMode.ForWrite).Erase()
-                    oTrans.Commit()
-                End Using
-            End Sub)
-        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
-            Dim oTable As Table = oTrans.GetObject(oDoc.Database.GetObjectId(False, New Handle(34), 0), OpenMode.ForRead)
-            Assert.Equal({Nothing, "True"}, {oTable.Rows(1).GetCustomData("IsErased"), oTable.Rows(2).GetCustomData("IsErased")})
-        End Using
+        Typed("ERASE", "1E")
+        Assert.Equal({Nothing, "True"}, {Mark(oDoc, 1, -1, "IsErased"), Mark(oDoc, 2, -1, "IsErased")})
         Assert.Null(HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(30))
+    End Sub
+
+    <Fact>
+    Public Sub ChangedPropertyMarksItsRow()
+        Dim oDoc As Document = OpenSample()
+        HyDrawObjectsManager.ActiveHydrawSystem.Components.ItembyNameID("30").ModelData("ModelCode").Value = "PU-25"
+        Assert.Equal({Nothing, "True", "PU-25"}, {Mark(oDoc, 1, -1, "IsChanged"), Mark(oDoc, 2, -1, "IsChanged"), Mark(oDoc, 2, 1, "MODELCODE")})
+    End Sub
+
+    ''' <summary>
+    ''' The calls other parts make after changing a symbol: AssignItemID numbers it in the drawing,
+    ''' UpdateActiveHyDrawSystem reads it into the model, UpdatePartListTableforActiveSystem marks its
+    ''' parts-list row changed with the new item ID.
+    ''' </summary>
+    <Fact>
+    Public Sub PublicCallsRenumberAndMarkTheRow()
+        Dim oDoc As Document = OpenSample(New Settings With {.LastItemIDUsed = "2"})
+        Dim oIds As New ObjectIdCollection({oDoc.Database.GetObjectId(False, New Handle(30), 0)})
+        HyDrawObjectsManager.AssignItemID(oIds(0))
+        HyDrawObjectsManager.UpdateActiveHyDrawSystem(oIds, False)
+        HyDrawObjectsManager.UpdatePartListTableforActiveSystem(oIds, False)
+        Assert.Equal({"3", "3", "True", "3"}, {ItemLabel(oDoc, 30), HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(30).Symbol.ItemID.Value, Mark(oDoc, 2, -1, "IsChanged"), Mark(oDoc, 2, 0, "ITEMID")})
     End Sub
 
 End Class
