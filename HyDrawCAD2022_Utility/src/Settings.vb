@@ -90,6 +90,10 @@ Partial Public Class Settings
     Public Property AccessoryBalloonType As EnumBalloonType = EnumBalloonType.None
     Public Property HoseBalloonType As EnumBalloonType = EnumBalloonType.None
     Public Property SubSystemBalloonType As EnumBalloonType = EnumBalloonType.None
+    ''' <summary>
+    ''' The radius of the dot drawn where a connection line ends on another one.
+    ''' </summary>
+    Public Property ConnectorSize As Double = 0.5
 
     ''' <summary>
     ''' The item ID and hose ID last given in the Sequential style, and the ISO prefix in use.

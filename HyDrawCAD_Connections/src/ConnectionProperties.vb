@@ -2,6 +2,7 @@ Imports System.Xml.Linq
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
+Imports HyDrawCAD2022_Utility
 Imports HyDrawCAD_InsertSymbol
 Imports HyDrawSystem
 
@@ -28,8 +29,41 @@ Public Class ConnectionProperties
     ''' <summary>
     ''' Fills a model connection from the line or connector symbol.
     ''' </summary>
-    Public Sub ReadData(ByVal oEntity As Entity, ByVal oConnection As Connection)
+    Public Sub ReadData(ByVal oEntity As Entity, ByVal oConnection As HyDrawSystem.Connection)
         Call New SymbolProperty(acDocument).ReadData(oEntity, oConnection)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the line's model and design data into the model connection.
+    ''' </summary>
+    Public Sub ReadConnectionModelProperties(ByVal acTrans As Transaction, ByVal oEntity As Entity, ByVal oConnection As HyDrawSystem.Connection)
+        Dim oXml As XElement = ReadXml(acTrans, oEntity)
+        If oXml Is Nothing Then Return
+        ReadSection(oXml.Element("ModelData"), oConnection.ModelData)
+        ReadSection(oXml.Element("DesignData"), oConnection.DesignData)
+    End Sub
+
+    ''' <summary>
+    ''' Brings a line of the older format (no Version) to the current one: its line type
+    ''' (ModelData LineType) becomes its ConnectionType, its old connection type its Connection
+    ''' (Tank as Reservoir, Pilot as Control), with the connector type and application given and
+    ''' Version 2021. The settings are those of the drawing; a line without model data needs none.
+    ''' </summary>
+    Public Sub ChangePhysicalConnectionPropertiesForUpdateDrawing(ByVal acTrans As Transaction, ByVal oEntity As Entity, ByVal oSettings As Settings,
+                                                                  ByVal ConnectionType As String, ByVal LineType As String, ByVal Application As String, ByVal ConnectorType As String)
+        Dim oXml As XElement = If(ReadXml(acTrans, oEntity), New XElement("HyDraw"))
+        oXml.Elements("ModelData").Elements("Property").Where(Function(p) CStr(p.Attribute("InternalName")) = "LineType").Remove()
+        oXml.Elements("InternalProperties").Elements("Property").Where(Function(p) CStr(p.Attribute("InternalName")) = "ConnectionType").Remove()
+        SetValue(oXml, "InternalProperties", "ConnectionType", LineType)
+        Select Case ConnectionType.ToUpperInvariant()
+            Case "TANK" : ConnectionType = "Reservoir"
+            Case "PILOT" : ConnectionType = "Control"
+        End Select
+        SetValue(oXml, "InternalProperties", "Connection", ConnectionType)
+        SetValue(oXml, "InternalProperties", "ConnectorType", ConnectorType)
+        SetValue(oXml, "InternalProperties", "Application", Application)
+        SetValue(oXml, "InternalProperties", "Version", "2021")
+        WriteXml(acTrans, oEntity, oXml)
     End Sub
 
     ''' <summary>

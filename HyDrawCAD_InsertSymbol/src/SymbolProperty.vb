@@ -157,6 +157,16 @@ Public Class SymbolProperty
         Return GetInternal(SymbolID, "AssemblyID")
     End Function
 
+    ''' <summary>
+    ''' The decimal handle the entity had in the drawing it was copied from (a symbol of a
+    ''' sub-system keeps it as &lt;CompHandle&gt;ITEM#&lt;SymbolID&gt;handle&lt;/SymbolID&gt;&lt;/CompHandle&gt; in
+    ''' its xdata ComponentHandleStr); its own handle when it keeps none.
+    ''' </summary>
+    Public Function oEntOriginalHandle(ByVal oEntity As DBObject) As String
+        Dim oSymbolID As XElement = ReadXDataXml(oEntity, "ComponentHandleStr")?.Element("SymbolID")
+        Return If(oSymbolID Is Nothing, oEntity.Handle.Value.ToString(), oSymbolID.Value)
+    End Function
+
     Private Function GetInternal(ByVal SymbolID As ObjectId, ByVal sName As String) As String
         Return WithEntity(SymbolID, Function(t, e) GetValue(ReadXml(t, e), "InternalProperties", sName))
     End Function

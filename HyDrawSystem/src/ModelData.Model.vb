@@ -11,12 +11,6 @@ Partial Public Class Properties
         Return Item(internalName) IsNot Nothing
     End Function
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
 End Class
 
 ''' <summary>

@@ -1,12 +1,11 @@
 ''' <summary>
-''' An ordered collection of PropertySpec, found by position or by internal name.
+''' An ordered collection of PropertySpec, found by position or by internal name (a CollectionBase,
+''' as part 008 reads it).
 ''' </summary>
-Public Class Properties : Implements IEnumerable
-
-    Private ReadOnly oList As New List(Of PropertySpec)
+Public Class Properties : Inherits CollectionBase
 
     Public Sub AddProperty(ByVal oProperty As PropertySpec)
-        oList.Add(oProperty)
+        List.Add(oProperty)
     End Sub
 
     ''' <summary>
@@ -14,7 +13,7 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal index As Integer) As PropertySpec
         Get
-            Return oList(index)
+            Return CType(List(index), PropertySpec)
         End Get
     End Property
 
@@ -23,13 +22,9 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal internalName As String) As PropertySpec
         Get
-            Return oList.FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
+            Return InnerList.Cast(Of PropertySpec)().FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return oList.GetEnumerator()
-    End Function
 
 End Class
 
