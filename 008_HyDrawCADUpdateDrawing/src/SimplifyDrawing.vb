@@ -272,7 +272,7 @@ Public Class SimplifyDrawing
                     Case 3
                         SimplifiedDWGDatabase.SaveAs(strPath, DwgVersion.AC1021)
                     Case 4
-                        SimplifiedDWGDatabase.SaveAs(strPath, DwgVersion.AC1015)
+                        SimplifiedDWGDatabase.SaveAs(strPath, DwgVersion.AC1018)
                     Case 5
                         SimplifiedDWGDatabase.SaveAs(strPath, DwgVersion.AC1015)
                     Case 6
@@ -284,9 +284,9 @@ Public Class SimplifyDrawing
                     Case 9
                         SimplifiedDWGDatabase.DxfOut(strPath, VerNumb, DwgVersion.AC1021)
                     Case 10
-                        SimplifiedDWGDatabase.DxfOut(strPath, VerNumb, DwgVersion.AC1015)
+                        SimplifiedDWGDatabase.DxfOut(strPath, VerNumb, DwgVersion.AC1018)
                     Case 11
-                        SimplifiedDWGDatabase.DxfOut(strPath, VerNumb, DwgVersion.AC1014)
+                        SimplifiedDWGDatabase.DxfOut(strPath, VerNumb, DwgVersion.AC1015)
                 End Select
 
             End Using
@@ -402,7 +402,7 @@ Public Class SimplifyDrawing
         Dim db As New Database(False, True)
         Try
             'try to use same method of reading as in AddTextToDWG
-            db.ReadDwgFile(filepath.item1, System.IO.FileShare.ReadWrite, False, "")
+            If filepath.item2 >= 6 Then db.DxfIn(filepath.item1, Nothing) Else db.ReadDwgFile(filepath.item1, System.IO.FileShare.ReadWrite, False, "")
             ' CloseInput(True) loads everything and releases the file, which lets the SaveAs at
             ' the end write back to the same path.
             db.CloseInput(True)
@@ -493,7 +493,7 @@ Public Class SimplifyDrawing
             Case 3
                 db.SaveAs(strPath, DwgVersion.AC1021)
             Case 4
-                db.SaveAs(strPath, DwgVersion.AC1015)
+                db.SaveAs(strPath, DwgVersion.AC1018)
             Case 5
                 db.SaveAs(strPath, DwgVersion.AC1015)
             Case 6
@@ -505,9 +505,9 @@ Public Class SimplifyDrawing
             Case 9
                 db.DxfOut(strPath, VerNumb, DwgVersion.AC1021)
             Case 10
-                db.DxfOut(strPath, VerNumb, DwgVersion.AC1015)
+                db.DxfOut(strPath, VerNumb, DwgVersion.AC1018)
             Case 11
-                db.DxfOut(strPath, VerNumb, DwgVersion.AC1014)
+                db.DxfOut(strPath, VerNumb, DwgVersion.AC1015)
         End Select
 
 
@@ -573,7 +573,7 @@ Public Class SimplifyDrawing
         For Each layerID As ObjectId In LayerTable
             LayerTableRecord = acTrans.GetObject(layerID, OpenMode.ForRead)
             LayerTableRecord.UpgradeOpen()
-            LayerTableRecord.Color = Color.FromColorIndex(ColorMethod.None, 7)
+            LayerTableRecord.Color = Color.FromColorIndex(ColorMethod.ByAci, 7)
         Next
     End Sub
 
@@ -1407,6 +1407,7 @@ Public Class SimplifyDrawing
 
 
                 Next
+                myTrans.Commit()
             End Using
         Catch ex As System.Exception
         End Try
@@ -1458,6 +1459,7 @@ Public Class SimplifyDrawing
                     End If
                     AttRef.Erase()
                 Next
+                myTrans.Commit()
             End Using
         Catch ex As System.Exception
         End Try

@@ -11,6 +11,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum DwgVersion
         AC1014 = 23
         AC1015 = 25
+        AC1018 = 26
         AC1021 = 27
         AC1024 = 29
         AC1027 = 31

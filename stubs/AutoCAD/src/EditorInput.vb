@@ -204,6 +204,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
     End Class
 
+    ''' <summary>The kind of selection set a prompt gives, as in the host.</summary>
     Public Class SelectionSetDelayMarshalled
         Inherits SelectionSet
 
@@ -377,7 +378,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         Private Shared Function Result(ByVal ids As IEnumerable(Of ObjectId), ByVal eMethod As SelectionMethod) As PromptSelectionResult
             Dim a = ids.Distinct().ToList()
             If a.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
-            Return New PromptSelectionResult(PromptStatus.OK, New SelectionSet(a.Select(Function(i) New SelectedObject(i, eMethod))))
+            Return New PromptSelectionResult(PromptStatus.OK, New SelectionSetDelayMarshalled(a.Select(Function(i) New SelectedObject(i, eMethod))))
         End Function
 
         Public Function SelectAll(ByVal filter As SelectionFilter) As PromptSelectionResult

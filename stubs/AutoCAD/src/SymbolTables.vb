@@ -84,16 +84,22 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Sub New(ParamArray values As TypedValue())
-            If values IsNot Nothing Then moValues.AddRange(values)
+            If values IsNot Nothing Then moValues.AddRange(values.Select(AddressOf Held))
         End Sub
 
         Public Sub Add(ByVal value As TypedValue)
-            moValues.Add(value)
+            moValues.Add(Held(value))
         End Sub
 
         Public Sub Add(ByVal value As Object)
-            moValues.Add(CType(value, TypedValue))
+            moValues.Add(Held(CType(value, TypedValue)))
         End Sub
+
+        ''' <summary>The value as the buffer holds it: as in the host, a binary chunk is copied in.</summary>
+        Private Shared Function Held(ByVal value As TypedValue) As TypedValue
+            Dim aBytes = TryCast(value.Value, Byte())
+            Return If(aBytes Is Nothing, value, New TypedValue(value.TypeCode, aBytes.Clone()))
+        End Function
 
         Public Function AsArray() As TypedValue()
             Return moValues.ToArray()
