@@ -39,7 +39,7 @@ Public Class LicenceCheckTests
     ''' Runs work while a timer closes each modal window it opens; gives "caption|message" of each
     ''' (a message box's text, or the form's class name).
     ''' </summary>
-    Private Shared Function Dialogs(ByVal work As Action) As List(Of String)
+    Friend Shared Function Dialogs(ByVal work As Action) As List(Of String)
         Dim oShown As New List(Of String)
         Using oTimer As New Timer With {.Interval = 100}
             AddHandler oTimer.Tick,
