@@ -1,12 +1,11 @@
 ''' <summary>
-''' An ordered collection of PropertySpec, found by position or by internal name.
+''' An ordered collection of PropertySpec, found by position or by internal name (a CollectionBase,
+''' as part 008 reads it).
 ''' </summary>
-Public Class Properties : Implements IEnumerable
-
-    Private ReadOnly oList As New List(Of PropertySpec)
+Public Class Properties : Inherits CollectionBase
 
     Public Sub AddProperty(ByVal oProperty As PropertySpec)
-        oList.Add(oProperty)
+        List.Add(oProperty)
     End Sub
 
     ''' <summary>
@@ -14,7 +13,7 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal index As Integer) As PropertySpec
         Get
-            Return oList(index)
+            Return CType(List(index), PropertySpec)
         End Get
     End Property
 
@@ -23,22 +22,16 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal internalName As String) As PropertySpec
         Get
-            Return oList.FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
+            Return InnerList.Cast(Of PropertySpec)().FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
         End Get
     End Property
 
     ''' <summary>
-    ''' The number of properties (Count and PropertyCount are the same).
+    ''' The number of properties (CollectionBase.Count is the same).
     ''' </summary>
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
     Public ReadOnly Property PropertyCount As Integer
         Get
-            Return oList.Count
+            Return Count
         End Get
     End Property
 
@@ -48,10 +41,6 @@ Public Class Properties : Implements IEnumerable
 
     Public Function GetPropertyByInternalName(ByVal internalName As String) As PropertySpec
         Return Item(internalName)
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return oList.GetEnumerator()
     End Function
 
 End Class
