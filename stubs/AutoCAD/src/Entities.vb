@@ -567,6 +567,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             moVertices(Check(index)).P = pt
         End Sub
 
+        Public Sub RemoveVertexAt(ByVal index As Integer)
+            moVertices.RemoveAt(Check(index))
+        End Sub
+
         Friend Function GetBulgeAt(ByVal index As Integer) As Double
             Return moVertices(Check(index)).Bulge
         End Function
