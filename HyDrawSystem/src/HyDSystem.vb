@@ -71,6 +71,7 @@ Public Class Items(Of T As ComponentBase) : Implements IEnumerable, IItems
 
     Public Sub Add(ByVal oItem As T)
         oList.Add(oItem)
+        oItem.OwnerSystem = Owner
     End Sub
 
     Public ReadOnly Property Count As Integer
@@ -135,3 +136,68 @@ End Class
 Public Class ObjectDiaplayStateChangedEventArgs : Inherits EventArgs
     Public Property ObjectChanged As ComponentBase
 End Class
+
+Partial Public Class Items(Of T As ComponentBase)
+    ''' <summary>
+    ''' The system whose collection this is.
+    ''' </summary>
+    Friend Owner As HyDSystem
+End Class
+
+Partial Public Class HyDSystem
+
+    Public Sub New()
+        Components.Owner = Me
+        Envelopes.Owner = Me
+        Ports.Owner = Me
+        Connections.Owner = Me
+    End Sub
+
+    ''' <summary>
+    ''' Tells the listeners of an edit of an item's property (the grids call it after setting the
+    ''' new value): which event by the part of the item the property belongs to.
+    ''' </summary>
+    Friend Sub OnObjectPropertyChanged(ByVal eKind As PropertyKind, ByVal oItem As ComponentBase, ByVal oSpec As PropertySpec, ByVal sOldValue As String)
+        Dim e As New ObjectPropertyChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = oSpec, .OldValue = sOldValue}
+        Select Case eKind
+            Case PropertyKind.ItemID : RaiseEvent ObjectItemIDChanged(Me, e)
+            Case PropertyKind.AssemblyID : RaiseEvent ObjectAssemblyIDChanged(Me, e)
+            Case PropertyKind.BalloonType : RaiseEvent ObjectBalloonTypeChanged(Me, e)
+            Case PropertyKind.ModelData : RaiseEvent ObjectModelDataValeChanged(Me, e)
+            Case PropertyKind.DesignData : RaiseEvent ObjectDesignDataValeChanged(Me, e)
+            Case PropertyKind.PhysicalConnection : RaiseEvent ObjectPhysicalConnectionChanged(Me, e)
+            Case PropertyKind.SymbolType : RaiseEvent ObjectSymbolTypeChanged(Me, e)
+        End Select
+    End Sub
+
+    Friend Sub OnObjectDisplayStateChanged(ByVal oItem As ComponentBase, ByVal oSpec As DisplayPropertySpec)
+        RaiseEvent ObjectDisplayStateChanged(Me, New ObjectDiaplayStateChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = oSpec})
+    End Sub
+
+    ''' <summary>
+    ''' An edit of an accessory: of an item's (oItem given) or of the system's own.
+    ''' </summary>
+    Friend Sub OnAccessoryChanged(ByVal bItemID As Boolean, ByVal oItem As ComponentBase, ByVal oAccessory As Accessory, ByVal oSpec As PropertySpec, ByVal sOldValue As String)
+        If oItem IsNot Nothing Then
+            Dim e As New ObjectAccesryChangedEventArgs With {.ObjectChanged = oItem, .AccessryChanged = oAccessory, .PropertyChanged = oSpec, .OldValue = sOldValue}
+            If bItemID Then RaiseEvent ObjectAccesryItemIDChanged(Me, e) Else RaiseEvent ObjectAccesryModelDataChanged(Me, e)
+        Else
+            Dim e As New AccesryPropertyChangedEventArgs With {.AccessryChanged = oAccessory, .PropertyChanged = oSpec, .OldValue = sOldValue}
+            If bItemID Then RaiseEvent SystemAccesryItemIDChanged(Me, e) Else RaiseEvent SystemAccesryModelDataChanged(Me, e)
+        End If
+    End Sub
+
+End Class
+
+''' <summary>
+''' The part of an item a property belongs to, which says which change event an edit raises.
+''' </summary>
+Friend Enum PropertyKind
+    ItemID
+    AssemblyID
+    BalloonType
+    ModelData
+    DesignData
+    PhysicalConnection
+    SymbolType
+End Enum
