@@ -262,7 +262,7 @@ Class CPortSizeList
     ''' Flow of 8 gives 2 and a Flow of 25 gives 0. As the default property it reads as list(True,
     ''' 8.0), and it does not move the cursor.
     ''' </summary>
-    Default Public ReadOnly Property DefaultPortIndex(ByVal Pressureline As Boolean, ByVal Flow As Double) As Integer
+    Default Public ReadOnly Property Item(ByVal Pressureline As Boolean, ByVal Flow As Double) As Integer
     Get
         Dim result As Integer
         Dim i As Integer

@@ -6,7 +6,6 @@ Imports HyDrawCAD2022_Utility
 Imports HyDrawCAD_InsertSymbol
 Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
-Imports Microsoft.VisualBasic
 Imports HyDrawCAD2022_LicenseCheck
 Imports VestLocalization
 

@@ -373,7 +373,7 @@ Partial Public Class PropertyManager
                 Else
                     oSymbolProperty.UpdateEnvelopeDisplayText(oEntityid, Accessries.Item(i).NameID, Accessries.Item(i).ItemID.Value)
                 End If
-                oSymbolProperty.ShowHideEnvelopeDisplayText(oEntityid, Accessries.Item(i).ItemID, PropVisible)
+                oSymbolProperty.ShowHideEnvelopeDisplayText(oEntityid, Accessries.Item(i).NameID, PropVisible)
                 If PropVisible = True Then
                     oSymbolProperty.DrawEnvelopeAccssryBalloon(oEntityid, "AccessoryID" & i, oSymbolProperty.GetBalloonType(oEntityid, False, False))
                 End If

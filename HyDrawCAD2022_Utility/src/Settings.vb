@@ -21,6 +21,9 @@ Partial Public Class Settings
         HyphenBased = 4
         ''' <summary>Identical models counted by letter: "4A", "4B".</summary>
         AlphaSequential = 5
+        ''' <summary>The component group's medium code and its own count: "W3" (spelled two ways).</summary>
+        AlphaNumeric = 6
+        HyDrawCAD = 6
     End Enum
 
     Public Enum EnumItemIDSeparator
@@ -33,6 +36,9 @@ Partial Public Class Settings
         HyphenMinus = 2
         Minus = 2
         escLine = 2
+        Period = 1
+        DotSign = 1
+        DashSign = 2
     End Enum
 
     Public Enum EnumItemIDCount
@@ -40,6 +46,12 @@ Partial Public Class Settings
         Count_Alphabetic = 1
         NoSuffix = 1
         Count_Aplhanumeric = 2
+        Numeric = 0
+        Number = 0
+        Alphabetic = 1
+        Alphabet = 1
+        ''' <summary>The count as letters after the number ("12A"), stripped back to the last digit.</summary>
+        AutoCount = 1
     End Enum
 
     Public Enum EnumBalloonType

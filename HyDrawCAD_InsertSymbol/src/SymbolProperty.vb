@@ -122,6 +122,7 @@ Public Class SymbolProperty
                 ReadAccessories(oXml.Element("Accessories"), oItem.Accessories)
                 oItem.Symbol.ItemID.Value = GetValue(oXml, "InternalProperties", "ItemID")
                 oItem.Symbol.AssemblyID.Value = GetValue(oXml, "InternalProperties", "AssemblyID")
+                ReadPaletteData(t, e, oXml, oItem)
                 Return True
             End Function)
     End Sub

@@ -41,6 +41,12 @@ Partial Public Class ComponentBase
     ''' The system that holds the item (set when it is added to one); its events tell of edits.
     ''' </summary>
     Friend Property OwnerSystem As HyDSystem
+
+    ''' <summary>
+    ''' The application (Hydraulic, Pneumatic, ...) the item is for; the catalogue dialogs read it of
+    ''' any item (a port or envelope gets accessories too).
+    ''' </summary>
+    Public Property Application As String = String.Empty
 End Class
 
 Partial Public Class Port
@@ -61,15 +67,10 @@ Partial Public Class Port
     Public Property MaxPressure As String = String.Empty
     Public Property ConnectionSize As String = String.Empty
     Public Property IsConnectionSizeVisible As Boolean
-    Public Property Application As String = String.Empty
 
     Public Overrides Function ToString() As String
         Return If(PortName <> String.Empty, PortName, MyBase.ToString())
     End Function
-End Class
-
-Partial Public Class Envelope
-    Public Property Application As String = String.Empty
 End Class
 
 Partial Public Class DesignData
@@ -140,4 +141,27 @@ Partial Public Class ObjectDiaplayStateChangedEventArgs
     ''' The display property shown or hidden.
     ''' </summary>
     Public Property PropertyChanged As DisplayPropertySpec
+End Class
+
+Partial Public Class Accessory
+    ''' <summary>
+    ''' Whether the accessory's item ID is shown on its symbol.
+    ''' </summary>
+    Public Property ShowItemID As Boolean = True
+End Class
+
+Partial Public Class Accessories
+    ''' <summary>
+    ''' Removes the accessory; with bSort the rest are sorted (ascending) after it.
+    ''' </summary>
+    Public Sub RemoveItem(ByVal oAccessory As Accessory, ByVal bSort As Boolean)
+        oList.Remove(oAccessory)
+        If bSort Then Sort(False)
+    End Sub
+End Class
+
+Partial Public Class Properties
+    Public Sub Clear()
+        oList.Clear()
+    End Sub
 End Class

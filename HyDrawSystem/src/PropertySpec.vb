@@ -31,6 +31,9 @@ Public Class PropertySpec
         PICKLIST_TYPE = 7
         DotNetList = 7
         UnitType = 8
+        ' The property palette's spellings: a number, a Yes/No shown as a check box.
+        NUMBER = 2
+        YesNoCheckBox = 3
     End Enum
 
     Public Property InternalName As String = String.Empty
