@@ -1043,7 +1043,7 @@ Public Class ConnectionLineSize
                         If ResultTable.Columns.Contains("WallThickness") = True Then
                             Double.TryParse(ResultTable.Rows(dCounter).Item("WallThickness"), WallThickness)
                         End If
-                        TubePipeID = OuterDiameter - WallThickness
+                        TubePipeID = OuterDiameter - 2 * WallThickness
                     End If
 
                     ' Each column is added only once per table, so repeated runs reuse it and
@@ -1105,9 +1105,9 @@ Public Class ConnectionLineSize
                 End If
                 Dim dv As DataView = ResultGridView.DefaultView
                 Dim sort As String = ""
-                ' With a Velocity column the sort string is 'ID ASC,RatedPressure ASC'; without it
-                ' the rows sort by rated pressure only.
-                If ResultGridView.Columns.Contains("Velocity") Then
+                ' With a Velocity and an ID column the sort string is 'ID ASC,RatedPressure ASC';
+                ' otherwise the rows sort by rated pressure only.
+                If ResultGridView.Columns.Contains("Velocity") And ResultGridView.Columns.Contains("ID") Then
                     sort = "ID ASC,"
                 End If
                 sort = sort & "RatedPressure ASC"

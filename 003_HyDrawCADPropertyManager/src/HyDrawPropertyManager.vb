@@ -22,6 +22,7 @@ Imports System.Reflection
 #End Region
 
 <Assembly: CommandClass(GetType(HyDrawCAD_PropertyManager.HyDrawPropertyManager))>
+<Assembly: CommandClass(GetType(HyDrawCAD_PropertyManager.PropertyManager))>
 
 ''' <summary>
 ''' Shared command class that owns one palette set and its single PropertyManager control for the

@@ -502,8 +502,9 @@ Partial Public Class PropertyManager
                             End If
                         End If
 
-                        ' Writes the updated collection onto the object's linked data.
+                        ' Writes the updated collection onto the object's linked data and stores it on the symbol.
                         oCompObject.LinkedData.LinkedDocuments = oLinkedDoc
+                        oSymbolProperty.SavelinkedData(oSeletedent, oCompObject.LinkedData)
                     End If
                 End If
             End If

@@ -17,8 +17,8 @@ Partial Public Class Settings
     ''' The velocities (in the drawing's unit system) a pressure line and a return line are sized
     ''' for.
     ''' </summary>
-    Public Property PressureLineVelocity As String = "15"
-    Public Property ReturnLineVelocity As String = "10"
+    Public Property PressureLineVelocity As String = "4.5"
+    Public Property ReturnLineVelocity As String = "3"
     Public Property ShowPortConfigDialouge As Boolean = True
     Public Property ShowExcludeAccDialog As Boolean = True
 

@@ -39,14 +39,14 @@ Public Class HyDrawPropertyGrid
     Public Event SystemAccessoryDeleteButtonClick(ByVal sender As Object, ByVal e As EventArgs, ByVal SelectedItem As Object)
 
     Private ReadOnly oSplit As New SplitContainer With {.Dock = DockStyle.Fill, .Orientation = Orientation.Horizontal}
-    Private ReadOnly tsItem As New ToolStrip With {.GripStyle = ToolStripGripStyle.Hidden}
-    Private ReadOnly tsLinks As New ToolStrip With {.GripStyle = ToolStripGripStyle.Hidden}
+    Private ReadOnly tsItem As New ToolStrip With {.GripStyle = ToolStripGripStyle.Hidden, .LayoutStyle = ToolStripLayoutStyle.Flow}
+    Private ReadOnly tsLinks As New ToolStrip With {.GripStyle = ToolStripGripStyle.Hidden, .LayoutStyle = ToolStripLayoutStyle.Flow}
     Friend ReadOnly ItemGrid As New PropertyGrid With {.Dock = DockStyle.Fill, .ToolbarVisible = False, .HelpVisible = False}
     Friend ReadOnly LinksGrid As New PropertyGrid With {.Dock = DockStyle.Fill, .ToolbarVisible = False, .HelpVisible = False}
 
-    Private ReadOnly btnModelFetch As ToolStripButton = Button(tsItem, "Select from library")
-    Private ReadOnly btnModelSave As ToolStripButton = Button(tsItem, "Save to library")
-    Private ReadOnly btnNote As ToolStripButton = Button(tsItem, "Design note")
+    Private ReadOnly btnModelFetch As ToolStripButton = Button(tsItem, "Library")
+    Private ReadOnly btnModelSave As ToolStripButton = Button(tsItem, "Save")
+    Private ReadOnly btnNote As ToolStripButton = Button(tsItem, "Note")
     Private ReadOnly btnIncludeInPartList As ToolStripButton = Button(tsItem, "Parts list")
     Private ReadOnly btnLineSize As ToolStripButton = Button(tsItem, "Line size")
     Private ReadOnly btnPortData As ToolStripButton = Button(tsItem, "Port data")
@@ -270,16 +270,16 @@ Public Class HyDrawPropertyGrid
     End Function
 
     ''' <summary>
-    ''' Sets a grid's name column width (the grid view's splitter: SplitterLocation in Mono's
-    ''' PropertyGrid, MoveSplitterTo in the .NET Framework's).
+    ''' Sets a grid's name column width (the grid view's splitter: SplitterPercent of the grid's
+    ''' width in Mono's PropertyGrid, MoveSplitterTo in the .NET Framework's).
     ''' </summary>
     Friend Shared Sub SetLabelWidth(ByVal oGrid As PropertyGrid, ByVal iWidth As Integer)
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
         Dim oView As Object = If(GetType(PropertyGrid).GetField("property_grid_view", Flags), GetType(PropertyGrid).GetField("gridView", Flags))?.GetValue(oGrid)
         If oView Is Nothing Then Return
-        Dim oLocation As PropertyInfo = oView.GetType().GetProperty("SplitterLocation", Flags)
-        If oLocation IsNot Nothing Then
-            oLocation.SetValue(oView, iWidth)
+        Dim oPercent As PropertyInfo = oView.GetType().GetProperty("SplitterPercent", Flags)
+        If oPercent IsNot Nothing Then
+            oPercent.SetValue(oView, Math.Max(0.1, Math.Min(0.9, iWidth / Math.Max(1.0, CDbl(oGrid.Width)))))
         Else
             oView.GetType().GetMethod("MoveSplitterTo", Flags)?.Invoke(oView, New Object() {iWidth})
         End If

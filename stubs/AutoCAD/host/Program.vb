@@ -245,6 +245,8 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
+            Case "SELECT"
+                RunCommand(oDoc, "SELECT", CommandFlags.Modal, Sub() SelectPickFirst(oDoc))
             Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT"
                 Dim sHost = sName.ToUpperInvariant()
                 RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc))
@@ -308,6 +310,15 @@ Friend NotInheritable Class Session
             End If
         End If
         m.Invoke(oTarget, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' SELECT: the objects given stay selected (the pick-first selection), as when they are clicked
+    ''' at the Command prompt; ^C leaves nothing selected.
+    ''' </summary>
+    Private Shared Sub SelectPickFirst(ByVal oDoc As Document)
+        Dim r = oDoc.Editor.GetSelection(New Autodesk.AutoCAD.EditorInput.PromptSelectionOptions())
+        If r.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then oDoc.Editor.SetImpliedSelection(r.Value.GetObjectIds())
     End Sub
 
     ''' <summary>SAVEAS [file]: writes the active drawing (the file name follows or is asked for).</summary>
