@@ -56,7 +56,7 @@ Public Class CatalogueFixture
     ''' </summary>
     Public Shared Function Answering(ByVal work As Action, ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
         Dim oShown As New List(Of String)
-        Dim oSeen As New HashSet(Of Form)
+        Dim oSeen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible))
         Using oTimer As New Timer With {.Interval = 150}
             AddHandler oTimer.Tick,
                 Sub()

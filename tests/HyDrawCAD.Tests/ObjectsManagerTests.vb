@@ -45,9 +45,12 @@ Public Class ObjectsManagerTests
     ''' </summary>
     Private Shared Sub Typed(ByVal sCommand As String, ParamArray asAnswers As String())
         Dim oInput As Type = GetType(Document).Assembly.GetType("Autodesk.AutoCAD.ApplicationServices.CommandInput")
-        oInput.GetProperty("Reader", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Func(Of String)(Function() Nothing))
+        Dim oReader As PropertyInfo = oInput.GetProperty("Reader", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim oTyped As Object = oReader.GetValue(Nothing)
+        oReader.SetValue(Nothing, New Func(Of String)(Function() Nothing))
         oInput.GetMethod("Queue", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {String.Join(vbLf, asAnswers) & vbLf})
         Assembly.Load("acad").GetType("Host.Session").GetMethod("Execute", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {sCommand, False})
+        oReader.SetValue(Nothing, oTyped)
     End Sub
 
     Private Shared Function ItemLabel(ByVal oDoc As Document, ByVal lHandle As Long) As String

@@ -134,7 +134,8 @@ Public Class PropertyManagerTests
         Assert.False(New SymbolProperty(oDoc).IsIncludedinPartList(CType(Id(34).GetObject(OpenMode.ForRead), Entity)))
         Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
             Dim oTable As Table = oTrans.GetObject(Id(51), OpenMode.ForRead)
-            Assert.Equal({"True", "True", Nothing}, {1, 2, 3}.Select(Function(r) CStr(oTable.Rows(r).GetCustomData("IsErased"))).ToArray())
+            Assert.Equal({"True", "True"}, {1, 2}.Select(Function(r) CStr(oTable.Rows(r).GetCustomData("IsErased"))).ToArray())
+            Assert.Throws(Of Autodesk.AutoCAD.Runtime.Exception)(Function() oTable.Rows(3).GetCustomData("IsErased"))
         End Using
     End Sub
 
