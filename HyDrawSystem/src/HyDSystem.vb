@@ -57,6 +57,7 @@ Public Class HyDSystem
         Watch(oItem, {oItem.Symbol.AssemblyID}, Sub(e) RaiseEvent ObjectAssemblyIDChanged(Me, e))
         Watch(oItem, oItem.ModelData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectModelDataValeChanged(Me, e))
         Watch(oItem, oItem.DesignData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectDesignDataValeChanged(Me, e))
+        oItem.ModelData.Added = Sub(p) WatchAdded(oItem, p, Sub(e) RaiseEvent ObjectModelDataValeChanged(Me, e))
     End Sub
 
     Private Shared Sub Watch(ByVal oItem As ComponentBase, ByVal oProperties As IEnumerable(Of PropertySpec), ByVal oRaise As Action(Of ObjectPropertyChangedEventArgs))
@@ -68,6 +69,15 @@ Public Class HyDSystem
     Private Function AllItems() As IItems()
         Return New IItems() {Components, Envelopes, Ports, Connections}
     End Function
+
+    ''' <summary>
+    ''' A property appended to a watched item's model data (a model chosen from the library) is
+    ''' watched from then on, and its value counts as changed from empty.
+    ''' </summary>
+    Private Shared Sub WatchAdded(ByVal oItem As ComponentBase, ByVal oProperty As PropertySpec, ByVal oRaise As Action(Of ObjectPropertyChangedEventArgs))
+        Watch(oItem, {oProperty}, oRaise)
+        If oProperty.Value <> String.Empty Then oProperty.ValueChanged.Invoke(oProperty, String.Empty)
+    End Sub
 
 End Class
 

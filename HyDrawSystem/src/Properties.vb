@@ -6,6 +6,7 @@ Public Class Properties : Inherits CollectionBase
 
     Public Sub AddProperty(ByVal oProperty As PropertySpec)
         List.Add(oProperty)
+        If Added IsNot Nothing Then Added.Invoke(oProperty)
     End Sub
 
     ''' <summary>
@@ -42,6 +43,11 @@ Public Class Properties : Inherits CollectionBase
     Public Function GetPropertyByInternalName(ByVal internalName As String) As PropertySpec
         Return Item(internalName)
     End Function
+
+    ''' <summary>
+    ''' Told of each property added (set by the HyDSystem that holds the collection's object).
+    ''' </summary>
+    Friend Property Added As Action(Of PropertySpec)
 
 End Class
 

@@ -13,8 +13,10 @@ Imports Acad = Autodesk.AutoCAD.ApplicationServices.Core.Application
 ''' <summary>
 ''' Part 003's jobs on its sample drawing (valve 34 with accessory 1.1, port 40, pressure line 44,
 ''' envelope 47, parts list 51), the palette opened by its command as the start program runs it and
-''' the objects manager (part 006) keeping the drawing's model.
+''' the objects manager (part 006) keeping the drawing's model; the library rows of its sample in
+''' the tests' data database.
 ''' </summary>
+<Collection("Catalogue")>
 Public Class PropertyManagerTests
     Implements IDisposable
 
@@ -23,9 +25,18 @@ Public Class PropertyManagerTests
 
     Public Sub New()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(PropertyManagerTests).Assembly.Location), "..", "..", "003_HyDrawCADPropertyManager", "sample", "palette.dwg"), sFile)
+        Dim sSample As String = Path.Combine(Path.GetDirectoryName(GetType(PropertyManagerTests).Assembly.Location), "..", "..", "003_HyDrawCADPropertyManager", "sample")
+        File.Copy(Path.Combine(sSample, "palette.dwg"), sFile)
         oManager.Initialize()
         oDoc = Acad.DocumentManager.Open(sFile, False)
+        Using oConn As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & Path.Combine(New HyDrawCAD2022_Utility.CUtility().DataPath, "HyDrawData.db") & ";")
+            oConn.Open()
+            For Each sRow As String In File.ReadAllText(Path.Combine(sSample, "library.sql")).Split(";"c).Where(Function(s) s.Contains("INSERT"))
+                Using oCommand As New Odbc.OdbcCommand(sRow.Substring(sRow.IndexOf("INSERT")), oConn)
+                    oCommand.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
         HyDrawPropertyManager.LoadPropertyManager()
     End Sub
 
@@ -34,13 +45,16 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
-    ''' Picks the objects (the pick-first selection) and lets the editor go idle, as the start
+    ''' Clears the selection (Esc: with PICKADD a shown object stays otherwise), then picks the
+    ''' objects (the pick-first selection), letting the editor go idle after each, as the start
     ''' program does after each command; the palette reloads at most twice a second.
     ''' </summary>
     Private Sub Pick(ParamArray aHandles As Long())
-        Thread.Sleep(600)
-        oDoc.Editor.SetImpliedSelection(aHandles.Select(Function(h) Id(h)).ToArray())
-        GetType(Autodesk.AutoCAD.EditorInput.Editor).GetMethod("RaiseQuiescent", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oDoc.Editor, Nothing)
+        For Each aIds As ObjectId() In {New ObjectId() {}, aHandles.Select(Function(h) Id(h)).ToArray()}
+            Thread.Sleep(600)
+            oDoc.Editor.SetImpliedSelection(aIds)
+            GetType(Autodesk.AutoCAD.EditorInput.Editor).GetMethod("RaiseQuiescent", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oDoc.Editor, Nothing)
+        Next
     End Sub
 
     Private Function Id(ByVal lHandle As Long) As ObjectId
@@ -137,6 +151,60 @@ Public Class PropertyManagerTests
             Assert.Equal({"True", "True"}, {1, 2}.Select(Function(r) CStr(oTable.Rows(r).GetCustomData("IsErased"))).ToArray())
             Assert.Throws(Of Autodesk.AutoCAD.Runtime.Exception)(Function() oTable.Rows(3).GetCustomData("IsErased"))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The clicked button of the item grid.
+    ''' </summary>
+    Private Shared Sub Click(ByVal sButton As String)
+        AllControls(Grid(0)).OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.OfType(Of ToolStripButton)()).First(Function(b) b.Text = sButton).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' SearchFromLibrary on the picked valve: the model chosen in the library (RV-200, without its
+    ''' accessories) goes onto the symbol, its values and the value it did not have (Flow).
+    ''' </summary>
+    <Fact>
+    Public Sub SearchFromLibraryBringsTheChosenModelOntoTheSymbol()
+        Pick(34)
+        Dim oShown = CatalogueFixture.Answering(Sub() Call New PropertyManager().FetchModel(),
+            Sub(f)
+                CatalogueFixture.Press("ButtSearch")(f)
+                Dim oGrid As DataGridView = CatalogueFixture.Controls(f).OfType(Of DataGridView)().First(Function(c) c.Name = "DGVModelProperties")
+                Dim oRow As DataGridViewRow = oGrid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("ModelCode").Value) = "RV-200")
+                oGrid.CurrentCell = oRow.Cells(1)
+                GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oGrid, {New DataGridViewCellMouseEventArgs(1, oRow.Index, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
+                CatalogueFixture.Controls(f).OfType(Of CheckBox)().First(Function(c) c.Name = "ChkIncludeAcces").Checked = False
+                CatalogueFixture.Press("ButtOK")(f)
+            End Sub)
+        Assert.StartsWith("FComponentSelect|", Assert.Single(oShown))
+        Dim oRead As New HyDrawSystem.Component
+        Call New SymbolProperty(oDoc).ReadData(Id(34), oRead)
+        Assert.Equal({"RV-200", "Relief valve HP", "80"}, {"ModelCode", "Description", "Flow"}.Select(Function(n) oRead.ModelData.Item(n)?.Value).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' Line size of the pressure line (metric; 30 l/min): the library's pipes whose velocity is within
+    ''' a quarter of the one typed (21.3 x 2.77, 2.56 m/s for 2.5), or all of them (by rated pressure)
+    ''' when none is.
+    ''' </summary>
+    <Fact>
+    Public Sub LineSizeKeepsThePipesOfTheVelocity()
+        Pick(44)
+        Dim oFound As New List(Of String)
+        CatalogueFixture.Answering(Sub() Click("Line size"),
+            Sub(f)
+                Dim oBox = Function(s As String) CatalogueFixture.Controls(f).OfType(Of TextBox)().First(Function(c) c.Name = s)
+                Dim oGrid As DataGridView = CatalogueFixture.Controls(f).OfType(Of DataGridView)().First(Function(c) c.Name = "DGVSearchResults")
+                oBox("TxtPressure").Text = ""
+                oBox("TxtFlow").Text = "30"
+                For Each sVelocity As String In {"2.5", "20"}
+                    oBox("TxtVelocity").Text = sVelocity
+                    oFound.Add(String.Join(" ", oGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.DataBoundItem, DataRowView)("OD"))))
+                Next
+                f.Close()
+            End Sub)
+        Assert.Equal({"21.3", "33.4 21.3 13.7"}, oFound)
     End Sub
 
     ''' <summary>
