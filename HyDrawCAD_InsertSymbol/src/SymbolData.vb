@@ -143,7 +143,8 @@ Friend Module SymbolData
             Dim oAccessory As New Accessory With {
                 .NameID = CStr(oNode.Attribute("NameID")),
                 .ComponentType = If(CStr(oNode.Attribute("ComponentType")), String.Empty),
-                .ComponentCode = If(CStr(oNode.Attribute("ComponentCode")), String.Empty)}
+                .ComponentCode = If(CStr(oNode.Attribute("ComponentCode")), String.Empty),
+                .Application = If(CStr(oNode.Attribute("Application")), String.Empty)}
             oAccessory.ItemID.Value = If(CStr(oNode.Attribute("ItemID")), String.Empty)
             ReadSection(oNode, oAccessory.ModelData)
             oAccessories.Add(oAccessory)
@@ -158,7 +159,8 @@ Friend Module SymbolData
         For Each oAccessory As Accessory In oAccessories
             Dim oNode As XElement = WriteSection("Accessory", oAccessory.ModelData)
             oNode.Add(New XAttribute("NameID", oAccessory.NameID), New XAttribute("ItemID", If(oAccessory.ItemID.Value, String.Empty)),
-                      New XAttribute("ComponentType", oAccessory.ComponentType), New XAttribute("ComponentCode", oAccessory.ComponentCode))
+                      New XAttribute("ComponentType", oAccessory.ComponentType), New XAttribute("ComponentCode", oAccessory.ComponentCode),
+                      New XAttribute("Application", If(oAccessory.Application, String.Empty)))
             oSection.Add(oNode)
         Next
         Return oSection

@@ -154,11 +154,15 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
-    ''' The clicked button of the item grid.
+    ''' The clicked button above the upper grid of a tab (or the lower one, beside Delete).
     ''' </summary>
-    Private Shared Sub Click(ByVal sButton As String)
-        AllControls(Grid(0)).OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.OfType(Of ToolStripButton)()).First(Function(b) b.Text = sButton).PerformClick()
+    Private Shared Sub Click(ByVal sButton As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = False)
+        Strip(iTab, bLower).Items.OfType(Of ToolStripButton)().First(Function(b) b.Text = sButton).PerformClick()
     End Sub
+
+    Private Shared Function Strip(ByVal iTab As Integer, ByVal bLower As Boolean) As ToolStrip
+        Return AllControls(Grid(iTab)).OfType(Of ToolStrip)().First(Function(s) s.Items.Cast(Of ToolStripItem)().Any(Function(b) b.Text = If(bLower, "Delete", "Note")))
+    End Function
 
     ''' <summary>
     ''' SearchFromLibrary on the picked valve: the model chosen in the library (RV-200, without its
@@ -205,6 +209,64 @@ Public Class PropertyManagerTests
                 f.Close()
             End Sub)
         Assert.Equal({"21.3", "33.4 21.3 13.7"}, oFound)
+    End Sub
+
+    ''' <summary>
+    ''' The row of that name in the lower grid of a tab, picked as a click on it does.
+    ''' </summary>
+    Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0)
+        Dim oLinks As PropertyGrid = Strip(iTab, True).Parent.Controls.OfType(Of PropertyGrid)().First()
+        Dim oRows As IEnumerable(Of GridItem) = GetType(HyDrawSystem.HyDrawPropertyGrid).GetMethod("AllRows", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {oLinks})
+        oRows.First(Function(r) r.PropertyDescriptor?.Name = sRow).Select()
+    End Sub
+
+    Private Shared Function Library(ByVal sQuery As String) As Object
+        Using oConn As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & Path.Combine(New HyDrawCAD2022_Utility.CUtility().DataPath, "HyDrawData.db") & ";")
+            oConn.Open()
+            Return New Odbc.OdbcCommand(sQuery, oConn).ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Save (model to the library) of the valve with a model code of its own: the library has the
+    ''' model and its values.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedModelGoesToTheLibrary()
+        Pick(34)
+        Edit("ModelData.ModelCode", "RV-300")
+        Assert.Single(CatalogueFixture.Answering(Sub() Click("Save"), CatalogueFixture.Press("OK")))
+        Assert.Equal("Relief valve", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'RV-300' AND v.PropertyID = 103"))
+    End Sub
+
+    ''' <summary>
+    ''' New accessory (a filter element) on the valve: the symbol's data has it.
+    ''' </summary>
+    <Fact>
+    Public Sub NewAccessoryIsSavedOnTheSymbol()
+        Pick(34)
+        CatalogueFixture.Answering(Sub() Click("New", 0, True),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of ListBox)().First().SelectedItem = "Filter Element"
+                CatalogueFixture.Press("ButOk")(f)
+            End Sub)
+        Dim oRead As New HyDrawSystem.Component
+        Call New SymbolProperty(oDoc).ReadData(Id(34), oRead)
+        Assert.Equal({"AccessoryID1", "Filter Element", "Hydraulic"}, {oRead.Accessories(1).NameID, oRead.Accessories(1).ComponentType, oRead.Accessories(1).Application})
+    End Sub
+
+    ''' <summary>
+    ''' Save of the valve's accessory (given a model code of its own) picked in the lower grid: the
+    ''' library has its model.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedAccessoryGoesToTheLibrary()
+        Pick(34)
+        Dim oRow As PropertyDescriptor = Row("Accessories.AccessoryID0")
+        oRow.Converter.GetProperties(oRow.GetValue(Nothing))("ModelData.ModelCode").SetValue(Nothing, "FE-20")
+        PickLink("Accessories.AccessoryID0")
+        Assert.Single(CatalogueFixture.Answering(Sub() Click("Save", 0, True), CatalogueFixture.Press("OK")))
+        Assert.Equal("10 micron element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-20' AND v.PropertyID = 103"))
     End Sub
 
     ''' <summary>
