@@ -270,6 +270,27 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' Delete of a linked document and then of a linked CAD file, each picked in the lower grid:
+    ''' the symbol's linked data keeps neither.
+    ''' </summary>
+    <Fact>
+    Public Sub DeletedLinksLeaveTheSymbol()
+        Dim oSymbols As New SymbolProperty(oDoc)
+        Dim oLinked As New HyDrawSystem.LinkedData
+        oLinked.LinkedDocuments.Add(New HyDrawSystem.LinkedDocument With {.FileName = "RV-200.pdf"})
+        oLinked.LinkedGeometries.Add(New HyDrawSystem.LinkedDocument With {.FileName = "valve.ipt"})
+        oSymbols.SavelinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity), oLinked)
+        HyDrawObjectsManager.UpdateActiveHyDrawSystem(Id(34))
+        Pick(34)
+        For Each sRow As String In {"Documents.0", "CAD Files.0"}
+            PickLink(sRow)
+            Assert.Single(CatalogueFixture.Answering(Sub() Click("Delete", 0, True), CatalogueFixture.Press("Yes")))
+        Next
+        oLinked = oSymbols.ReadLinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity))
+        Assert.Equal({0, 0}, {oLinked.LinkedDocuments.Count, oLinked.LinkedGeometries.Count})
+    End Sub
+
+    ''' <summary>
     ''' The port-size look-up: the first size whose maximum flow for the line reaches the flow.
     ''' </summary>
     <Theory>
