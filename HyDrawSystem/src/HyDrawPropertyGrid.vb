@@ -298,6 +298,8 @@ Public Class HyDrawPropertyGrid
                 Dim oSystem As HyDSystem = oSelectedObject
                 ItemGrid.SelectedObject = New SystemView(oSystem, bEnvelopeGridVisible)
                 LinksGrid.SelectedObject = New SystemAccessoriesView(oSystem)
+                ' A heading picked, not the first item, so that a click on that item is a change too.
+                AllRows(ItemGrid).FirstOrDefault(Function(g) g.GridItemType = GridItemType.Category)?.Select()
             ElseIf aSelectedObjects IsNot Nothing AndAlso aSelectedObjects.Length > 1 Then
                 ItemGrid.SelectedObject = New ItemsView(aSelectedObjects.OfType(Of ComponentBase)())
                 LinksGrid.SelectedObject = Nothing

@@ -41,6 +41,7 @@ Public Class PropertyManagerTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Tabs().SelectedIndex = 0
         oManager.Terminate()
     End Sub
 
@@ -62,9 +63,12 @@ Public Class PropertyManagerTests
     End Function
 
     Private Shared Function Grid(ByVal iTab As Integer) As HyDrawSystem.HyDrawPropertyGrid
+        Return Tabs().TabPages(iTab).Controls.OfType(Of HyDrawSystem.HyDrawPropertyGrid)().First()
+    End Function
+
+    Private Shared Function Tabs() As TabControl
         Dim oPalette As PropertyManager = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) AllControls(f)).OfType(Of PropertyManager)().First()
-        Dim oTabs As TabControl = AllControls(oPalette).OfType(Of TabControl)().First()
-        Return oTabs.TabPages(iTab).Controls.OfType(Of HyDrawSystem.HyDrawPropertyGrid)().First()
+        Return AllControls(oPalette).OfType(Of TabControl)().First()
     End Function
 
     Private Shared Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
@@ -212,11 +216,11 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
-    ''' The row of that name in the lower grid of a tab, picked as a click on it does.
+    ''' The row of that name in the lower (or upper) grid of a tab, picked as a click on it does.
     ''' </summary>
-    Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0)
-        Dim oLinks As PropertyGrid = Strip(iTab, True).Parent.Controls.OfType(Of PropertyGrid)().First()
-        Dim oRows As IEnumerable(Of GridItem) = GetType(HyDrawSystem.HyDrawPropertyGrid).GetMethod("AllRows", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {oLinks})
+    Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = True)
+        Dim oGrid As PropertyGrid = Strip(iTab, bLower).Parent.Controls.OfType(Of PropertyGrid)().First()
+        Dim oRows As IEnumerable(Of GridItem) = GetType(HyDrawSystem.HyDrawPropertyGrid).GetMethod("AllRows", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {oGrid})
         oRows.First(Function(r) r.PropertyDescriptor?.Name = sRow).Select()
     End Sub
 
@@ -275,19 +279,63 @@ Public Class PropertyManagerTests
     ''' </summary>
     <Fact>
     Public Sub DeletedLinksLeaveTheSymbol()
+        Pick(34)
         Dim oSymbols As New SymbolProperty(oDoc)
-        Dim oLinked As New HyDrawSystem.LinkedData
+        Dim oValve As HyDrawSystem.Component = Grid(0).SelectedObject
+        Dim oLinked As HyDrawSystem.LinkedData = oValve.LinkedData
         oLinked.LinkedDocuments.Add(New HyDrawSystem.LinkedDocument With {.FileName = "RV-200.pdf"})
         oLinked.LinkedGeometries.Add(New HyDrawSystem.LinkedDocument With {.FileName = "valve.ipt"})
         oSymbols.SavelinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity), oLinked)
-        HyDrawObjectsManager.UpdateActiveHyDrawSystem(Id(34))
-        Pick(34)
+        Grid(0).SelectedObject = oValve
         For Each sRow As String In {"Documents.0", "CAD Files.0"}
             PickLink(sRow)
             Assert.Single(CatalogueFixture.Answering(Sub() Click("Delete", 0, True), CatalogueFixture.Press("Yes")))
         Next
         oLinked = oSymbols.ReadLinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity))
         Assert.Equal({0, 0}, {oLinked.LinkedDocuments.Count, oLinked.LinkedGeometries.Count})
+    End Sub
+
+    ''' <summary>
+    ''' The System tab's accessory buttons: New (a filter element) stores it in the drawing, Save
+    ''' (given a model code of its own) puts it in the library, Delete takes it out of the drawing.
+    ''' </summary>
+    <Fact>
+    Public Sub SystemAccessoriesNewSaveDelete()
+        Tabs().SelectedIndex = 1
+        CatalogueFixture.Answering(Sub() Click("New", 1, True),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of ListBox)().First().SelectedItem = "Filter Element"
+                CatalogueFixture.Press("ButOk")(f)
+            End Sub)
+        Dim oSystem As New HyDrawSystem.HyDSystem
+        Call New SymbolProperty(oDoc).ReadSystemAccessory(oSystem)
+        Assert.Equal("Filter Element", Assert.Single(oSystem.Accessories.Cast(Of HyDrawSystem.Accessory)()).ComponentType)
+        Dim oAccessory As HyDrawSystem.Accessory = CType(Grid(1).SelectedObject, HyDrawSystem.HyDSystem).Accessories(0)
+        oAccessory.ModelData.Item("ModelCode").Value = "FE-30"
+        oAccessory.ModelData.Item("Description").Value = "Spare element"
+        PickLink("Accessories.AccessoryID0", 1)
+        Assert.Single(CatalogueFixture.Answering(Sub() Click("Save", 1, True), CatalogueFixture.Press("OK")))
+        Assert.Equal("Spare element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-30' AND v.PropertyID = 103"))
+        PickLink("Accessories.AccessoryID0", 1)
+        Assert.Single(CatalogueFixture.Answering(Sub() Click("Delete", 1, True), CatalogueFixture.Press("Yes")))
+        oSystem = New HyDrawSystem.HyDSystem
+        Call New SymbolProperty(oDoc).ReadSystemAccessory(oSystem)
+        Assert.Equal(0, oSystem.Accessories.Count)
+    End Sub
+
+    ''' <summary>
+    ''' A row of the System tab picked: its object is selected and the view centred on it.
+    ''' </summary>
+    <Fact>
+    Public Sub SystemRowSelectsAndZooms()
+        Tabs().SelectedIndex = 1
+        PickLink("Components.34", 1, False)
+        Assert.Equal({Id(34)}, oDoc.Editor.SelectImplied().Value.GetObjectIds())
+        Dim oExtents As Extents3d = CType(Id(34).GetObject(OpenMode.ForRead), Entity).GeometricExtents
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oView As ViewportTableRecord = oTrans.GetObject(CType(oTrans.GetObject(oDoc.Database.ViewportTableId, OpenMode.ForRead), ViewportTable)("*Active"), OpenMode.ForRead)
+            Assert.Equal(New Autodesk.AutoCAD.Geometry.Point2d((oExtents.MinPoint.X + oExtents.MaxPoint.X) / 2, (oExtents.MinPoint.Y + oExtents.MaxPoint.Y) / 2), oView.CenterPoint)
+        End Using
     End Sub
 
     ''' <summary>
