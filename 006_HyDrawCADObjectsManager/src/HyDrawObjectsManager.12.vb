@@ -505,9 +505,9 @@ Partial Public Class HyDrawObjectsManager
         Dim mDocument = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim partListIDs() As ObjectId
         Dim ftb(0) As TypedValue
-        ' TableName is used as the extended-data string to filter on, in the same way
+        ' TableName is the extended-data application name to filter on, in the same way
         ' "VESTHyDrawPartsList" is used in UpdatePartListTable.
-        ftb.SetValue(New TypedValue(DxfCode.ExtendedDataAsciiString, TableName), 0)
+        ftb.SetValue(New TypedValue(DxfCode.ExtendedDataRegAppName, TableName), 0)
         Dim filter As New SelectionFilter(ftb)
         Dim pr As PromptSelectionResult = mDocument.Editor.SelectAll(filter)
         Dim ss As SelectionSet = pr.Value

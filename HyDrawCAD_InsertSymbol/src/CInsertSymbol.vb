@@ -101,6 +101,7 @@ Public Class CInsertSymbol
                     SetValue(oXml, "InternalProperties", "SymbolType", SymbolType)
                     SetValue(oXml, "InternalProperties", "DataLibrary", DataLibrary)
                     SetValue(oXml, "InternalProperties", "DrawingName", Path.GetFileNameWithoutExtension(DrawingName))
+                    SetValue(oXml, "InternalProperties", "SymbolName", Path.GetFileNameWithoutExtension(DrawingName))
                     SetValue(oXml, "InternalProperties", "ItemID", sItemID)
                     If ModelCode <> String.Empty Then SetValue(oXml, "ModelData", "ModelCode", ModelCode)
                     If PartNumber <> String.Empty Then SetValue(oXml, "ModelData", "PartNumber", PartNumber)

@@ -339,6 +339,33 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' Plugged on the open port (00148CIRCLE): the library's plugged symbol (00148CIRCLE1) takes its
+    ''' place, with its item ID and model data, and the open one is erased.
+    ''' </summary>
+    <Fact>
+    Public Sub PluggedSwapsThePortSymbol()
+        Dim sFolder As String = Path.Combine(New HyDrawCAD2022_Utility.CUtility().SymbolLibraryPath, "Miscellaneous Symbols", "dwg")
+        Directory.CreateDirectory(sFolder)
+        Using oDb As New Database(True, True)
+            Using oTrans As Transaction = oDb.TransactionManager.StartTransaction()
+                Dim oSpace As BlockTableRecord = oTrans.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(oDb), OpenMode.ForWrite)
+                Dim oCircle As New Circle With {.Radius = 1.875}
+                oSpace.AppendEntity(oCircle)
+                oTrans.AddNewlyCreatedDBObject(oCircle, True)
+                oTrans.Commit()
+            End Using
+            oDb.SaveAs(Path.Combine(sFolder, "00148CIRCLE1.dwg"), DwgVersion.AC1032)
+        End Using
+        Pick(40)
+        Click("Plugged")
+        Dim oPort As ObjectId = oDoc.Editor.SelectImplied().Value.GetObjectIds().Single()
+        Assert.True(Id(40).IsErased)
+        Dim oRead As New HyDrawSystem.Port
+        Call New SymbolProperty(oDoc).ReadData(oPort, oRead)
+        Assert.Equal({"00148CIRCLE1", "P1", "1/2"}, {oRead.InternalProperties.Item("SymbolName").Value, oRead.Symbol.ItemID.Value, oRead.ModelData.Item("PortSize").Value})
+    End Sub
+
+    ''' <summary>
     ''' The port-size look-up: the first size whose maximum flow for the line reaches the flow.
     ''' </summary>
     <Theory>
