@@ -241,6 +241,16 @@ Public Class Lists
 
 
     ''' <summary>
+    ''' The list of that name (see Formats(name)), as the forms look it up: Lists("PartsList").
+    ''' </summary>
+    <System.Xml.Serialization.XmlIgnore()> _
+    Default Public ReadOnly Property Item(ByVal oListName As String) As ListFormats
+        Get
+            Return Formats(oListName)
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Grows the array by one and puts the new list last; the first call creates a one-slot array.
     ''' Example: with 3 lists, ReDim to upper bound 3 gives 4 slots and Format lands at index 3.
     ''' </summary>

@@ -209,7 +209,7 @@ Partial Public Class FPartsList
     ''' property is absent.
     ''' </summary>
     Public Sub ReadSystemAccessories()
-        Dim oFormat As PartsListFormat = Nothing
+        Dim oFormat As Formats = Nothing
         Dim oHydSystem As New HyDrawSystem.HyDSystem
         ' Fills oHydSystem from the drawing; oSymbolProperty must have been created first.
         Me.oSymbolProperty.ReadSystemAccessory(oHydSystem)

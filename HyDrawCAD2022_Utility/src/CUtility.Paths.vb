@@ -47,11 +47,12 @@ Partial Public Class CUtility
     End Property
 
     ''' <summary>
-    ''' The file of the saved catalogue search criteria, SearchCriteria.xml in LocalSettingsPath.
+    ''' The file of the saved catalogue search criteria, SearchCriteria.xml in LocalSettingsPath
+    ''' (the shipped one where the user has none yet).
     ''' </summary>
     Public ReadOnly Property SearchCriteriaSettingsFile As String
         Get
-            Return Path.Combine(LocalSettingsPath, "SearchCriteria.xml")
+            Return UserSettingsFile("SearchCriteria.xml")
         End Get
     End Property
 

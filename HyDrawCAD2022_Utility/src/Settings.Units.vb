@@ -25,4 +25,15 @@ Partial Public Class Settings
     ''' </summary>
     Public Property DrawingUnit As EnumUnitType = EnumUnitType.Metric
 
+    ''' <summary>
+    ''' The length unit of a drawing as the parts list names it, with the values of EnumUnitType.
+    ''' </summary>
+    Public Enum EnumDrawingLengthUnit
+        Millimeter = 0
+        Metric = 0
+        Imperial = 1
+        Inch = 1
+        Inches = 1
+    End Enum
+
 End Class

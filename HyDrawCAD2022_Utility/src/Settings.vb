@@ -21,6 +21,13 @@ Partial Public Class Settings
         HyphenBased = 4
         ''' <summary>Identical models counted by letter: "4A", "4B".</summary>
         AlphaSequential = 5
+        ''' <summary>Plain continuous numbering (the Sequential style): identical models are not grouped.</summary>
+        ContinuousE = 0
+        ''' <summary>Numbering orders by functional group (location or function ascending), by rows, by columns.</summary>
+        ByFunctionalGroupsLocationAscending = 6
+        ByFunctionalGroupsFunctionAscending = 7
+        ByRows = 8
+        ByColumns = 9
     End Enum
 
     Public Enum EnumItemIDSeparator
@@ -33,6 +40,7 @@ Partial Public Class Settings
         HyphenMinus = 2
         Minus = 2
         escLine = 2
+        NoSeparator = 0
     End Enum
 
     Public Enum EnumItemIDCount
@@ -40,6 +48,8 @@ Partial Public Class Settings
         Count_Alphabetic = 1
         NoSuffix = 1
         Count_Aplhanumeric = 2
+        ''' <summary>Two suffix characters ("4AA").</summary>
+        TwoSuffix = 3
     End Enum
 
     Public Enum EnumBalloonType
@@ -97,5 +107,11 @@ Partial Public Class Settings
     Public Property LastItemIDUsed As String = String.Empty
     Public Property LastHoseIDUsed As String = String.Empty
     Public Property ISOPrefix As String = String.Empty
+
+    ''' <summary>
+    ''' Text height of parts-list tables in drawing units, for imperial and for metric drawings.
+    ''' </summary>
+    Public Property ListTextSizeIN As Double = 0.1
+    Public Property ListTextSizeMM As Double = 2.5
 
 End Class
