@@ -232,9 +232,7 @@ Partial Public Class FPartsList
                     End If
                 Next
                 If Me.isQuantityIncluded Then
-                    ' The Quantity column is addressed by its caption, which works only while the
-                    ' caption equals the column name.
-                    row(partsListTable.Columns("Quantity").Caption) = "1"
+                    row("Quantity") = "1"
                 End If
                 ' The key uses the accessory's index in the full list, not a running count. For
                 ' example, with accessories 0, 1 and 2 where only 0 and 2 are selected, the rows

@@ -151,9 +151,9 @@ Partial Public Class FPartsList
     End Function
 
     ''' <summary>
-    ''' Accepts only a number with exactly one ".", returning the trimmed halves: "12.3" gives "12"
-    ''' and "3", while "1.2.3" or a blank input return False. "12." passes with an empty Part2,
-    ''' because only the piece count is checked.
+    ''' Accepts only a number with exactly one "-" (the dash IDs that NamingFormatOption2 groups),
+    ''' returning the trimmed halves: "12-3" gives "12" and "3", while "1-2-3" or a blank input
+    ''' return False. "12-" passes with an empty Part2, because only the piece count is checked.
     ''' </summary>
     Private Function isItemNoInNamingFormat2(ItemNo As String, ByRef Part1 As String, ByRef Part2 As String) As Boolean
 
@@ -164,7 +164,7 @@ Partial Public Class FPartsList
         End If
 
         Dim ItemNumber As Object
-        ItemNumber = Split(Trim(ItemNo), ".")
+        ItemNumber = Split(Trim(ItemNo), "-")
 
         If UBound(ItemNumber) <> 1 Then
             Exit Function
@@ -177,8 +177,8 @@ Partial Public Class FPartsList
     End Function
 
     ''' <summary>
-    ''' Same rule as isItemNoInNamingFormat2 but splits on "-": "12-3" gives "12" and "3", while
-    ''' "1-2-3" returns False.
+    ''' Same rule as isItemNoInNamingFormat2 but splits on "." (the dot IDs of NamingFormatOption3):
+    ''' "12.3" gives "12" and "3", while "1.2.3" returns False.
     ''' </summary>
     Private Function isItemNoInNamingFormat3(ItemNo As String, ByRef Part1 As String, ByRef Part2 As String) As Boolean
         isItemNoInNamingFormat3 = False
@@ -188,7 +188,7 @@ Partial Public Class FPartsList
         End If
 
         Dim ItemNumber As Object
-        ItemNumber = Split(Trim(ItemNo), "-")
+        ItemNumber = Split(Trim(ItemNo), ".")
 
         If UBound(ItemNumber) <> 1 Then
             Exit Function
