@@ -2,6 +2,7 @@ Imports System.Data.Odbc
 Imports System.IO
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
 Imports HyDrawCAD_ObjectsManager
 Imports HyDrawCAD_PartsList
 Imports Xunit
@@ -82,23 +83,196 @@ Public Class PartsListTests
         Return oForm.DataGridPartsList.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Where(Function(c) c.OwningColumn.Visible).Select(Function(c) CStr(c.Value)))).ToList()
     End Function
 
+    ''' <summary>The parts list window on the symbols, past Next with the accessories ticked.</summary>
+    Private Shared Function ListOf(ByVal ParamArray lHandles() As Long) As FPartsList
+        FPartsList.SetResourceManager(New VestLocalization.ResManager)
+        Dim oForm As FPartsList = FPartsList.GetInstance(Ids(lHandles))
+        oForm.Show()
+        oForm.chkCompAccessories.Checked = True
+        oForm.chkSystemAccessories.Checked = True
+        oForm.ButtNext.PerformClick()
+        Return oForm
+    End Function
+
+    ''' <summary>The answer for a window already shown: none.</summary>
+    Private Shared ReadOnly Shown As Action(Of Form) = Sub(f)
+                                                       End Sub
+
+    ''' <summary>Answers the file dialog now shown with the file name.</summary>
+    Private Shared Function FileName(ByVal oDialog As FileDialog, ByVal sFile As String) As Action(Of Form)
+        Return Sub(f)
+                   CType(GetType(FileDialog).GetField("fileNameComboBox", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oDialog), ComboBox).Text = sFile
+                   CType(GetType(FileDialog).GetField("openSaveButton", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oDialog), Button).PerformClick()
+               End Sub
+    End Function
+
+    Private Function Entities(Of T As Entity)() As List(Of T)
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oSpace As BlockTableRecord = oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForRead)
+            Return oSpace.Cast(Of ObjectId)().Select(Function(id) TryCast(oTrans.GetObject(id, OpenMode.ForRead), T)).Where(Function(e) e IsNot Nothing).ToList()
+        End Using
+    End Function
+
     ''' <summary>
     ''' HyDrawPartsList behind its licence check: the valves, pump and system accessory selected,
-    ''' Next lists them grouped (two DV-10 valves as item 1, quantity 2) in item order.
+    ''' Next lists them grouped (two DV-10 valves as item 1, quantity 2) in item order; the pump's
+    ''' empty description typed and updated goes to the pump; Insert in a window 12 high places the
+    ''' list in two tables tagged as parts lists, each row keyed by its symbols.
     ''' </summary>
     <Fact>
-    Public Sub PartsListNextShowsTheSelectionGroupedInItemOrder()
+    Public Sub PartsListGroupsUpdatesAndInsertsTables()
+        Dim oForm As FPartsList = ListOf(&H29, &H20, &H1A)
+        Assert.Equal({"1|2|DV-10|Directional valve 4/3", "2|1|PU-20|", "3|1|FE-10|Filter element 10 micron", "4|1|SK-1|Seal kit"}, Grid(oForm))
+        Dim oGrid As DataGridView = oForm.DataGridPartsList
+        oGrid.CurrentCell = oGrid.Rows(1).Cells("Description")
+        oGrid.BeginEdit(True)
+        oGrid.EditingControl.Text = "Gear pump"
+        oGrid.EndEdit()
+        CatalogueFixture.Answering(Sub() oForm.BtnUpdate.PerformClick(), Shown, CatalogueFixture.Press("Yes"))
+        Dim oPump As New HyDrawSystem.Component
+        Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).ReadData(Ids(&H29)(0), oPump)
+        Assert.Equal("Gear pump", oPump.ModelData("Description").Value)
+        Console.SetIn(New StringReader("0,100" & vbLf & "120,88" & vbLf & "0,50" & vbLf & "120,38" & vbLf))
+        oForm.ButtInsert.PerformClick()
+        Dim oTables As List(Of Table) = Entities(Of Table)().Where(Function(t) t.GetXDataForApplication("VESTHyDrawPartsList") IsNot Nothing).ToList()
+        Assert.Equal(2, oTables.Count)
+        Assert.Equal({"Item", "1", "2"}, Enumerable.Range(0, 3).Select(Function(r) oTables(0).Cells(r, 0).TextString))
+        Assert.Equal("Key32_Comp;Key26_Comp", oTables(0).Rows(1).GetCustomData("Handle"))
+        Assert.Equal({"Item", "3", "4"}, Enumerable.Range(0, 3).Select(Function(r) oTables(1).Cells(r, 0).TextString))
+    End Sub
+
+    ''' <summary>
+    ''' Export to Excel, then HyDrawInsertSymbolPartsList behind its licence check: Browse reads the
+    ''' exported workbook; Insert All places valve DV-10 twice (the second of its two symbols chosen
+    ''' each time, the first at a typed point, then Automatic) and the pump; the filter element and
+    ''' the seal kit have no symbol, so their rows go red and the log tells why.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportedListInsertsItsSymbols()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim oList As FPartsList = ListOf(&H29, &H20, &H1A)
+        CatalogueFixture.Answering(Sub() oList.ButtExporttoExcel.PerformClick(), Shown, FileName(oList.SaveFileDialog1, sFile))
+        oList.Dispose()
+        Dim oBefore As List(Of Long) = Entities(Of BlockReference)().Select(Function(b) b.Handle.Value).ToList()
+        fInsertfromBOM.SetResourceManager(New VestLocalization.ResManager)
+        Dim oForm As fInsertfromBOM = fInsertfromBOM.GetInstance()
+        oForm.Show()
+        CatalogueFixture.Answering(Sub() oForm.ButtBrowse.PerformClick(), Shown, FileName(oForm.FileDialog, sFile))
+        Assert.Equal({"1|2|DV-10|Directional valve 4/3", "2|1|PU-20|", "3|1|FE-10|Filter element 10 micron", "4|1|SK-1|Seal kit"},
+                     oForm.LVBOM.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(4).Select(Function(s) s.Text))))
+        Console.SetIn(New StringReader("200,0" & vbLf & vbLf))
+        Dim oPick As Action(Of Form) = Sub(f)
+                                           CType(f, fSelectSymbol).ListViewSymbol.Items(1).Selected = True
+                                           CType(f, fSelectSymbol).ButInsert.PerformClick()
+                                       End Sub
+        CatalogueFixture.Answering(Sub() oForm.ButtInsertAll.PerformClick(), oPick, oPick)
+        Assert.Equal({"DV_3WAY", "DV_3WAY", "PUMP_FIXED"}, Entities(Of BlockReference)().Where(Function(b) Not oBefore.Contains(b.Handle.Value)).Select(Function(b) b.Name))
+        Assert.Equal({Color.PaleGreen, Color.PaleGreen, Color.Red, Color.Red}, oForm.LVBOM.Items.Cast(Of ListViewItem)().Select(Function(i) i.BackColor))
+        Assert.Contains("FE-10", Log.LogText)
+        oForm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' IUU: the first run loads UpdateTable.dwg from the add-in folder as block UpdateTable, the
+    ''' second uses that block; each places a reference at the origin.
+    ''' </summary>
+    <Fact>
+    Public Sub IUUInsertsTheUpdateTableBlockAtTheOrigin()
+        ' In the host, whose program is not managed, My.Application.Info names the add-in's own
+        ' assembly (here it would name the test runner).
+        Dim oApplication As Object = GetType(PartsList).Assembly.GetType("HyDrawCAD_PartsList.My.MyProject").GetProperty("Application", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        GetType(Microsoft.VisualBasic.ApplicationServices.ApplicationBase).GetField("m_AssemblyInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oApplication, New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(GetType(PartsList).Assembly))
+        Dim oCommands As New PartsList
+        oCommands.InsertTermininator()
+        oCommands.InsertTermininator()
+        Dim oRefs As List(Of BlockReference) = Entities(Of BlockReference)().Where(Function(b) b.Name = "UpdateTable").ToList()
+        Assert.Equal(2, oRefs.Count)
+        Assert.True(oRefs.All(Function(b) b.Position = Point3d.Origin AndAlso b.BlockTableRecord = oRefs(0).BlockTableRecord))
+    End Sub
+
+    ''' <summary>
+    ''' FPartsList.CreatePartsListForSelectedItems gives the list of the objects as a table, grouped:
+    ''' item, quantity, model, description, then the key, component type and assembly columns.
+    ''' </summary>
+    <Fact>
+    Public Sub CreatePartsListForSelectedItemsGivesTheGroupedTable()
         FPartsList.SetResourceManager(New VestLocalization.ResManager)
-        Dim oForm As FPartsList = FPartsList.GetInstance(Ids(&H29, &H20, &H1A))
+        Using oForm As New FPartsList(Ids(&H1A, &H20, &H29))
+            Dim oTable As Data.DataTable = oForm.CreatePartsListForSelectedItems(True, True, True)
+            Assert.Equal({"1|2|DV-10|Key26_Comp;Key32_Comp|Directional Valve", "2|1|PU-20|Key41_Comp|Pump", "3|1|FE-10|Key41_AccessoryID0|Filter Element", "4|1|SK-1|Key_SysAccessoryID0|Seal Kit"},
+                         oTable.Rows.Cast(Of Data.DataRow)().Select(Function(r) String.Join("|", r("ItemID"), r("Quantity"), r("ModelCode"), r("Name"), r("ComponentType"))))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Grouping by the drawing's item ID settings: identical rows whose numbers share the base
+    ''' before the dash (option 2), the dot (option 3), the letters (option 1) or are equal (option
+    ''' 4) become one row of that base, quantity 2; a row of another model stays apart.
+    ''' </summary>
+    <Theory>
+    <InlineData("NamingFormatOption1", "4A", "4B")>
+    <InlineData("NamingFormatOption2", "4-1", "4-2")>
+    <InlineData("NamingFormatOption3", "4.1", "4.2")>
+    <InlineData("NamingFormatOption4", "4", "4")>
+    Public Sub GroupingMergesIdenticalItemsByTheirBaseNumber(ByVal sOption As String, ByVal sFirst As String, ByVal sSecond As String)
+        FPartsList.SetResourceManager(New VestLocalization.ResManager)
+        Using oForm As New FPartsList(New ObjectIdCollection)
+            Dim oTable As New Data.DataTable
+            For Each sColumn As String In {"ItemID", "Quantity", "ModelCode", "Name", "ComponentType", "AssemblyID"}
+                oTable.Columns.Add(sColumn)
+            Next
+            oTable.Rows.Add(sFirst, "1", "DV-10", "", "Valve", "")
+            oTable.Rows.Add("5", "1", "PU-20", "", "Pump", "")
+            oTable.Rows.Add(sSecond, "1", "DV-10", "", "Valve", "")
+            GetType(FPartsList).GetField("partsListTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oForm, oTable)
+            GetType(FPartsList).GetMethod(sOption).Invoke(oForm, Nothing)
+            Assert.Equal({sFirst.Substring(0, 1) & "|2", "5|1", sSecond & "|NA"}, oTable.Rows.Cast(Of Data.DataRow)().Select(Function(r) r("ItemID") & "|" & r("Quantity")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The list's item order: numbers by value within each run, so 2.9 before 2.10 and 9 before 10.
+    ''' </summary>
+    <Fact>
+    Public Sub ItemNumbersSortByTheValueOfTheirNumberRuns()
+        Dim aItems() As String = {"10", "2.10", "A1", "9", "2.9"}
+        Array.Sort(aItems, New CustomComparator)
+        Assert.Equal({"2.9", "2.10", "9", "10", "A1"}, aItems)
+    End Sub
+
+    ''' <summary>
+    ''' An edited cell is checked by its property's data type: a number (type 2) must be above
+    ''' zero, else the message and the cell is emptied; a valid one keeps its value.
+    ''' </summary>
+    <Theory>
+    <InlineData("-5", "", "Value should be greater than zero")>
+    <InlineData("abc", "", "Enter numeric value")>
+    <InlineData("25", "25", Nothing)>
+    Public Sub EditedNumberMustBePositive(ByVal sTyped As String, ByVal sKept As String, ByVal sMessage As String)
+        Dim oForm As FPartsList = ListOf(&H29)
         Try
-            oForm.Show()
-            oForm.chkCompAccessories.Checked = True
-            oForm.chkSystemAccessories.Checked = True
-            oForm.ButtNext.PerformClick()
-            Assert.Equal({"1|2|DV-10|Directional valve 4/3", "2|1|PU-20|Gear pump", "3|1|FE-10|Filter element 10 micron", "4|1|SK-1|Seal kit"}, Grid(oForm))
+            Dim oGrid As DataGridView = oForm.DataGridPartsList
+            oGrid.Columns.Add("RatedPressure", "Rated Pressure")
+            oGrid.CurrentCell = oGrid.Rows(0).Cells("RatedPressure")
+            oGrid.BeginEdit(True)
+            oGrid.EditingControl.Text = sTyped
+            Dim oShown As List(Of String) = CatalogueFixture.Answering(Sub() oGrid.EndEdit(), Shown)
+            Assert.Equal(sKept, CStr(oGrid.Rows(0).Cells("RatedPressure").Value))
+            Assert.Equal(If(sMessage Is Nothing, New String() {}, {sMessage}), oShown.Where(Function(w) w.StartsWith("MessageBoxForm")).Select(Function(w) w.Substring(w.LastIndexOf("|"c) + 1)))
         Finally
             oForm.Dispose()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' HyDrawPartsList with the licence refused (after the start-up's checkout): the licence
+    ''' options dialog, then the command ends without a parts list window.
+    ''' </summary>
+    <Fact>
+    Public Sub PartsListCommandEndsAtTheRefusedLicence()
+        Call New HyDrawCAD2022_LicenseCheck.CLicenseCheck().CheckIfLicenseIsAlreadyExists(HyDrawLicenseManagerSettings.ClsCommonLicensing.oLicenseType)
+        Dim oShown As List(Of String) = CatalogueFixture.Answering(Sub() Call New PartsList().CreatePartList())
+        Assert.Equal({"LicenseOptionsHyDraw"}, oShown.Select(Function(w) w.Split("|"c)(0)))
     End Sub
 
 End Class
