@@ -51,4 +51,13 @@ Public Class PropertySpec
     Public Property SelectionList As String() = {}
     Public Property ValueFromMasterList As Boolean
 
+    Public Sub New()
+    End Sub
+
+    ''' <summary>A property of that internal name and display name.</summary>
+    Public Sub New(ByVal InternalName As String, ByVal Name As String)
+        Me.InternalName = InternalName
+        Me.Name = Name
+    End Sub
+
 End Class

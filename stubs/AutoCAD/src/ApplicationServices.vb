@@ -78,6 +78,28 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         ''' <summary>Raised when the menu customization editor closes (the stand-in has none).</summary>
         Public Shared Event EndCustomizationMode As EventHandler
 
+        ''' <summary>Raised when the user double-clicks in the drawing (never here: nothing is drawn).</summary>
+        Public Shared Event BeginDoubleClick As BeginDoubleClickEventHandler
+
+        Private Shared ReadOnly moContextMenus As New List(Of Autodesk.AutoCAD.Windows.ContextMenuExtension)
+
+        ''' <summary>Adds a context menu shown for the objects of a runtime class.</summary>
+        Public Shared Sub AddObjectContextMenuExtension(ByVal runtimeClass As RXClass, ByVal e As Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            e.RuntimeClassName = runtimeClass.DxfName
+            moContextMenus.Add(e)
+        End Sub
+
+        Public Shared Sub RemoveObjectContextMenuExtension(ByVal runtimeClass As RXClass, ByVal e As Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            moContextMenus.Remove(e)
+        End Sub
+
+        ''' <summary>The object context menus added (the stand-in's view of its right-click menus).</summary>
+        Public Shared ReadOnly Property ObjectContextMenuExtensions As IReadOnlyList(Of Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            Get
+                Return moContextMenus.AsReadOnly()
+            End Get
+        End Property
+
         Friend Shared Sub RaiseIdle()
             RaiseEvent Idle(Nothing, EventArgs.Empty)
         End Sub
@@ -87,6 +109,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Sub
 
     End Class
+
+    Public Class BeginDoubleClickEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Location As Autodesk.AutoCAD.Geometry.Point3d
+
+        Public Sub New(ByVal location As Autodesk.AutoCAD.Geometry.Point3d)
+            Me.Location = location
+        End Sub
+    End Class
+
+    Public Delegate Sub BeginDoubleClickEventHandler(ByVal sender As Object, ByVal e As BeginDoubleClickEventArgs)
 
     ''' <summary>The preferences object's file settings (templates, help file, support path).</summary>
     Public Class AcadPreferences

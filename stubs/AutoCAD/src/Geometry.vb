@@ -217,6 +217,13 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Matrix3d(New Double() {1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1})
         End Function
 
+        ''' <summary>Uniform scaling about a point.</summary>
+        Public Shared Function Scaling(ByVal scaleAll As Double, ByVal center As Point3d) As Matrix3d
+            Return Displacement(Point3d.Origin.GetVectorTo(center)) *
+                New Matrix3d(New Double() {scaleAll, 0, 0, 0, 0, scaleAll, 0, 0, 0, 0, scaleAll, 0, 0, 0, 0, 1}) *
+                Displacement(center.GetVectorTo(Point3d.Origin))
+        End Function
+
         ''' <summary>Rotation by an angle (radians) about an axis through a point.</summary>
         Public Shared Function Rotation(ByVal angle As Double, ByVal axis As Vector3d, ByVal center As Point3d) As Matrix3d
             Dim u = axis.GetNormal()

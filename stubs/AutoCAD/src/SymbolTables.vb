@@ -9,12 +9,14 @@ Imports RtException = Autodesk.AutoCAD.Runtime.Exception
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum DxfCode As Short
+        Text = 1
         BinaryChunk = 310
         ExtendedDataAsciiString = 1000
         ExtendedDataRegAppName = 1001
         ExtendedDataBinaryChunk = 1004
         ExtendedDataReal = 1040
         ExtendedDataDist = 1041
+        ExtendedDataInteger32 = 1071
     End Enum
 
     ''' <summary>One group code with its value.</summary>
@@ -402,6 +404,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Entries.RemoveAt(i)
             Return id
         End Function
+
+        ''' <summary>Removes the entry of the object (erased or not).</summary>
+        Public Sub Remove(ByVal objId As ObjectId)
+            AssertWrite()
+            Dim i = Entries.FindIndex(Function(e) e.Value = objId)
+            If i < 0 Then Throw New RtException(ErrorStatus.KeyNotFound, objId.ToString())
+            Entries.RemoveAt(i)
+        End Sub
 
         Public Function GetEnumerator() As DbDictionaryEnumerator
             Return New DbDictionaryEnumerator(Entries.Where(Function(e) Not e.Value.IsErased).ToArray())

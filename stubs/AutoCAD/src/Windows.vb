@@ -27,6 +27,30 @@ Namespace Autodesk.AutoCAD.Windows
 
     Public Delegate Sub PaletteSetStateEventHandler(ByVal sender As Object, ByVal e As PaletteSetStateEventArgs)
 
+    ''' <summary>A right-click menu item; Click runs its action.</summary>
+    Public Class MenuItem
+        Public Property Text As String
+        Public ReadOnly Property MenuItems As New List(Of MenuItem)
+        Public Event Click As EventHandler
+
+        Public Sub New(ByVal value As String)
+            Text = value
+        End Sub
+
+        ''' <summary>Clicks the item (the stand-in has no mouse: tests and scripts click it).</summary>
+        Public Sub PerformClick()
+            RaiseEvent Click(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    ''' <summary>A context menu extension: a titled group of items added to an object's right-click menu.</summary>
+    Public Class ContextMenuExtension
+        Public Property Title As String = ""
+        Public ReadOnly Property MenuItems As New List(Of MenuItem)
+        ''' <summary>The DXF name of the runtime class it is added for (set when added).</summary>
+        Public Property RuntimeClassName As String = ""
+    End Class
+
     ''' <summary>A palette of a palette set: a named page holding one control.</summary>
     Public Class Palette
         Public ReadOnly Property Name As String
