@@ -10,12 +10,12 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 
-Friend NotInheritable Class EditCommands
+Partial Friend NotInheritable Class EditCommands
 
     Private Sub New()
     End Sub
 
-    Friend Shared Sub Run(ByVal sName As String, ByVal oDoc As Document)
+    Friend Shared Sub Run(ByVal sName As String, ByVal oDoc As Document, Optional ByVal sArgument As String = "")
         Try
             Select Case sName
                 Case "COPY" : Copy(oDoc)
@@ -23,6 +23,10 @@ Friend NotInheritable Class EditCommands
                 Case "ERASE" : [Erase](oDoc)
                 Case "MIRROR" : Mirror(oDoc)
                 Case "INSERT" : Insert(oDoc)
+                Case "EXPLODE" : Explode(oDoc)
+                Case "-BEDIT" : BlockEdit(oDoc, sArgument)
+                Case "BCLOSE" : BlockClose(oDoc)
+                Case "-LAYER" : Layer(oDoc)
             End Select
         Finally
             oDoc.Editor.SetImpliedSelection(New ObjectId() {})

@@ -2,8 +2,9 @@
 ' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
 ' extension application or command methods, registers their commands and initialises them, then runs
 ' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
-' command read their answers from the following lines. Host commands: QUIT, SAVEAS and the editing
-' commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT).
+' command read their answers from the following lines. Host commands: QUIT, SAVEAS, NEW, OPEN, CLOSE
+' and the editing commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT, EXPLODE, -BEDIT,
+' BCLOSE, -LAYER).
 '
 ' Usage: acad.exe [plug-in folder] [drawing file]   (default folder: ../plugins next to this program)
 
@@ -28,11 +29,26 @@ Module Program
         For Each a In args
             If Directory.Exists(a) Then msPluginFolder = Path.GetFullPath(a) Else sDrawing = a
         Next
+        ' The host's own program is native, so the plug-ins run where there is no managed entry
+        ' assembly (My.Application.Info then names a plug-in's own folder): the session runs in an
+        ' application domain of its own, entered by a callback.
+        Dim oSetup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
+                                               .ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("Host", Nothing, oSetup)
+        oDomain.SetData("PluginFolder", msPluginFolder)
+        oDomain.SetData("Drawing", sDrawing)
+        oDomain.DoCallBack(AddressOf RunSession)
+        Return CInt(oDomain.GetData("ExitCode"))
+    End Function
+
+    Private Sub RunSession()
+        Dim oDomain As AppDomain = AppDomain.CurrentDomain
+        msPluginFolder = CStr(oDomain.GetData("PluginFolder"))
         ' The host API assembly and the plug-ins' libraries come from the plug-in folder, so the host
         ' and the plug-ins share one AutoCAD.dll.
-        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveFromPluginFolder
-        Return Start(sDrawing)
-    End Function
+        AddHandler oDomain.AssemblyResolve, AddressOf ResolveFromPluginFolder
+        oDomain.SetData("ExitCode", Start(CStr(oDomain.GetData("Drawing"))))
+    End Sub
 
     ''' <summary>Kept apart from Main so that the host API types load only once the resolver is in place.</summary>
     <MethodImpl(MethodImplOptions.NoInlining)>
@@ -245,9 +261,15 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
-            Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT"
+            Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT", "EXPLODE", "-BEDIT", "BCLOSE", "-LAYER"
                 Dim sHost = sName.ToUpperInvariant()
-                RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc))
+                RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc, sRest))
+            Case "NEW"
+                RunCommand(oDoc, "NEW", CommandFlags.Session, Sub() Core.Application.DocumentManager.Add(""))
+            Case "OPEN"
+                RunCommand(oDoc, "OPEN", CommandFlags.Session, Sub() OpenDrawing(sRest))
+            Case "CLOSE"
+                RunCommand(oDoc, "CLOSE", CommandFlags.Session, Sub() CloseDrawing(oDoc))
             Case Else
                 Dim oEntry As CommandEntry = Nothing
                 If Not moCommands.TryGetValue(sName, oEntry) Then
@@ -322,6 +344,28 @@ Friend NotInheritable Class Session
         oDoc.Database.SaveAs(sFile, DwgVersion.Current)
         oDoc.Rename(Path.GetFullPath(sFile))
         Console.WriteLine("Saved " & sFile)
+    End Sub
+
+    ''' <summary>OPEN [file]: opens the drawing as the active document (the file name follows or is asked for).</summary>
+    Private Shared Sub OpenDrawing(ByVal sFile As String)
+        If sFile = "" Then
+            Console.Write("Enter name of drawing to open: ")
+            sFile = CommandInput.NextLine()
+            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "" Then Throw New Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.UserBreak, "no file name")
+            Console.WriteLine(sFile)
+        End If
+        Core.Application.DocumentManager.Open(sFile.Trim(), False)
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
+    End Sub
+
+    ''' <summary>
+    ''' CLOSE: closes the active drawing without saving; the next open drawing becomes active, or a
+    ''' new one when it was the last (the host keeps one drawing open here).
+    ''' </summary>
+    Private Shared Sub CloseDrawing(ByVal oDoc As Document)
+        Core.Application.DocumentManager.Close(oDoc)
+        If Core.Application.DocumentManager.Count = 0 Then Core.Application.DocumentManager.Add("")
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
     End Sub
 
     ''' <summary>QUIT: closes the documents, ends each extension application (Terminate) and the session.</summary>

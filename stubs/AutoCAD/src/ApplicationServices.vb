@@ -9,6 +9,7 @@ Imports Autodesk.AutoCAD.Runtime
 Imports RtException = Autodesk.AutoCAD.Runtime.Exception
 
 <Assembly: InternalsVisibleTo("acad")>
+<Assembly: InternalsVisibleTo("HyDrawCAD.Tests")>
 
 Namespace Autodesk.AutoCAD.ApplicationServices
 
@@ -344,6 +345,23 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If miDbmod > 0 Then miDbmod -= 1
         End Sub
 
+        ''' <summary>
+        ''' Opens the block editor on a block of the drawing (BLOCKEDITOR 1): its definition becomes
+        ''' the current space, edited in place.
+        ''' </summary>
+        Friend Sub OpenBlockEditor(ByVal sBlock As String)
+            Dim oId As ObjectId = moDb.BlockTable.Find(sBlock)
+            If oId.IsNull OrElse sBlock.StartsWith("*") Then Throw New RtException(ErrorStatus.InvalidInput, "no block " & sBlock)
+            moDb.EditorSpaceId = oId
+            Core.Application.SetSystemVariable("BLOCKEDITOR", 1)
+        End Sub
+
+        ''' <summary>Closes the block editor (BLOCKEDITOR 0): model space is current again.</summary>
+        Friend Sub CloseBlockEditor()
+            moDb.EditorSpaceId = ObjectId.Null
+            Core.Application.SetSystemVariable("BLOCKEDITOR", 0)
+        End Sub
+
         Friend Sub RaiseCommandWillStart(ByVal sName As String)
             RaiseEvent CommandWillStart(Me, New CommandEventArgs(sName))
         End Sub
@@ -440,7 +458,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return oDoc
         End Function
 
-        ''' <summary>Closes a document (the start program closes each on QUIT).</summary>
+        ''' <summary>Closes a document (the start program's CLOSE, and each on QUIT).</summary>
         Friend Sub Close(ByVal oDoc As Document)
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
             If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))

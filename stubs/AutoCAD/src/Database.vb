@@ -211,11 +211,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        ''' <summary>Model space, or the block open in the block editor.</summary>
         Public ReadOnly Property CurrentSpaceId As ObjectId
             Get
+                If Not EditorSpaceId.IsNull AndAlso Not EditorSpaceId.IsErased Then Return EditorSpaceId
                 Return BlockTable.Find(BlockTableRecord.ModelSpace)
             End Get
         End Property
+
+        ''' <summary>The block open in the block editor (Null when it is closed).</summary>
+        Friend Property EditorSpaceId As ObjectId = ObjectId.Null
 
         Friend ReadOnly Property BlockTable As BlockTable
             Get

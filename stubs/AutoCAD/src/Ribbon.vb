@@ -249,24 +249,17 @@ Namespace Autodesk.Windows
     ''' <summary>The ribbon: its tabs and the active one. LayoutUpdated is raised when tabs change.</summary>
     Public Class RibbonControl
         Private moActive As RibbonTab
-        Private moMouseEnter As [Delegate]
 
         Public ReadOnly Property Tabs As RibbonTabCollection
 
         Public Event LayoutUpdated As EventHandler
 
-        ''' <summary>Raised when the pointer enters the ribbon (never, as nothing is drawn).</summary>
-        Public Custom Event MouseEnter As System.Windows.Input.MouseEventHandler
-            AddHandler(ByVal value As System.Windows.Input.MouseEventHandler)
-                moMouseEnter = [Delegate].Combine(moMouseEnter, value)
-            End AddHandler
-            RemoveHandler(ByVal value As System.Windows.Input.MouseEventHandler)
-                moMouseEnter = [Delegate].Remove(moMouseEnter, value)
-            End RemoveHandler
-            RaiseEvent(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs)
-                moMouseEnter?.DynamicInvoke(sender, e)
-            End RaiseEvent
-        End Event
+        ''' <summary>
+        ''' Raised when the pointer enters the ribbon (never, as nothing is drawn). The host's event
+        ''' carries WPF's MouseEventArgs; here it is a plain EventHandler, so that a plug-in attaching a
+        ''' handler of WPF's signature (a relaxed delegate) loads where WPF is absent.
+        ''' </summary>
+        Public Event MouseEnter As EventHandler
 
         Public Sub New()
             Tabs = New RibbonTabCollection(Me)
