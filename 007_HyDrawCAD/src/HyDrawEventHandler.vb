@@ -1356,7 +1356,7 @@ Public Class HyDrawEventHandler
                     If oEntity.BlockName = "*Model_Space" Then
                         If Not symbProp.IsHyDrawJumpingReference(oEntity) Then
                             Dim oBlkHandle2 As String = GetConnectionHandleFromJumpingReference(oEntity)
-                            NewHandleHashTable.Add(CStr(oEntity.Handle.Value), CStr(oBlkHandle2))
+                            If oBlkHandle2 IsNot Nothing Then NewHandleHashTable.Add(CStr(oEntity.Handle.Value), CStr(oBlkHandle2))
                             Dim blkref2 As BlockReference = acTrans.GetObject(oEntity.ObjectId, OpenMode.ForRead)
                             Dim blkTblRec As BlockTableRecord = acTrans.GetObject(blkref2.BlockTableRecord, OpenMode.ForRead)
                             'If a symbol is copied or modified inside of a subsystem then it should not relocate its original design note.

@@ -733,7 +733,7 @@ Public Class clsRibbonMenu
 
             ribCntrl.ActiveTab = currRibTab
         Catch ex As System.Exception
-            log("ChangeRibAtRun " + ex.InnerException.Message)
+            log("ChangeRibAtRun " + ex.Message)
         End Try
     End Sub
 

@@ -50,11 +50,12 @@ Public Class LayerSettings
                 For Each oID As ObjectId In oLayers
                     Dim oLayer As LayerTableRecord = acTrans.GetObject(oID, OpenMode.ForRead)
                     If Not bReplace AndAlso oLayer.GetXDataForApplication(LayerSettingsAppName) IsNot Nothing Then Continue For
-                    Dim oLinetype As LinetypeTableRecord = acTrans.GetObject(oLayer.LinetypeObjectId, OpenMode.ForRead)
+                    Dim sLinetype As String = "Continuous"
+                    If Not oLayer.LinetypeObjectId.IsNull Then sLinetype = CType(acTrans.GetObject(oLayer.LinetypeObjectId, OpenMode.ForRead), LinetypeTableRecord).Name
                     oLayer.UpgradeOpen()
                     oLayer.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, LayerSettingsAppName),
                         New TypedValue(DxfCode.ExtendedDataInteger32, ColorTranslator.ToOle(oLayer.Color.ColorValue)),
-                        New TypedValue(DxfCode.ExtendedDataAsciiString, oLinetype.Name))
+                        New TypedValue(DxfCode.ExtendedDataAsciiString, sLinetype))
                 Next
                 acTrans.Commit()
             End Using

@@ -21,15 +21,21 @@ Partial Public Class Settings
 
 End Class
 
-''' <summary>
-''' Settings.Application as part 007 reads it. It is an extension, because a member of Settings named
-''' Application would make the host's Application ambiguous where the files import Settings.
-''' </summary>
-Public Module SettingsExtensions
+Namespace Extensions
 
-    <System.Runtime.CompilerServices.Extension>
-    Public Function Application(ByVal oSettings As Settings) As String
-        Return oSettings.SchematicApplication
-    End Function
+    ''' <summary>
+    ''' Settings.Application as part 007 reads it (007 imports this namespace in its project). It is
+    ''' an extension in a namespace of its own, because a member named Application of Settings, or of
+    ''' a module of the library's namespace, would make the host's Application ambiguous where files
+    ''' import those.
+    ''' </summary>
+    Public Module SettingsExtensions
 
-End Module
+        <System.Runtime.CompilerServices.Extension>
+        Public Function Application(ByVal oSettings As Settings) As String
+            Return oSettings.SchematicApplication
+        End Function
+
+    End Module
+
+End Namespace

@@ -218,6 +218,8 @@ Friend NotInheritable Class Session
 
     ''' <summary>Runs the next queued or typed command line when none is running.</summary>
     Private Shared Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
+        ' After QUIT the message loop ends (again, when QUIT ran inside a dialog's own loop).
+        If mbEnded Then System.Windows.Forms.Application.ExitThread()
         If mbBusy OrElse mbEnded Then Return
         Dim s As String = Nothing
         ' Queued input is echoed, and typed input when it does not come from a terminal.

@@ -450,11 +450,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return AddDocument(oDb, "Drawing" & miUnnamed & ".dwg")
         End Function
 
+        ''' <summary>
+        ''' Adds the document as the host does: the drawing that was active is deactivated, the new one
+        ''' is the active document while DocumentCreated is raised, then DocumentBecameCurrent.
+        ''' </summary>
         Private Function AddDocument(ByVal oDb As Database, ByVal sName As String) As Document
             Dim oDoc As New Document(oDb, sName)
             moDocs.Add(oDoc)
+            If moActive IsNot Nothing Then RaiseEvent DocumentToBeDeactivated(Me, New DocumentCollectionEventArgs(moActive))
+            moActive = oDoc
+            HostApplicationServices.WorkingDatabase = oDb
             RaiseEvent DocumentCreated(Me, New DocumentCollectionEventArgs(oDoc))
-            Activate(oDoc)
+            RaiseEvent DocumentBecameCurrent(Me, New DocumentCollectionEventArgs(oDoc))
             Return oDoc
         End Function
 
