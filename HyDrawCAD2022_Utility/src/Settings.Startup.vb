@@ -12,7 +12,11 @@ Partial Public Class Settings
     Public Property ExplorerLoadAtStartup As Boolean
     ''' <summary>The ISO building blocks palette opens with the symbol editor.</summary>
     Public Property ISOElementLoadAtStartup As Boolean
-    ''' <summary>The application of the schematic: Hydraulic, Pneumatic or Electrical (read as Application, see SettingsExtensions).</summary>
+    ''' <summary>
+    ''' The application (Hydraulic, Pneumatic, Electrical) the drawing's symbols and lines are for,
+    ''' kept as Application and read as Settings.Application (see SettingsExtensions).
+    ''' </summary>
+    <System.Xml.Serialization.XmlElement("Application")>
     Public Property SchematicApplication As String = "Hydraulic"
     ''' <summary>Symbols follow the colours of their layers (the layer settings are taken anew after -LAYER).</summary>
     Public Property ChangeSymbolColor As Boolean = True
@@ -24,10 +28,10 @@ End Class
 Namespace Extensions
 
     ''' <summary>
-    ''' Settings.Application as part 007 reads it (007 imports this namespace in its project). It is
-    ''' an extension in a namespace of its own, because a member named Application of Settings, or of
-    ''' a module of the library's namespace, would make the host's Application ambiguous where files
-    ''' import those.
+    ''' Settings.Application as parts 003 and 007 read it (they import this namespace in their
+    ''' projects). It is an extension in a namespace of its own, because a member named Application
+    ''' of Settings, or of a module of the library's namespace, makes the host's Application
+    ''' ambiguous where files import those (part 007 imports Settings).
     ''' </summary>
     Public Module SettingsExtensions
 

@@ -9,12 +9,10 @@ Imports HyDrawSystem
 ''' What part 007's event handler keeps in step after the host's editing commands: balloons that
 ''' follow their labels, envelope display texts and accessory labels of copied envelopes, design
 ''' notes, the envelope a port lies on, the links inside a copied sub-system. A jumping reference is
-''' a symbol of ComponentType JumpingReference; a design note is the text of an entity's
-''' HyDrawDesignNotes xdata (its first 1000 group), with the entity's decimal handle after it.
+''' a symbol of ComponentType JumpingReference.
 ''' </summary>
 Partial Public Class SymbolProperty
 
-    Private Const DesignNoteAppName As String = "HyDrawDesignNotes"
     Private Const EnvelopeDataAppName As String = "EnvelopeData"
 
 #Region "Classification"
@@ -25,12 +23,6 @@ Partial Public Class SymbolProperty
 
     Public Function IsValidSymbol(ByVal SymbolID As ObjectId) As Boolean
         Return WithEntity(SymbolID, Function(t, e) TypeOf e Is Entity AndAlso IsValidSymbol(CType(e, Entity)))
-    End Function
-
-    ''' <summary>True unless the symbol's IncludedinPartsList property says False.</summary>
-    Public Function IsIncludedinPartList(ByVal oEntity As Entity) As Boolean
-        Dim sIncluded As String = GetInternal(oEntity.ObjectId, "IncludedinPartsList")
-        Return Not String.Equals(sIncluded, "False", StringComparison.OrdinalIgnoreCase)
     End Function
 
     ''' <summary>The envelope the port lies on (its EnvelopeData handle); Null when none.</summary>
@@ -69,41 +61,13 @@ Partial Public Class SymbolProperty
 #End Region
 #Region "Design notes"
 
-    ''' <summary>The entity's design note, or "".</summary>
+    ''' <summary>The entity's design note (as SaveDesignNote keeps it), or "".</summary>
     Public Function ReadDesignNote(ByVal oEntity As Entity) As String
-        Dim oData As ResultBuffer = oEntity.GetXDataForApplication(DesignNoteAppName)
-        If oData Is Nothing Then Return String.Empty
-        For Each oValue As TypedValue In oData
-            If oValue.TypeCode = DxfCode.ExtendedDataAsciiString Then Return CStr(oValue.Value)
-        Next
-        Return String.Empty
+        Return WithEntity(oEntity.ObjectId, Function(t, e) If(CStr(ReadXml(t, e)?.Element("DesignNote")), String.Empty))
     End Function
-
-    ''' <summary>Stores the design note on the entity, with the entity's own handle.</summary>
-    Public Sub SaveDesignNote(ByVal SymbolID As ObjectId, ByVal DesignNote As String)
-        WithEntity(SymbolID,
-            Function(t, e)
-                RegisterApp(t, acDocument.Database, DesignNoteAppName)
-                e.UpgradeOpen()
-                e.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, DesignNoteAppName),
-                    New TypedValue(DxfCode.ExtendedDataAsciiString, DesignNote),
-                    New TypedValue(DxfCode.ExtendedDataAsciiString, e.Handle.Value.ToString()))
-                Return True
-            End Function)
-    End Sub
 
 #End Region
 #Region "Accessories and envelope display texts"
-
-    Public Function ReadAccessory(ByVal oEntity As Entity) As Accessories
-        Dim oAccessories As New Accessories
-        WithEntity(oEntity.ObjectId,
-            Function(t, e)
-                ReadAccessories(ReadXml(t, e)?.Element("Accessories"), oAccessories)
-                Return True
-            End Function)
-        Return oAccessories
-    End Function
 
     ''' <summary>The internal name of an envelope's display text, or "".</summary>
     Public Function GetInternalNameofDBText(ByVal oText As DBText) As String
@@ -158,28 +122,12 @@ Partial Public Class SymbolProperty
         DrawEnvelopeBalloon(oEntity.ObjectId, BalloonType)
     End Sub
 
-    Public Sub DrawEnvelopeAccssryBalloon(ByVal acTrans As Transaction, ByVal oEntity As Entity, ByVal NameID As String, ByVal BalloonType As Settings.EnumBalloonType)
-        DrawEnvelopeAccssryBalloon(oEntity.ObjectId, NameID, BalloonType)
-    End Sub
-
     Public Sub ReDrawSymbolsBalloons(ByVal acTrans As Transaction, ByVal oEntity As Entity, Optional ByVal IsSymbol As Boolean = True, Optional ByVal IsChild As Boolean = False)
         ReDrawSymbolsBalloons(oEntity.ObjectId, IsSymbol, IsChild)
     End Sub
 
     Public Sub ReDrawEnvelopeBalloons(ByVal acTrans As Transaction, ByVal oEntity As Entity, ByVal IsSymbol As Boolean)
         ReDrawSymbolsBalloons(oEntity.ObjectId, IsSymbol, False)
-    End Sub
-
-    ''' <summary>Erases the balloons of the accessory (NameID) of the symbol.</summary>
-    Public Sub DeleteAccssryBalloon(ByVal SymbolID As ObjectId, ByVal NameID As String)
-        For Each oID As ObjectId In FindBalloons(SymbolID, NameID)
-            WithEntity(oID,
-                Function(t, e)
-                    e.UpgradeOpen()
-                    e.Erase()
-                    Return True
-                End Function)
-        Next
     End Sub
 
     ''' <summary>Erases the balloons whose symbol is gone (erased or not in the drawing).</summary>

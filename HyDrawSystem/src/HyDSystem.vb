@@ -6,10 +6,10 @@
 ''' </summary>
 Public Class HyDSystem
 
-    Public ReadOnly Property Components As New Items(Of Component)
-    Public ReadOnly Property Envelopes As New Items(Of Envelope)
-    Public ReadOnly Property Ports As New Items(Of Port)
-    Public ReadOnly Property Connections As New Items(Of Connection)
+    Public ReadOnly Property Components As New Items(Of Component)(Me)
+    Public ReadOnly Property Envelopes As New Items(Of Envelope)(Me)
+    Public ReadOnly Property Ports As New Items(Of Port)(Me)
+    Public ReadOnly Property Connections As New Items(Of Connection)(Me)
     Public ReadOnly Property Accessories As New Accessories
 
     Public Event ObjectItemIDChanged(ByVal sender As Object, ByVal e As ObjectPropertyChangedEventArgs)
@@ -48,6 +48,23 @@ Public Class HyDSystem
         Next
     End Sub
 
+    ''' <summary>
+    ''' From now on a change of the item's item ID, assembly ID, model data or design data value
+    ''' raises the matching change event of this model.
+    ''' </summary>
+    Friend Sub Watch(ByVal oItem As ComponentBase)
+        Watch(oItem, {oItem.Symbol.ItemID}, Sub(e) RaiseEvent ObjectItemIDChanged(Me, e))
+        Watch(oItem, {oItem.Symbol.AssemblyID}, Sub(e) RaiseEvent ObjectAssemblyIDChanged(Me, e))
+        Watch(oItem, oItem.ModelData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectModelDataValeChanged(Me, e))
+        Watch(oItem, oItem.DesignData.Cast(Of PropertySpec)(), Sub(e) RaiseEvent ObjectDesignDataValeChanged(Me, e))
+    End Sub
+
+    Private Shared Sub Watch(ByVal oItem As ComponentBase, ByVal oProperties As IEnumerable(Of PropertySpec), ByVal oRaise As Action(Of ObjectPropertyChangedEventArgs))
+        For Each oProperty As PropertySpec In oProperties
+            oProperty.ValueChanged = Sub(p, sOld) oRaise(New ObjectPropertyChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = p, .OldValue = sOld})
+        Next
+    End Sub
+
     Private Function AllItems() As IItems()
         Return New IItems() {Components, Envelopes, Ports, Connections}
     End Function
@@ -68,9 +85,16 @@ End Interface
 Public Class Items(Of T As ComponentBase) : Implements IEnumerable, IItems
 
     Private ReadOnly oList As New List(Of T)
+    Private ReadOnly oSystem As HyDSystem
+
+    Friend Sub New(ByVal oSystem As HyDSystem)
+        Me.oSystem = oSystem
+    End Sub
 
     Public Sub Add(ByVal oItem As T)
         oList.Add(oItem)
+        oSystem.Watch(oItem)
+        oItem.OwnerSystem = oSystem
     End Sub
 
     Public ReadOnly Property Count As Integer
@@ -135,3 +159,54 @@ End Class
 Public Class ObjectDiaplayStateChangedEventArgs : Inherits EventArgs
     Public Property ObjectChanged As ComponentBase
 End Class
+
+Partial Public Class HyDSystem
+
+    ''' <summary>
+    ''' Tells the listeners of an edit of an item's property (the grids call it after setting the
+    ''' new value): which event by the part of the item the property belongs to.
+    ''' </summary>
+    Friend Sub OnObjectPropertyChanged(ByVal eKind As PropertyKind, ByVal oItem As ComponentBase, ByVal oSpec As PropertySpec, ByVal sOldValue As String)
+        Dim e As New ObjectPropertyChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = oSpec, .OldValue = sOldValue}
+        Select Case eKind
+            Case PropertyKind.ItemID : RaiseEvent ObjectItemIDChanged(Me, e)
+            Case PropertyKind.AssemblyID : RaiseEvent ObjectAssemblyIDChanged(Me, e)
+            Case PropertyKind.BalloonType : RaiseEvent ObjectBalloonTypeChanged(Me, e)
+            Case PropertyKind.ModelData : RaiseEvent ObjectModelDataValeChanged(Me, e)
+            Case PropertyKind.DesignData : RaiseEvent ObjectDesignDataValeChanged(Me, e)
+            Case PropertyKind.PhysicalConnection : RaiseEvent ObjectPhysicalConnectionChanged(Me, e)
+            Case PropertyKind.SymbolType : RaiseEvent ObjectSymbolTypeChanged(Me, e)
+        End Select
+    End Sub
+
+    Friend Sub OnObjectDisplayStateChanged(ByVal oItem As ComponentBase, ByVal oSpec As DisplayPropertySpec)
+        RaiseEvent ObjectDisplayStateChanged(Me, New ObjectDiaplayStateChangedEventArgs With {.ObjectChanged = oItem, .PropertyChanged = oSpec})
+    End Sub
+
+    ''' <summary>
+    ''' An edit of an accessory: of an item's (oItem given) or of the system's own.
+    ''' </summary>
+    Friend Sub OnAccessoryChanged(ByVal bItemID As Boolean, ByVal oItem As ComponentBase, ByVal oAccessory As Accessory, ByVal oSpec As PropertySpec, ByVal sOldValue As String)
+        If oItem IsNot Nothing Then
+            Dim e As New ObjectAccesryChangedEventArgs With {.ObjectChanged = oItem, .AccessryChanged = oAccessory, .PropertyChanged = oSpec, .OldValue = sOldValue}
+            If bItemID Then RaiseEvent ObjectAccesryItemIDChanged(Me, e) Else RaiseEvent ObjectAccesryModelDataChanged(Me, e)
+        Else
+            Dim e As New AccesryPropertyChangedEventArgs With {.AccessryChanged = oAccessory, .PropertyChanged = oSpec, .OldValue = sOldValue}
+            If bItemID Then RaiseEvent SystemAccesryItemIDChanged(Me, e) Else RaiseEvent SystemAccesryModelDataChanged(Me, e)
+        End If
+    End Sub
+
+End Class
+
+''' <summary>
+''' The part of an item a property belongs to, which says which change event an edit raises.
+''' </summary>
+Friend Enum PropertyKind
+    ItemID
+    AssemblyID
+    BalloonType
+    ModelData
+    DesignData
+    PhysicalConnection
+    SymbolType
+End Enum

@@ -31,11 +31,21 @@ Public Class PropertySpec
         PICKLIST_TYPE = 7
         DotNetList = 7
         UnitType = 8
+        ' The property palette's spellings: a number, a Yes/No shown as a check box.
+        NUMBER = 2
+        YesNoCheckBox = 3
     End Enum
 
     Public Property InternalName As String = String.Empty
     Public Property Name As String = String.Empty
-    Public Property Value As String = String.Empty
+    Public Property Value As String
+        Get
+            Return msValue
+        End Get
+        Set(ByVal value As String)
+            SetValue(value)
+        End Set
+    End Property
     Public Property InitalValue As String = String.Empty
     Public Property SortKey As Integer
     Public Property Datatype As EnumDataType = EnumDataType.Text

@@ -2,7 +2,7 @@
 ' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
 ' extension application or command methods, registers their commands and initialises them, then runs
 ' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
-' command read their answers from the following lines. Host commands: QUIT, SAVEAS, NEW, OPEN, CLOSE
+' command read their answers from the following lines. Host commands: QUIT, SAVEAS, OPEN, NEW, CLOSE
 ' and the editing commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT, EXPLODE, -BEDIT,
 ' BCLOSE, -LAYER).
 '
@@ -263,13 +263,14 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
+            Case "OPEN", "NEW"
+                Dim sHost = sName.ToUpperInvariant()
+                RunCommand(oDoc, sHost, CommandFlags.Session, Sub() OpenOrNew(sHost, sRest))
+            Case "SELECT"
+                RunCommand(oDoc, "SELECT", CommandFlags.Modal, Sub() SelectPickFirst(oDoc))
             Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT", "EXPLODE", "-BEDIT", "BCLOSE", "-LAYER"
                 Dim sHost = sName.ToUpperInvariant()
                 RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc, sRest))
-            Case "NEW"
-                RunCommand(oDoc, "NEW", CommandFlags.Session, Sub() Core.Application.DocumentManager.Add(""))
-            Case "OPEN"
-                RunCommand(oDoc, "OPEN", CommandFlags.Session, Sub() OpenDrawing(sRest))
             Case "CLOSE"
                 RunCommand(oDoc, "CLOSE", CommandFlags.Session, Sub() CloseDrawing(oDoc))
             Case Else
@@ -334,6 +335,15 @@ Friend NotInheritable Class Session
         m.Invoke(oTarget, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' SELECT: the objects given stay selected (the pick-first selection), as when they are clicked
+    ''' at the Command prompt; ^C leaves nothing selected.
+    ''' </summary>
+    Private Shared Sub SelectPickFirst(ByVal oDoc As Document)
+        Dim r = oDoc.Editor.GetSelection(New Autodesk.AutoCAD.EditorInput.PromptSelectionOptions())
+        If r.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then oDoc.Editor.SetImpliedSelection(r.Value.GetObjectIds())
+    End Sub
+
     ''' <summary>SAVEAS [file]: writes the active drawing (the file name follows or is asked for).</summary>
     Private Shared Sub SaveAs(ByVal oDoc As Document, ByVal sFile As String)
         If sFile = "" Then
@@ -348,15 +358,26 @@ Friend NotInheritable Class Session
         Console.WriteLine("Saved " & sFile)
     End Sub
 
-    ''' <summary>OPEN [file]: opens the drawing as the active document (the file name follows or is asked for).</summary>
-    Private Shared Sub OpenDrawing(ByVal sFile As String)
+    ''' <summary>
+    ''' OPEN [file]: opens a drawing; NEW [template, "." for none]: makes a new drawing. The file name
+    ''' follows or is asked for; the drawing becomes the active one.
+    ''' </summary>
+    Private Shared Sub OpenOrNew(ByVal sName As String, ByVal sFile As String)
         If sFile = "" Then
-            Console.Write("Enter name of drawing to open: ")
+            Console.Write(If(sName = "OPEN", "Enter name of drawing to open: ", "Enter template file name or [. (for none)] <.>: "))
             sFile = CommandInput.NextLine()
-            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "" Then Throw New Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.UserBreak, "no file name")
+            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "^C" Then
+                Console.WriteLine("*Cancel*")
+                Throw New OperationCanceledException()
+            End If
             Console.WriteLine(sFile)
+            sFile = sFile.Trim()
         End If
-        Core.Application.DocumentManager.Open(sFile.Trim(), False)
+        If sName = "NEW" Then
+            Core.Application.DocumentManager.Add(If(sFile = ".", "", sFile))
+        Else
+            Core.Application.DocumentManager.Open(sFile, False)
+        End If
         Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
     End Sub
 
