@@ -17,9 +17,10 @@ Imports AcadApp = Autodesk.AutoCAD.ApplicationServices.Application
 ''' (its licence gate refuses silently here: the commands' work runs just behind it).
 ''' </summary>
 Public Class EntryPointTests
+    Implements IDisposable
 
     Private Shared ReadOnly msBin As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(EntryPointTests).Assembly.Location), ".."))
-    Private Shared moHandler As HyDrawEventHandler
+    Private moHandler As HyDrawEventHandler
 
     Public Sub New()
         ' No licence is held (the licence-server stand-in refuses): the gate's check returns False.
@@ -27,8 +28,25 @@ Public Class EntryPointTests
         GetType(clsRibbonMenu).GetField("CLSLicenseCheck", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New CLicenseCheck)
     End Sub
 
+    ''' <summary>The event handler stops: its handlers leave the documents' and databases' events.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim oSources As New List(Of Object) From {Acad.DocumentManager}
+        For Each oDoc As Document In Acad.DocumentManager
+            oSources.AddRange({oDoc, oDoc.Database})
+        Next
+        For Each oSource In oSources
+            For Each oField In oSource.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(f) GetType([Delegate]).IsAssignableFrom(f.FieldType))
+                Dim oEvent = CType(oField.GetValue(oSource), [Delegate])
+                For Each oCall In If(oEvent?.GetInvocationList(), {}).Where(Function(d) TypeOf d.Target Is HyDrawEventHandler)
+                    oEvent = [Delegate].Remove(oEvent, oCall)
+                Next
+                oField.SetValue(oSource, oEvent)
+            Next
+        Next
+    End Sub
+
     ''' <summary>A copy of the sample schematic, the active drawing, with the event handler running.</summary>
-    Private Shared Function OpenSample() As Document
+    Private Function OpenSample() As Document
         Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
         File.Copy(Path.Combine(msBin, "..", "006_HyDrawCADObjectsManager", "sample", "schematic.dwg"), sFile)
         Dim oDoc As Document = Acad.DocumentManager.Open(sFile, False)
