@@ -21,13 +21,16 @@ Partial Public Class Settings
         HyphenBased = 4
         ''' <summary>Identical models counted by letter: "4A", "4B".</summary>
         AlphaSequential = 5
+        ''' <summary>The component group's medium code and its own count: "W3" (spelled two ways).</summary>
+        AlphaNumeric = 6
+        HyDrawCAD = 6
         ''' <summary>Plain continuous numbering (the Sequential style): identical models are not grouped.</summary>
         ContinuousE = 0
         ''' <summary>Numbering orders by functional group (location or function ascending), by rows, by columns.</summary>
-        ByFunctionalGroupsLocationAscending = 6
-        ByFunctionalGroupsFunctionAscending = 7
-        ByRows = 8
-        ByColumns = 9
+        ByFunctionalGroupsLocationAscending = 7
+        ByFunctionalGroupsFunctionAscending = 8
+        ByRows = 9
+        ByColumns = 10
     End Enum
 
     Public Enum EnumItemIDSeparator
@@ -40,6 +43,9 @@ Partial Public Class Settings
         HyphenMinus = 2
         Minus = 2
         escLine = 2
+        Period = 1
+        DotSign = 1
+        DashSign = 2
         NoSeparator = 0
     End Enum
 
@@ -48,6 +54,12 @@ Partial Public Class Settings
         Count_Alphabetic = 1
         NoSuffix = 1
         Count_Aplhanumeric = 2
+        Numeric = 0
+        Number = 0
+        Alphabetic = 1
+        Alphabet = 1
+        ''' <summary>The count as letters after the number ("12A"), stripped back to the last digit.</summary>
+        AutoCount = 1
         ''' <summary>Two suffix characters ("4AA").</summary>
         TwoSuffix = 3
     End Enum
@@ -100,6 +112,10 @@ Partial Public Class Settings
     Public Property AccessoryBalloonType As EnumBalloonType = EnumBalloonType.None
     Public Property HoseBalloonType As EnumBalloonType = EnumBalloonType.None
     Public Property SubSystemBalloonType As EnumBalloonType = EnumBalloonType.None
+    ''' <summary>
+    ''' The radius of the dot drawn where a connection line ends on another one.
+    ''' </summary>
+    Public Property ConnectorSize As Double = 0.5
 
     ''' <summary>
     ''' The item ID and hose ID last given in the Sequential style, and the ISO prefix in use.

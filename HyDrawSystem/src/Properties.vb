@@ -1,12 +1,12 @@
 ''' <summary>
-''' An ordered collection of PropertySpec, found by position or by internal name.
+''' An ordered collection of PropertySpec, found by position or by internal name (a CollectionBase,
+''' as part 008 reads it).
 ''' </summary>
-Public Class Properties : Implements IEnumerable
-
-    Private ReadOnly oList As New List(Of PropertySpec)
+Public Class Properties : Inherits CollectionBase
 
     Public Sub AddProperty(ByVal oProperty As PropertySpec)
-        oList.Add(oProperty)
+        List.Add(oProperty)
+        If Added IsNot Nothing Then Added.Invoke(oProperty)
     End Sub
 
     ''' <summary>
@@ -14,7 +14,7 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal index As Integer) As PropertySpec
         Get
-            Return oList(index)
+            Return CType(List(index), PropertySpec)
         End Get
     End Property
 
@@ -23,22 +23,16 @@ Public Class Properties : Implements IEnumerable
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal internalName As String) As PropertySpec
         Get
-            Return oList.FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
+            Return InnerList.Cast(Of PropertySpec)().FirstOrDefault(Function(p) String.Equals(p.InternalName, internalName, StringComparison.OrdinalIgnoreCase))
         End Get
     End Property
 
     ''' <summary>
-    ''' The number of properties (Count and PropertyCount are the same).
+    ''' The number of properties (CollectionBase.Count is the same).
     ''' </summary>
-    Public ReadOnly Property Count As Integer
-        Get
-            Return oList.Count
-        End Get
-    End Property
-
     Public ReadOnly Property PropertyCount As Integer
         Get
-            Return oList.Count
+            Return Count
         End Get
     End Property
 
@@ -50,9 +44,10 @@ Public Class Properties : Implements IEnumerable
         Return Item(internalName)
     End Function
 
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return oList.GetEnumerator()
-    End Function
+    ''' <summary>
+    ''' Told of each property added (set by the HyDSystem that holds the collection's object).
+    ''' </summary>
+    Friend Property Added As Action(Of PropertySpec)
 
 End Class
 

@@ -94,10 +94,6 @@ Public Class PartsListTests
         Return oForm
     End Function
 
-    ''' <summary>The answer for a window already shown: none.</summary>
-    Private Shared ReadOnly Shown As Action(Of Form) = Sub(f)
-                                                       End Sub
-
     ''' <summary>Answers the file dialog now shown with the file name.</summary>
     Private Shared Function FileName(ByVal oDialog As FileDialog, ByVal sFile As String) As Action(Of Form)
         Return Sub(f)
@@ -128,7 +124,7 @@ Public Class PartsListTests
         oGrid.BeginEdit(True)
         oGrid.EditingControl.Text = "Gear pump"
         oGrid.EndEdit()
-        CatalogueFixture.Answering(Sub() oForm.BtnUpdate.PerformClick(), Shown, CatalogueFixture.Press("Yes"))
+        CatalogueFixture.Answering(Sub() oForm.BtnUpdate.PerformClick(), CatalogueFixture.Press("Yes"))
         Dim oPump As New HyDrawSystem.Component
         Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).ReadData(Ids(&H29)(0), oPump)
         Assert.Equal("Gear pump", oPump.ModelData("Description").Value)
@@ -151,13 +147,13 @@ Public Class PartsListTests
     Public Sub ExportedListInsertsItsSymbols()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
         Dim oList As FPartsList = ListOf(&H29, &H20, &H1A)
-        CatalogueFixture.Answering(Sub() oList.ButtExporttoExcel.PerformClick(), Shown, FileName(oList.SaveFileDialog1, sFile))
+        CatalogueFixture.Answering(Sub() oList.ButtExporttoExcel.PerformClick(), FileName(oList.SaveFileDialog1, sFile))
         oList.Dispose()
         Dim oBefore As List(Of Long) = Entities(Of BlockReference)().Select(Function(b) b.Handle.Value).ToList()
         fInsertfromBOM.SetResourceManager(New VestLocalization.ResManager)
         Dim oForm As fInsertfromBOM = fInsertfromBOM.GetInstance()
         oForm.Show()
-        CatalogueFixture.Answering(Sub() oForm.ButtBrowse.PerformClick(), Shown, FileName(oForm.FileDialog, sFile))
+        CatalogueFixture.Answering(Sub() oForm.ButtBrowse.PerformClick(), FileName(oForm.FileDialog, sFile))
         Assert.Equal({"1|2|DV-10|Directional valve 4/3", "2|1|PU-20|", "3|1|FE-10|Filter element 10 micron", "4|1|SK-1|Seal kit"},
                      oForm.LVBOM.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Take(4).Select(Function(s) s.Text))))
         Console.SetIn(New StringReader("200,0" & vbLf & vbLf))
@@ -168,7 +164,7 @@ Public Class PartsListTests
         CatalogueFixture.Answering(Sub() oForm.ButtInsertAll.PerformClick(), oPick, oPick)
         Assert.Equal({"DV_3WAY", "DV_3WAY", "PUMP_FIXED"}, Entities(Of BlockReference)().Where(Function(b) Not oBefore.Contains(b.Handle.Value)).Select(Function(b) b.Name))
         Assert.Equal({Color.PaleGreen, Color.PaleGreen, Color.Red, Color.Red}, oForm.LVBOM.Items.Cast(Of ListViewItem)().Select(Function(i) i.BackColor))
-        Assert.Contains("FE-10", Log.LogText)
+        Assert.Contains("FE-10", HyDrawCAD_PartsList.Log.LogText)
         oForm.Close()
     End Sub
 
@@ -236,7 +232,7 @@ Public Class PartsListTests
     <Fact>
     Public Sub ItemNumbersSortByTheValueOfTheirNumberRuns()
         Dim aItems() As String = {"10", "2.10", "A1", "9", "2.9"}
-        Array.Sort(aItems, New CustomComparator)
+        Array.Sort(aItems, New HyDrawCAD2022_Utility.CustomComparator)
         Assert.Equal({"2.9", "2.10", "9", "10", "A1"}, aItems)
     End Sub
 
@@ -256,7 +252,7 @@ Public Class PartsListTests
             oGrid.CurrentCell = oGrid.Rows(0).Cells("RatedPressure")
             oGrid.BeginEdit(True)
             oGrid.EditingControl.Text = sTyped
-            Dim oShown As List(Of String) = CatalogueFixture.Answering(Sub() oGrid.EndEdit(), Shown)
+            Dim oShown As List(Of String) = CatalogueFixture.Answering(Sub() oGrid.EndEdit())
             Assert.Equal(sKept, CStr(oGrid.Rows(0).Cells("RatedPressure").Value))
             Assert.Equal(If(sMessage Is Nothing, New String() {}, {sMessage}), oShown.Where(Function(w) w.StartsWith("MessageBoxForm")).Select(Function(w) w.Substring(w.LastIndexOf("|"c) + 1)))
         Finally

@@ -2,8 +2,9 @@
 ' drawing given (or a new one), loads the plug-in assemblies of the plug-in folder that hold an
 ' extension application or command methods, registers their commands and initialises them, then runs
 ' a WinForms message loop and reads typed commands from standard input, one a line; the prompts of a
-' command read their answers from the following lines. Host commands: QUIT, SAVEAS and the editing
-' commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT).
+' command read their answers from the following lines. Host commands: QUIT, SAVEAS, OPEN, NEW, CLOSE
+' and the editing commands of EditCommands (COPY, MOVE, ERASE, MIRROR, INSERT, EXPLODE, -BEDIT,
+' BCLOSE, -LAYER).
 '
 ' Usage: acad.exe [plug-in folder] [drawing file]   (default folder: ../plugins next to this program)
 
@@ -28,11 +29,26 @@ Module Program
         For Each a In args
             If Directory.Exists(a) Then msPluginFolder = Path.GetFullPath(a) Else sDrawing = a
         Next
+        ' The host's own program is native, so the plug-ins run where there is no managed entry
+        ' assembly (My.Application.Info then names a plug-in's own folder): the session runs in an
+        ' application domain of its own, entered by a callback.
+        Dim oSetup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
+                                               .ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("Host", Nothing, oSetup)
+        oDomain.SetData("PluginFolder", msPluginFolder)
+        oDomain.SetData("Drawing", sDrawing)
+        oDomain.DoCallBack(AddressOf RunSession)
+        Return CInt(oDomain.GetData("ExitCode"))
+    End Function
+
+    Private Sub RunSession()
+        Dim oDomain As AppDomain = AppDomain.CurrentDomain
+        msPluginFolder = CStr(oDomain.GetData("PluginFolder"))
         ' The host API assembly and the plug-ins' libraries come from the plug-in folder, so the host
         ' and the plug-ins share one AutoCAD.dll.
-        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveFromPluginFolder
-        Return Start(sDrawing)
-    End Function
+        AddHandler oDomain.AssemblyResolve, AddressOf ResolveFromPluginFolder
+        oDomain.SetData("ExitCode", Start(CStr(oDomain.GetData("Drawing"))))
+    End Sub
 
     ''' <summary>Kept apart from Main so that the host API types load only once the resolver is in place.</summary>
     <MethodImpl(MethodImplOptions.NoInlining)>
@@ -202,6 +218,8 @@ Friend NotInheritable Class Session
 
     ''' <summary>Runs the next queued or typed command line when none is running.</summary>
     Private Shared Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
+        ' After QUIT the message loop ends (again, when QUIT ran inside a dialog's own loop).
+        If mbEnded Then System.Windows.Forms.Application.ExitThread()
         If mbBusy OrElse mbEnded Then Return
         Dim s As String = Nothing
         ' Queued input is echoed, and typed input when it does not come from a terminal.
@@ -245,9 +263,16 @@ Friend NotInheritable Class Session
                 Quit()
             Case "SAVEAS"
                 RunCommand(oDoc, "SAVEAS", CommandFlags.Modal, Sub() SaveAs(oDoc, sRest))
-            Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT"
+            Case "OPEN", "NEW"
                 Dim sHost = sName.ToUpperInvariant()
-                RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc))
+                RunCommand(oDoc, sHost, CommandFlags.Session, Sub() OpenOrNew(sHost, sRest))
+            Case "SELECT"
+                RunCommand(oDoc, "SELECT", CommandFlags.Modal, Sub() SelectPickFirst(oDoc))
+            Case "COPY", "MOVE", "ERASE", "MIRROR", "INSERT", "EXPLODE", "-BEDIT", "BCLOSE", "-LAYER"
+                Dim sHost = sName.ToUpperInvariant()
+                RunCommand(oDoc, sHost, CommandFlags.UsePickSet, Sub() EditCommands.Run(sHost, oDoc, sRest))
+            Case "CLOSE"
+                RunCommand(oDoc, "CLOSE", CommandFlags.Session, Sub() CloseDrawing(oDoc))
             Case Else
                 Dim oEntry As CommandEntry = Nothing
                 If Not moCommands.TryGetValue(sName, oEntry) Then
@@ -310,6 +335,15 @@ Friend NotInheritable Class Session
         m.Invoke(oTarget, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' SELECT: the objects given stay selected (the pick-first selection), as when they are clicked
+    ''' at the Command prompt; ^C leaves nothing selected.
+    ''' </summary>
+    Private Shared Sub SelectPickFirst(ByVal oDoc As Document)
+        Dim r = oDoc.Editor.GetSelection(New Autodesk.AutoCAD.EditorInput.PromptSelectionOptions())
+        If r.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then oDoc.Editor.SetImpliedSelection(r.Value.GetObjectIds())
+    End Sub
+
     ''' <summary>SAVEAS [file]: writes the active drawing (the file name follows or is asked for).</summary>
     Private Shared Sub SaveAs(ByVal oDoc As Document, ByVal sFile As String)
         If sFile = "" Then
@@ -322,6 +356,39 @@ Friend NotInheritable Class Session
         oDoc.Database.SaveAs(sFile, DwgVersion.Current)
         oDoc.Rename(Path.GetFullPath(sFile))
         Console.WriteLine("Saved " & sFile)
+    End Sub
+
+    ''' <summary>
+    ''' OPEN [file]: opens a drawing; NEW [template, "." for none]: makes a new drawing. The file name
+    ''' follows or is asked for; the drawing becomes the active one.
+    ''' </summary>
+    Private Shared Sub OpenOrNew(ByVal sName As String, ByVal sFile As String)
+        If sFile = "" Then
+            Console.Write(If(sName = "OPEN", "Enter name of drawing to open: ", "Enter template file name or [. (for none)] <.>: "))
+            sFile = CommandInput.NextLine()
+            If sFile Is Nothing OrElse sFile = CommandInput.CancelItem OrElse sFile.Trim() = "^C" Then
+                Console.WriteLine("*Cancel*")
+                Throw New OperationCanceledException()
+            End If
+            Console.WriteLine(sFile)
+            sFile = sFile.Trim()
+        End If
+        If sName = "NEW" Then
+            Core.Application.DocumentManager.Add(If(sFile = ".", "", sFile))
+        Else
+            Core.Application.DocumentManager.Open(sFile, False)
+        End If
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
+    End Sub
+
+    ''' <summary>
+    ''' CLOSE: closes the active drawing without saving; the next open drawing becomes active, or a
+    ''' new one when it was the last (the host keeps one drawing open here).
+    ''' </summary>
+    Private Shared Sub CloseDrawing(ByVal oDoc As Document)
+        Core.Application.DocumentManager.Close(oDoc)
+        If Core.Application.DocumentManager.Count = 0 Then Core.Application.DocumentManager.Add("")
+        Console.WriteLine("Drawing: " & Core.Application.DocumentManager.MdiActiveDocument.Name)
     End Sub
 
     ''' <summary>QUIT: closes the documents, ends each extension application (Terminate) and the session.</summary>

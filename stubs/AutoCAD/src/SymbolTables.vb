@@ -9,12 +9,14 @@ Imports RtException = Autodesk.AutoCAD.Runtime.Exception
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum DxfCode As Short
+        Text = 1
         BinaryChunk = 310
         ExtendedDataAsciiString = 1000
         ExtendedDataRegAppName = 1001
         ExtendedDataBinaryChunk = 1004
         ExtendedDataReal = 1040
         ExtendedDataDist = 1041
+        ExtendedDataInteger32 = 1071
     End Enum
 
     ''' <summary>One group code with its value.</summary>
@@ -84,16 +86,22 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Sub New(ParamArray values As TypedValue())
-            If values IsNot Nothing Then moValues.AddRange(values)
+            If values IsNot Nothing Then moValues.AddRange(values.Select(AddressOf Held))
         End Sub
 
         Public Sub Add(ByVal value As TypedValue)
-            moValues.Add(value)
+            moValues.Add(Held(value))
         End Sub
 
         Public Sub Add(ByVal value As Object)
-            moValues.Add(CType(value, TypedValue))
+            moValues.Add(Held(CType(value, TypedValue)))
         End Sub
+
+        ''' <summary>The value as the buffer holds it: as in the host, a binary chunk is copied in.</summary>
+        Private Shared Function Held(ByVal value As TypedValue) As TypedValue
+            Dim aBytes = TryCast(value.Value, Byte())
+            Return If(aBytes Is Nothing, value, New TypedValue(value.TypeCode, aBytes.Clone()))
+        End Function
 
         Public Function AsArray() As TypedValue()
             Return moValues.ToArray()
@@ -402,6 +410,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Entries.RemoveAt(i)
             Return id
         End Function
+
+        ''' <summary>Removes the entry of the object (erased or not).</summary>
+        Public Sub Remove(ByVal objId As ObjectId)
+            AssertWrite()
+            Dim i = Entries.FindIndex(Function(e) e.Value = objId)
+            If i < 0 Then Throw New RtException(ErrorStatus.KeyNotFound, objId.ToString())
+            Entries.RemoveAt(i)
+        End Sub
 
         Public Function GetEnumerator() As DbDictionaryEnumerator
             Return New DbDictionaryEnumerator(Entries.Where(Function(e) Not e.Value.IsErased).ToArray())
