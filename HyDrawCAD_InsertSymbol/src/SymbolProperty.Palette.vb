@@ -223,7 +223,7 @@ Partial Public Class SymbolProperty
     End Sub
 
     Private Shared Sub SetAccessoryValue(ByVal oXml As XElement, ByVal NameID As String, ByVal oProperty As PropertySpec)
-        Dim oNode As XElement = oXml.Element("Accessories")?.Elements("Accessory").FirstOrDefault(Function(a) CStr(a.Attribute("NameID")) = NameID)
+        Dim oNode As XElement = oXml.Element("Accessories")?.Elements("Accessory").FirstOrDefault(Function(a) String.Equals(CStr(a.Attribute("NameID")), NameID, StringComparison.OrdinalIgnoreCase))
         If oNode Is Nothing Then Return
         If oProperty.InternalName = "ItemID" Then
             oNode.SetAttributeValue("ItemID", oProperty.Value)

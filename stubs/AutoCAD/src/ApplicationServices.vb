@@ -9,6 +9,7 @@ Imports Autodesk.AutoCAD.Runtime
 Imports RtException = Autodesk.AutoCAD.Runtime.Exception
 
 <Assembly: InternalsVisibleTo("acad")>
+<Assembly: InternalsVisibleTo("HyDrawCAD.Tests")>
 
 Namespace Autodesk.AutoCAD.ApplicationServices
 
@@ -78,6 +79,28 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         ''' <summary>Raised when the menu customization editor closes (the stand-in has none).</summary>
         Public Shared Event EndCustomizationMode As EventHandler
 
+        ''' <summary>Raised when the user double-clicks in the drawing (never here: nothing is drawn).</summary>
+        Public Shared Event BeginDoubleClick As BeginDoubleClickEventHandler
+
+        Private Shared ReadOnly moContextMenus As New List(Of Autodesk.AutoCAD.Windows.ContextMenuExtension)
+
+        ''' <summary>Adds a context menu shown for the objects of a runtime class.</summary>
+        Public Shared Sub AddObjectContextMenuExtension(ByVal runtimeClass As RXClass, ByVal e As Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            e.RuntimeClassName = runtimeClass.DxfName
+            moContextMenus.Add(e)
+        End Sub
+
+        Public Shared Sub RemoveObjectContextMenuExtension(ByVal runtimeClass As RXClass, ByVal e As Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            moContextMenus.Remove(e)
+        End Sub
+
+        ''' <summary>The object context menus added (the stand-in's view of its right-click menus).</summary>
+        Public Shared ReadOnly Property ObjectContextMenuExtensions As IReadOnlyList(Of Autodesk.AutoCAD.Windows.ContextMenuExtension)
+            Get
+                Return moContextMenus.AsReadOnly()
+            End Get
+        End Property
+
         Friend Shared Sub RaiseIdle()
             RaiseEvent Idle(Nothing, EventArgs.Empty)
         End Sub
@@ -87,6 +110,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Sub
 
     End Class
+
+    Public Class BeginDoubleClickEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Location As Autodesk.AutoCAD.Geometry.Point3d
+
+        Public Sub New(ByVal location As Autodesk.AutoCAD.Geometry.Point3d)
+            Me.Location = location
+        End Sub
+    End Class
+
+    Public Delegate Sub BeginDoubleClickEventHandler(ByVal sender As Object, ByVal e As BeginDoubleClickEventArgs)
 
     ''' <summary>The preferences object's file settings (templates, help file, support path).</summary>
     Public Class AcadPreferences
@@ -310,6 +345,23 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If miDbmod > 0 Then miDbmod -= 1
         End Sub
 
+        ''' <summary>
+        ''' Opens the block editor on a block of the drawing (BLOCKEDITOR 1): its definition becomes
+        ''' the current space, edited in place.
+        ''' </summary>
+        Friend Sub OpenBlockEditor(ByVal sBlock As String)
+            Dim oId As ObjectId = moDb.BlockTable.Find(sBlock)
+            If oId.IsNull OrElse sBlock.StartsWith("*") Then Throw New RtException(ErrorStatus.InvalidInput, "no block " & sBlock)
+            moDb.EditorSpaceId = oId
+            Core.Application.SetSystemVariable("BLOCKEDITOR", 1)
+        End Sub
+
+        ''' <summary>Closes the block editor (BLOCKEDITOR 0): model space is current again.</summary>
+        Friend Sub CloseBlockEditor()
+            moDb.EditorSpaceId = ObjectId.Null
+            Core.Application.SetSystemVariable("BLOCKEDITOR", 0)
+        End Sub
+
         Friend Sub RaiseCommandWillStart(ByVal sName As String)
             RaiseEvent CommandWillStart(Me, New CommandEventArgs(sName))
         End Sub
@@ -408,7 +460,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return oDoc
         End Function
 
-        ''' <summary>Closes a document (the start program closes each on QUIT).</summary>
+        ''' <summary>Closes a document (the start program's CLOSE, and each on QUIT).</summary>
         Friend Sub Close(ByVal oDoc As Document)
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(oDoc))
             If oDoc Is moActive Then Activate(moDocs.FirstOrDefault(Function(d) d IsNot oDoc))
