@@ -684,13 +684,18 @@ Public Class ComponentData
     ''' <summary>
     ''' The same, of the manufacturers and model code (IsModelCodeSearch) or part number start,
     ''' matching the search criteria. The values are the catalogue's, in whatever language it was
-    ''' filled in, so isItalian changes nothing here.
+    ''' filled in, so isItalian changes nothing here. Each column's Namespace names its property
+    ''' (the adaptor dialog copies the chosen row into the model by it).
     ''' </summary>
     Public Function SelectPumpMotorAdaptor(ByVal manufacturers As String(), ByVal modelCodeorpartnumber As String, ByVal FTFLength As Double, ByVal Framesize As String, ByVal pumpmount As String, ByVal SearchCriteria As String(), ByVal SearchCondition As String(), ByVal IsModelCodeSearch As Boolean, ByVal appid As Integer, ByVal isItalian As Boolean) As DataTable
         Dim oFilter As ModelFilter = SearchFilter(appid, Nothing, manufacturers, If(IsModelCodeSearch, "m.ModelCode", "m.PartNumber"), modelCodeorpartnumber, SearchCriteria, SearchCondition)
         oFilter.Add("EXISTS (SELECT 1 FROM ModelPropertyValue v3 JOIN Property p3 ON p3.PropertyID = v3.PropertyID WHERE v3.ModelCodeID = m.ModelCodeID AND p3.InternalName = 'PumpMount')")
         oFilter.Criteria({"PumpMount", If(pumpmount, ""), "", "FrameSize", If(Framesize, ""), "", "Length", If(FTFLength > 0, FTFLength.ToString(CultureInfo.InvariantCulture), ""), ""}, {"=", "=", "="})
-        Return ModelTable(oFilter)
+        Dim oTable As DataTable = ModelTable(oFilter)
+        For Each oColumn As DataColumn In oTable.Columns
+            oColumn.Namespace = oColumn.ColumnName
+        Next
+        Return oTable
     End Function
 
     ''' <summary>

@@ -211,8 +211,8 @@ Public Class FAccessory
     ''' <remarks></remarks>
     Private Sub ReadSearchCriteria()
         ' Settings are read once per instance. Because the argument is passed ByRef, the reader
-        ' can replace the new instance with the deserialized object, or with Nothing when the file
-        ' is absent.
+        ' can replace the new instance with the deserialized object; an absent file keeps the
+        ' defaults.
         If SearchCriteriaSettings Is Nothing Then
             SearchCriteriaSettings = New SearchCriteria
             ReadSearchCriteriaXmlFile(SearchCriteriaSettings)
@@ -245,8 +245,8 @@ Public Class FAccessory
                 SearchCriteriaSettings = CType(xSerial.Deserialize(reader), SearchCriteria)
                 reader.Close()
             Else
-                ' A missing file leaves the caller holding Nothing rather than defaults.
-                SearchCriteriaSettings = Nothing
+                ' A missing file leaves the caller holding the defaults (no property fields).
+                SearchCriteriaSettings = New SearchCriteria
             End If
         Catch ex As Exception
 

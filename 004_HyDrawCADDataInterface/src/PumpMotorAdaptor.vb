@@ -1225,8 +1225,8 @@ Public Class PumpMotorAdaptor
 
 
     Private Sub ReadSearchCriteria()
-        ' Loads the settings only once. If the file is missing, the ByRef call sets the field back
-        ' to Nothing, so the next call tries again.
+        ' Loads the settings only once. If the file is missing, the field keeps the defaults (no
+        ' property fields, model code search).
         If SearchCriteriaSettings Is Nothing Then
             SearchCriteriaSettings = New Settings.SearchCriteria()
             ReadSearchCriteriaXmlFile(SearchCriteriaSettings)
@@ -1250,7 +1250,7 @@ Public Class PumpMotorAdaptor
                 SearchCriteriaSettings = xmlSerial.Deserialize(reader)
                 reader.Close()
             Else
-                SearchCriteriaSettings = Nothing
+                SearchCriteriaSettings = New Settings.SearchCriteria()
             End If
         Catch ex As Exception
 

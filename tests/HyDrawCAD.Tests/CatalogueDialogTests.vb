@@ -50,6 +50,70 @@ Public Class CatalogueDialogTests
     End Sub
 
     <Fact>
+    Public Sub PumpMotorAdaptorSearchesTheLibraryByMountFrameAndLengthAndFillsTheModel()
+        PumpMotorAdaptor.SetResourceManager(New ResManager)
+        Dim oModel As New ModelData
+        For Each sName In {"ModelCode", "Manufacturer", "Length"}
+            oModel.AddProperty(New PropertySpec With {.InternalName = sName, .Value = ""})
+        Next
+        Dim oFound As String() = Nothing
+        Dim bOnline As Boolean = True
+        Dim oSheet As LinkedDocument = Nothing
+        Dim oShown = CatalogueFixture.Answering(Sub() Call New PumpMotorAdaptor().getpumpmotordata("Pump Motor Adaptor", "", oModel, HyDrawCAD2022_Utility.Settings.EnumUnitType.Metric, "Hydraulic", "SAE-B", "90", 60, 90, False, bOnline, oSheet),
+            Sub(f)
+                Find(Of RadioButton)(f, "rbLocalComponentData").Checked = True
+                CatalogueFixture.Press("ButtSearch")(f)
+                Dim oGrid = Find(Of DataGridView)(f, "DGVSearchResults")
+                oFound = oGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Convert.ToString(r.Cells("ModelCode").Value) & "|" & Convert.ToString(r.Cells("Length").Value)).ToArray()
+                ClickRow(oGrid, 0)
+                CatalogueFixture.Press("OK_Button")(f)
+            End Sub)
+        Assert.StartsWith("PumpMotorAdaptor|", Assert.Single(oShown))
+        Assert.Equal({"PMA-90|150"}, oFound)
+        Assert.Equal({"PMA-90", "Acme Hydraulics", "150", "False"}, {oModel.Item("ModelCode").Value, oModel.Item("Manufacturer").Value, oModel.Item("Length").Value, bOnline.ToString()})
+    End Sub
+
+    <Fact>
+    Public Sub AccessoriesDialogAddsFoundAccessoriesAndRemovesUntickedLinkedOnes()
+        FAccessory.SetResourceManager(New ResManager)
+        Dim oHeld As New Accessories
+        Dim oNew As Accessories = Nothing
+        Dim bOK As Boolean
+        Dim oFound As String() = Nothing
+        Dim oShown = CatalogueFixture.Answering(Sub() bOK = New FAccessory().SelectComponent(oHeld, "", "Hydraulic", Unit.Metric, oNew),
+            Sub(f)
+                Find(Of CheckBox)(f, "ChkCompAsAcc").Checked = False
+                Dim oTypes = Find(Of ComboBox)(f, "ComboCompType")
+                oTypes.SelectedIndex = oTypes.FindStringExact("Filter Element")
+                CatalogueFixture.Press("ButtSearch")(f)
+                Dim oGrid = Find(Of DataGridView)(f, "DGVAll")
+                oFound = oGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Convert.ToString(r.Cells("ModelCode").Value)).ToArray()
+                oGrid.Rows(Array.IndexOf(oFound, "FE-10")).Selected = True
+                CatalogueFixture.Press("ButAdd")(f)
+                CatalogueFixture.Press("ButAdd")(f)
+                CatalogueFixture.Press("ButSave")(f)
+            End Sub)
+        Assert.StartsWith("FAccessory|", Assert.Single(oShown))
+        Assert.Contains("FE-10", oFound)
+        Assert.True(bOK)
+        Assert.Equal({"AccessoryID0|FE-10|Filter Element|FE|2", "AccessoryID1|FE-10|Filter Element|FE|2"}, oHeld.Cast(Of Accessory).Select(Function(a) String.Join("|", a.NameID, a.ModelData.Item("ModelCode").Value, a.ComponentType, a.ComponentCode, a.Quantity.Value)))
+        Assert.Equal(2, oNew.Count)
+
+        ' The pump's linked accessory starts ticked, as both units are held; unticked, OK removes them.
+        Dim oDialog As New FAccessory
+        CatalogueFixture.Answering(Sub() bOK = oDialog.SelectComponent(oHeld, "PV-100-A", "Hydraulic", Unit.Metric, oNew),
+            Sub(f)
+                Dim oLinked = Find(Of DataGridView)(f, "DGVLinked")
+                Assert.Equal({True, False}, {CBool(oLinked.Rows(0).Cells("Included").Value), Find(Of RadioButton)(f, "RBtnAll").Checked})
+                oLinked.Rows(0).Cells("Included").Value = False
+                CatalogueFixture.Press("ButSave")(f)
+            End Sub)
+        Assert.True(bOK)
+        Assert.Equal(0, oHeld.Count)
+        Assert.True(oDialog.GetDeletedAccessories().Contains("FE-10"))
+    End Sub
+
+    <Fact>
     Public Sub LinkedAccessoriesAreConfirmedAndANewOneIsAddedByType()
         Dim oAccessories As New Accessories
         Dim sResult As String = Nothing

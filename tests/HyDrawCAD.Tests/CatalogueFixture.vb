@@ -6,9 +6,10 @@ Imports HyDrawCAD_DataInterface
 
 ''' <summary>
 ''' A data database made by part 002 from its scripts, in a folder of its own (the program's
-''' folders follow XDG_DATA_HOME here), with catalogue rows of two pump makers, and an open
-''' drawing in the host stand-in. Shared by the tests of part 004. Part 004 keeps the data
-''' database it opens first for the whole process, so every test uses this one folder.
+''' folders follow XDG_DATA_HOME here), with catalogue rows of two makers (pumps, a filter
+''' element, pump-motor adaptors), and an open drawing in the host stand-in. Shared by the tests
+''' of part 004. Part 004 keeps the data database it opens first for the whole process, so every
+''' test uses this one folder.
 ''' </summary>
 Public Class CatalogueFixture
     Implements IDisposable
@@ -37,13 +38,13 @@ Public Class CatalogueFixture
     Private Shared ReadOnly Catalogue As String() = {
         "Application (ApplicationID, ApplicationName) VALUES (41, 'Hydraulic')",
         "Library (LibraryID, LibraryName, ApplicationID) VALUES (1, 'ISO Hydraulic', 41)",
-        "ComponentTypeGroup (ComponentTypeGroupID, InternalName, GroupName, ApplicationID) VALUES (1, 'PUMP', 'Pumps', 41), (2, 'FILTER', 'Filters', 41)",
-        "ComponentType (ComponentTypeID, ComponentType, ComponentCode, ComponentTypeGroupID, ApplicationID, IsAccessory) VALUES (1, 'Pump', 'P', 1, 41, 0), (2, 'Filter Element', 'FE', 2, 41, 1)",
-        "Property (PropertyID, ObjectKind, IsDesignProperty, InternalName, DisplayName, PropertyDataType, UnitCategory, SortKey) VALUES (101, 'Component', 0, 'RatedPressure', 'Rated Pressure', 2, 1, 1), (102, 'Component', 0, 'MaxTemperature', 'Max Temperature', 2, 5, 2), (103, 'Component', 0, 'Description', 'Description', 1, 0, 3), (105, 'Component', 0, 'ModelCode', 'Model Code', 1, 0, 0), (106, 'Component', 0, 'Manufacturer', 'Manufacturer', 1, 0, 0)",
-        "ComponentTypeProperty (ComponentTypeID, PropertyID, SortKey) VALUES (1, 101, 1), (1, 102, 2), (1, 103, 3), (2, 103, 1), (1, 105, 0), (2, 105, 0), (1, 106, 0), (2, 106, 0)",
+        "ComponentTypeGroup (ComponentTypeGroupID, InternalName, GroupName, ApplicationID) VALUES (1, 'PUMP', 'Pumps', 41), (2, 'FILTER', 'Filters', 41), (3, 'MOTORPUMPADAPTER', 'Adaptors', 41)",
+        "ComponentType (ComponentTypeID, ComponentType, ComponentCode, ComponentTypeGroupID, ApplicationID, IsAccessory) VALUES (1, 'Pump', 'P', 1, 41, 0), (2, 'Filter Element', 'FE', 2, 41, 1), (3, 'Pump Motor Adaptor', 'PMA', 3, 41, 0)",
+        "Property (PropertyID, ObjectKind, IsDesignProperty, InternalName, DisplayName, PropertyDataType, UnitCategory, SortKey) VALUES (101, 'Component', 0, 'RatedPressure', 'Rated Pressure', 2, 1, 1), (102, 'Component', 0, 'MaxTemperature', 'Max Temperature', 2, 5, 2), (103, 'Component', 0, 'Description', 'Description', 1, 0, 3), (105, 'Component', 0, 'ModelCode', 'Model Code', 1, 0, 0), (106, 'Component', 0, 'Manufacturer', 'Manufacturer', 1, 0, 0), (107, 'Component', 0, 'PumpMount', 'Pump Mount', 1, 0, 4), (108, 'Component', 0, 'FrameSize', 'Frame Size', 1, 0, 5), (109, 'Component', 0, 'Length', 'Length', 2, 3, 6)",
+        "ComponentTypeProperty (ComponentTypeID, PropertyID, SortKey) VALUES (1, 101, 1), (1, 102, 2), (1, 103, 3), (2, 103, 1), (1, 105, 0), (2, 105, 0), (1, 106, 0), (2, 106, 0), (3, 105, 0), (3, 106, 0), (3, 107, 1), (3, 108, 2), (3, 109, 3)",
         "Manufacturer (ManufacturerID, Manufacturer) VALUES (1, 'Acme Hydraulics'), (2, 'Brook Fluid')",
-        "ModelCode (ModelCodeID, ModelCode, ComponentTypeID, ApplicationID, ManufacturerID, BaseModel, PartNumber) VALUES (1, 'PV-100-A', 1, 41, 1, 'PV-100', 'AC-1001'), (2, 'PV-100-B', 1, 41, 1, 'PV-100', 'AC-1002'), (3, 'GX-20', 1, 41, 2, 'GX', 'BF-20'), (4, 'FE-10', 2, 41, 2, 'FE', 'BF-10')",
-        "ModelPropertyValue (ModelCodeID, PropertyID, Value) VALUES (1, 101, '210'), (1, 102, '80'), (1, 103, 'Piston pump'), (2, 101, '350'), (2, 102, '90'), (2, 103, 'Piston pump HP'), (3, 101, '160'), (3, 102, '60'), (3, 103, 'Gear pump'), (4, 103, '10 micron element')",
+        "ModelCode (ModelCodeID, ModelCode, ComponentTypeID, ApplicationID, ManufacturerID, BaseModel, PartNumber) VALUES (1, 'PV-100-A', 1, 41, 1, 'PV-100', 'AC-1001'), (2, 'PV-100-B', 1, 41, 1, 'PV-100', 'AC-1002'), (3, 'GX-20', 1, 41, 2, 'GX', 'BF-20'), (4, 'FE-10', 2, 41, 2, 'FE', 'BF-10'), (5, 'PMA-90', 3, 41, 1, 'PMA', 'AC-5001'), (6, 'PMA-132', 3, 41, 2, 'PMA', 'BF-6001')",
+        "ModelPropertyValue (ModelCodeID, PropertyID, Value) VALUES (1, 101, '210'), (1, 102, '80'), (1, 103, 'Piston pump'), (2, 101, '350'), (2, 102, '90'), (2, 103, 'Piston pump HP'), (3, 101, '160'), (3, 102, '60'), (3, 103, 'Gear pump'), (4, 103, '10 micron element'), (5, 107, 'SAE-B'), (5, 108, '90'), (5, 109, '150'), (6, 107, 'SAE-C'), (6, 108, '132'), (6, 109, '210')",
         "ModelSymbol (ModelCodeID, SymbolName, LibraryID) VALUES (1, 'PUMP_FIXED', 1), (2, 'PUMP_FIXED', 1), (3, 'PUMP_FIXED', 1)",
         "ModelAccessory (ModelCodeID, AccessoryModelCodeID, Quantity) VALUES (1, 4, 2)"}
 

@@ -83,6 +83,26 @@ Public Class DataInterfaceTests
     End Sub
 
     <Fact>
+    Public Sub SavingAnAccessoryOfAnUnknownTypeSavesItUnderTheChosenType()
+        Dim oAccessory As New Accessory With {.ComponentType = "Strainer Basket", .Application = "Hydraulic", .ModelData = New ModelData}
+        For Each sPair In {({"ModelCode", "SB-1"}), ({"Manufacturer", "Brook Fluid"}), ({"Description", "Strainer basket"})}
+            oAccessory.ModelData.AddProperty(New PropertySpec With {.InternalName = sPair(0), .Name = sPair(0), .Value = sPair(1)})
+        Next
+        Using oData As New ComponentData
+            Dim oShown = CatalogueFixture.Answering(Sub() oData.SaveAccessory(oAccessory, "Hydraulic", Unit.Metric), CatalogueFixture.Press("Yes"),
+                Sub(f)
+                    Dim oList = CatalogueFixture.Controls(f).OfType(Of ComboBox)().First()
+                    oList.SelectedIndex = oList.FindStringExact("Filter Element")
+                    CatalogueFixture.Press("butOK")(f)
+                End Sub)
+            Assert.Equal(2, oShown.Count)
+            Assert.Contains("'Strainer Basket'", oShown(0))
+            Assert.StartsWith("SelectComponentType|", oShown(1))
+            Assert.Equal("Filter Element", oData.GetCompTypeFromCompTypeID(oData.GetCompTypeIdByModelCodeID(oData.getModelCodeIDbyModelCode("SB-1"))))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SavingAccessoriesAndAPortConvertsToDatabaseUnits()
         Dim oAccessory As New Accessory With {.ComponentType = "Filter Element", .ModelData = Model("FE-20", "1450", "212")}
         Dim oAccessories As New Accessories
