@@ -146,6 +146,8 @@ Public Class PartsListTests
     <Fact>
     Public Sub ExportedListInsertsItsSymbols()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        ' Mono's file dialogs open on the desktop folder and stop at a message when it is missing.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Dim oList As FPartsList = ListOf(&H29, &H20, &H1A)
         CatalogueFixture.Answering(Sub() oList.ButtExporttoExcel.PerformClick(), FileName(oList.SaveFileDialog1, sFile))
         oList.Dispose()
