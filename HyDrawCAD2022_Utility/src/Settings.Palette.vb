@@ -9,10 +9,8 @@ Partial Public Class Settings
     ''' The height of the property texts shown beside the symbols.
     ''' </summary>
     Public Property DisplayTextSize As Double = 2.5
-    ''' <summary>
-    ''' The application (Hydraulic, Pneumatic, ...) the drawing's symbols and lines are for.
-    ''' </summary>
-    Public Property Application As String = "Hydraulic"
+    ' The application (Hydraulic, Pneumatic, ...) the drawing's symbols and lines are for:
+    ' Settings.Application, see SettingsExtensions (Settings.Startup.vb).
     ''' <summary>
     ''' The velocities (in the drawing's unit system) a pressure line and a return line are sized
     ''' for.

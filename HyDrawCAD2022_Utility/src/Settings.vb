@@ -24,6 +24,13 @@ Partial Public Class Settings
         ''' <summary>The component group's medium code and its own count: "W3" (spelled two ways).</summary>
         AlphaNumeric = 6
         HyDrawCAD = 6
+        ''' <summary>Plain continuous numbering (the Sequential style): identical models are not grouped.</summary>
+        ContinuousE = 0
+        ''' <summary>Numbering orders by functional group (location or function ascending), by rows, by columns.</summary>
+        ByFunctionalGroupsLocationAscending = 7
+        ByFunctionalGroupsFunctionAscending = 8
+        ByRows = 9
+        ByColumns = 10
     End Enum
 
     Public Enum EnumItemIDSeparator
@@ -39,6 +46,7 @@ Partial Public Class Settings
         Period = 1
         DotSign = 1
         DashSign = 2
+        NoSeparator = 0
     End Enum
 
     Public Enum EnumItemIDCount
@@ -52,6 +60,8 @@ Partial Public Class Settings
         Alphabet = 1
         ''' <summary>The count as letters after the number ("12A"), stripped back to the last digit.</summary>
         AutoCount = 1
+        ''' <summary>Two suffix characters ("4AA").</summary>
+        TwoSuffix = 3
     End Enum
 
     Public Enum EnumBalloonType
@@ -113,5 +123,11 @@ Partial Public Class Settings
     Public Property LastItemIDUsed As String = String.Empty
     Public Property LastHoseIDUsed As String = String.Empty
     Public Property ISOPrefix As String = String.Empty
+
+    ''' <summary>
+    ''' Text height of parts-list tables in drawing units, for imperial and for metric drawings.
+    ''' </summary>
+    Public Property ListTextSizeIN As Double = 0.1
+    Public Property ListTextSizeMM As Double = 2.5
 
 End Class
