@@ -314,8 +314,8 @@ Public Class FAccessory
                     ' manufacturer combo, which sits at the base position.
                     Dim ADDIndex As Integer = 2
                     ' The family drives UpdateControls, which runs from inside the loop below, so
-                    ' it must be set before any field is built.
-                    oModelFamily = oModelData.GetPropertyByInternalName("BaseModel").Value
+                    ' it must be set before any field is built (none for a type without BaseModel).
+                    oModelFamily = If(oModelData.GetPropertyByInternalName("BaseModel")?.Value, "")
                     For Ctr As Integer = 0 To oModelData.Count - 1
                         Dim oPropSpec As PropertySpec = oModelData.Item(Ctr)
                         ' Identity fields are skipped because they already have fixed controls.
