@@ -324,6 +324,27 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' The System tab's Fetch: the filter element picked in the library becomes a system accessory
+    ''' of the drawing.
+    ''' </summary>
+    <Fact>
+    Public Sub SystemAccessoryFetchedFromTheLibrary()
+        Tabs().SelectedIndex = 1
+        CatalogueFixture.Answering(Sub() Click("Fetch", 1, True),
+            Sub(f)
+                Dim oType As ComboBox = CatalogueFixture.Controls(f).OfType(Of ComboBox)().First(Function(c) c.Name = "ComboCompType")
+                oType.SelectedIndex = oType.FindStringExact("Filter Element")
+                CatalogueFixture.Press("ButtSearch")(f)
+                CatalogueFixture.Controls(f).OfType(Of DataGridView)().First(Function(c) c.Name = "DGVAll").Rows(0).Selected = True
+                CatalogueFixture.Press("ButAdd")(f)
+                CatalogueFixture.Press("ButSave")(f)
+            End Sub)
+        Dim oSystem As New HyDrawSystem.HyDSystem
+        Call New SymbolProperty(oDoc).ReadSystemAccessory(oSystem)
+        Assert.Equal("FE-10", Assert.Single(oSystem.Accessories.Cast(Of HyDrawSystem.Accessory)()).ModelData.Item("ModelCode").Value)
+    End Sub
+
+    ''' <summary>
     ''' A row of the System tab picked: its object is selected and the view centred on it.
     ''' </summary>
     <Fact>
