@@ -9,8 +9,9 @@ Imports System.Reflection
 ''' grid its accessories, documents and CAD files; given several items (SelectedObjects), the upper
 ''' grid shows the rows they have in common; given the system (a HyDSystem), the upper grid lists
 ''' its components, envelopes, ports and connections (each opens to its rows) and the lower grid the
-''' system's accessories. An edit in a grid sets the value and raises the matching change event of
-''' the item's system. The buttons above each grid raise the events named after them.
+''' system's accessories (with the lower grid hidden, the upper one lists them and has their
+''' buttons). An edit in a grid sets the value and raises the matching change event of the item's
+''' system. The buttons above each grid raise the events named after them.
 ''' </summary>
 Public Class HyDrawPropertyGrid
     Inherits UserControl
@@ -296,7 +297,7 @@ Public Class HyDrawPropertyGrid
         Try
             If TypeOf oSelectedObject Is HyDSystem Then
                 Dim oSystem As HyDSystem = oSelectedObject
-                ItemGrid.SelectedObject = New SystemView(oSystem, bEnvelopeGridVisible)
+                ItemGrid.SelectedObject = New SystemView(oSystem, bEnvelopeGridVisible, oSplit.Panel2Collapsed)
                 LinksGrid.SelectedObject = New SystemAccessoriesView(oSystem)
                 ' A heading picked, not the first item, so that a click on that item is a change too.
                 AllRows(ItemGrid).FirstOrDefault(Function(g) g.GridItemType = GridItemType.Category)?.Select()
@@ -318,7 +319,8 @@ Public Class HyDrawPropertyGrid
 
     ''' <summary>
     ''' The buttons that apply: for one item those of its kind, for several the parts-list and
-    ''' plugged-port switches, for the system its accessory buttons.
+    ''' plugged-port switches, for the system its accessory buttons (above the upper grid when the
+    ''' lower one is hidden).
     ''' </summary>
     Private Sub ShowButtons()
         Dim bSystem As Boolean = TypeOf oSelectedObject Is HyDSystem
@@ -340,6 +342,8 @@ Public Class HyDrawPropertyGrid
         btnPlugged.Visible = TypeOf oItem Is Port AndAlso oSymbolName IsNot Nothing AndAlso PlugKind(oSymbolName.Value) <> 0
         btnPlugged.Checked = oSymbolName IsNot Nothing AndAlso PlugKind(oSymbolName.Value) = 2
         tsLinks.Visible = bSystem OrElse bOne
+        Dim oLinksPanel As SplitterPanel = If(bSystem AndAlso oSplit.Panel2Collapsed, oSplit.Panel1, oSplit.Panel2)
+        If tsLinks.Parent IsNot oLinksPanel Then oLinksPanel.Controls.Add(tsLinks)
         btnNew.Visible = bSystem OrElse bOne
         btnFetch.Visible = bSystem
         btnSave.Visible = bSystem OrElse bOne
@@ -377,11 +381,11 @@ Public Class HyDrawPropertyGrid
     End Sub
 
     ''' <summary>
-    ''' The object of the lower grid's row picked (an accessory or a linked file: the row itself or
-    ''' the one it belongs to), with the list it is in.
+    ''' The object of the row picked in the grid below the buttons (an accessory or a linked file: the
+    ''' row itself or the one it belongs to), with the list it is in.
     ''' </summary>
     Private Function PickedLink(ByRef sSection As String) As Object
-        Dim oRow As GridItem = LinksGrid.SelectedGridItem
+        Dim oRow As GridItem = If(tsLinks.Parent Is oSplit.Panel1, ItemGrid, LinksGrid).SelectedGridItem
         While oRow IsNot Nothing
             Dim oDescriptor As ObjectDescriptor = TryCast(oRow.PropertyDescriptor, ObjectDescriptor)
             If oDescriptor IsNot Nothing Then

@@ -197,14 +197,16 @@ End Class
 
 ''' <summary>
 ''' The whole system: its components, envelopes (when shown), ports and connections, each row an
-''' item that opens to its own rows.
+''' item that opens to its own rows, and its accessories when the lower grid is hidden.
 ''' </summary>
 Friend Class SystemView : Inherits GridView
     Private ReadOnly oSystem As HyDSystem
     Private ReadOnly bEnvelopes As Boolean
-    Public Sub New(ByVal oSystem As HyDSystem, ByVal bEnvelopes As Boolean)
+    Private ReadOnly bAccessories As Boolean
+    Public Sub New(ByVal oSystem As HyDSystem, ByVal bEnvelopes As Boolean, ByVal bAccessories As Boolean)
         Me.oSystem = oSystem
         Me.bEnvelopes = bEnvelopes
+        Me.bAccessories = bAccessories
     End Sub
     Friend Overrides Function Rows() As List(Of PropertyDescriptor)
         Dim oRows As New List(Of PropertyDescriptor)
@@ -212,6 +214,7 @@ Friend Class SystemView : Inherits GridView
         If bEnvelopes Then AddItems(oRows, "Envelopes", oSystem.Envelopes)
         AddItems(oRows, "Ports", oSystem.Ports)
         AddItems(oRows, "Connections", oSystem.Connections)
+        If bAccessories Then oRows.AddRange(AccessoryListRows(oSystem.Accessories, Nothing, oSystem))
         Return oRows
     End Function
     Private Shared Sub AddItems(ByVal oRows As List(Of PropertyDescriptor), ByVal sCategory As String, ByVal oItems As IEnumerable)

@@ -158,10 +158,10 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
-    ''' The clicked button above the upper grid of a tab (or the lower one, beside Delete).
+    ''' The clicked button, shown on the palette, above the upper grid of a tab (or the one beside Delete).
     ''' </summary>
     Private Shared Sub Click(ByVal sButton As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = False)
-        Strip(iTab, bLower).Items.OfType(Of ToolStripButton)().First(Function(b) b.Text = sButton).PerformClick()
+        Strip(iTab, bLower).Items.OfType(Of ToolStripButton)().First(Function(b) b.Text = sButton AndAlso b.Visible).PerformClick()
     End Sub
 
     Private Shared Function Strip(ByVal iTab As Integer, ByVal bLower As Boolean) As ToolStrip
