@@ -27,10 +27,12 @@ Public Class ConnectionProperties
     End Function
 
     ''' <summary>
-    ''' Fills a model connection from the line or connector symbol.
+    ''' Fills a model connection from the line or connector symbol; a line whose data names no
+    ''' ComponentGroup is of the group Connector (the objects manager reads every object's group).
     ''' </summary>
     Public Sub ReadData(ByVal oEntity As Entity, ByVal oConnection As HyDrawSystem.Connection)
         Call New SymbolProperty(acDocument).ReadData(oEntity, oConnection)
+        If Not oConnection.InternalProperties.PropertyExists("ComponentGroup") Then oConnection.InternalProperties.AddProperty(New PropertySpec("ComponentGroup", "ComponentGroup") With {.Value = "Connector"})
     End Sub
 
     ''' <summary>

@@ -216,6 +216,24 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' Line size's OK on the pressure line with the 33.4 pipe picked: the line holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub LineSizeOKWritesThePipeToTheLine()
+        Pick(44)
+        CatalogueFixture.Answering(Sub() Click("Line size"),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of TextBox)().First(Function(c) c.Name = "TxtVelocity").Text = "20"
+                Dim oGrid As DataGridView = CatalogueFixture.Controls(f).OfType(Of DataGridView)().First(Function(c) c.Name = "DGVSearchResults")
+                oGrid.CurrentCell = oGrid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(CType(r.DataBoundItem, DataRowView)("OD")) = "33.4").Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+                CatalogueFixture.Press("OK")(f)
+            End Sub)
+        Dim oRead As New HyDrawSystem.Connection
+        Call New SymbolProperty(oDoc).ReadData(Id(44), oRead)
+        Assert.Equal("33.4", oRead.ModelData.Item("OD")?.Value)
+    End Sub
+
+    ''' <summary>
     ''' The row of that name in the lower (or upper) grid of a tab, picked as a click on it does.
     ''' </summary>
     Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = True)
