@@ -5,8 +5,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 ''' <summary>
 ''' The unit categories of the data database (HyDrawData.db in DataPath) as a drawing uses them:
 ''' per category its default (primary) unit in each unit system, the other system's unit as the
-''' alternate one, and its units by internal name. Read when made; an absent database gives no
-''' categories.
+''' alternate one, and its units by internal name. Read when made.
 ''' </summary>
 Public Class HyDrawUnits
 
@@ -18,10 +17,11 @@ Public Class HyDrawUnits
     ''' </summary>
     Public Sub New(ByVal oDocument As Document, ByVal bOption As Boolean)
         If oDocument Is Nothing Then Throw New ArgumentNullException(NameOf(oDocument))
-        Dim sFile As String = Path.Combine(New CUtility().DataPath, "HyDrawData.db").Replace("\"c, Path.DirectorySeparatorChar)
-        If Not File.Exists(sFile) Then Return
-        Using oConn As New OdbcConnection("Driver=SQLite3;Database=" & sFile & ";")
-            oConn.Open()
+        ' Opened by a data class of part 002 (beside this library, which lies below it), as every
+        ' data call is: a missing database is made from its scripts.
+        Dim oType As Type = Reflection.Assembly.LoadFrom(Path.Combine(Path.GetDirectoryName(GetType(HyDrawUnits).Assembly.Location), "HyDrawDataManagerForApp.dll")).GetType("HyDrawDataManagerForApp.HyDrawGenData")
+        Using oData As IDisposable = Activator.CreateInstance(oType, New CUtility().DataPath, New CUtility(), 0)
+            Dim oConn As OdbcConnection = oType.GetField("oConn").GetValue(oData)
             Dim oUnits As New DataTable
             Using oAdapter As New OdbcDataAdapter("SELECT UnitCategoryID, InternalName, DisplayName FROM Unit", oConn)
                 oAdapter.Fill(oUnits)

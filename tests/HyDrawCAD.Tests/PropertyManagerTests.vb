@@ -234,6 +234,27 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' Port data of the valve where no data database is yet (a new data folder): the dialog
+    ''' shows the units of the database made on its first open.
+    ''' </summary>
+    <Fact>
+    Public Sub PortDataOnANewMachineShowsTheUnits()
+        Pick(34)
+        Dim sUnits As String = Nothing
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(CatalogueFixture.Folder, "new"))
+        Try
+            CatalogueFixture.Answering(Sub() Click("Port data"),
+                Sub(f)
+                    sUnits = String.Join(" ", {"LblFlowUnit", "LblPressureUnit"}.Select(Function(n) CatalogueFixture.Controls(f).First(Function(c) c.Name = n).Text))
+                    f.Close()
+                End Sub)
+        Finally
+            CatalogueFixture.UseTestFolders()
+        End Try
+        Assert.Equal("lpm bar", sUnits)
+    End Sub
+
+    ''' <summary>
     ''' The row of that name in the lower (or upper) grid of a tab, picked as a click on it does.
     ''' </summary>
     Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = True)
