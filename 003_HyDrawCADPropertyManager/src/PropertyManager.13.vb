@@ -423,6 +423,7 @@ Partial Public Class PropertyManager
                 End If
                 ' Runs whether or not the dialog returned OK.
                 oSymbolProperty.SavelinkedData(oSeletedent, oCompObject.LinkedData)
+                otrans.Commit()
                 otrans.Dispose()
             End If
 

@@ -335,6 +335,24 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' SelectCADFiles on the picked valve, a CAD file of the library chosen: the symbol's data
+    ''' links it.
+    ''' </summary>
+    <Fact>
+    Public Sub SelectCADFilesLinksTheFile()
+        Library("INSERT OR IGNORE INTO GeometryCategory (CategoryID, CategoryName) VALUES (1, '3D model')")
+        Library("INSERT OR IGNORE INTO Geometry (GeometryID, FileName, CategoryID, FolderID) VALUES (1, 'valve.ipt', 1, 1)")
+        Pick(34)
+        CatalogueFixture.Answering(Sub() Call New PropertyManager().FetchCADFile(),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of DataGridView)().First().Rows(0).Selected = True
+                CatalogueFixture.Press("butOK")(f)
+            End Sub)
+        Dim oLinked As HyDrawSystem.LinkedData = New SymbolProperty(oDoc).ReadLinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity))
+        Assert.Equal({"valve.ipt"}, oLinked.LinkedGeometries.Cast(Of HyDrawSystem.LinkedDocument)().Select(Function(d) d.FileName).ToArray())
+    End Sub
+
+    ''' <summary>
     ''' The System tab's accessory buttons: New (a filter element) stores it in the drawing, Save
     ''' (given a model code of its own) puts it in the library, Delete takes it out of the drawing.
     ''' </summary>
