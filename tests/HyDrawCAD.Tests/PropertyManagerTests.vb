@@ -216,6 +216,45 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' Line size's OK on the pressure line with the 33.4 pipe picked: the line holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub LineSizeOKWritesThePipeToTheLine()
+        Pick(44)
+        CatalogueFixture.Answering(Sub() Click("Line size"),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of TextBox)().First(Function(c) c.Name = "TxtVelocity").Text = "20"
+                Dim oGrid As DataGridView = CatalogueFixture.Controls(f).OfType(Of DataGridView)().First(Function(c) c.Name = "DGVSearchResults")
+                oGrid.CurrentCell = oGrid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(CType(r.DataBoundItem, DataRowView)("OD")) = "33.4").Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+                CatalogueFixture.Press("OK")(f)
+            End Sub)
+        Dim oRead As New HyDrawSystem.Connection
+        Call New SymbolProperty(oDoc).ReadData(Id(44), oRead)
+        Assert.Equal("33.4", oRead.ModelData.Item("OD")?.Value)
+    End Sub
+
+    ''' <summary>
+    ''' Port data of the valve where no data database is yet (a new data folder): the dialog
+    ''' shows the units of the database made on its first open.
+    ''' </summary>
+    <Fact>
+    Public Sub PortDataOnANewMachineShowsTheUnits()
+        Pick(34)
+        Dim sUnits As String = Nothing
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(CatalogueFixture.Folder, "new"))
+        Try
+            CatalogueFixture.Answering(Sub() Click("Port data"),
+                Sub(f)
+                    sUnits = String.Join(" ", {"LblFlowUnit", "LblPressureUnit"}.Select(Function(n) CatalogueFixture.Controls(f).First(Function(c) c.Name = n).Text))
+                    f.Close()
+                End Sub)
+        Finally
+            CatalogueFixture.UseTestFolders()
+        End Try
+        Assert.Equal("lpm bar", sUnits)
+    End Sub
+
+    ''' <summary>
     ''' The row of that name in the lower (or upper) grid of a tab, picked as a click on it does.
     ''' </summary>
     Private Shared Sub PickLink(ByVal sRow As String, Optional ByVal iTab As Integer = 0, Optional ByVal bLower As Boolean = True)
@@ -293,6 +332,24 @@ Public Class PropertyManagerTests
         Next
         oLinked = oSymbols.ReadLinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity))
         Assert.Equal({0, 0}, {oLinked.LinkedDocuments.Count, oLinked.LinkedGeometries.Count})
+    End Sub
+
+    ''' <summary>
+    ''' SelectCADFiles on the picked valve, a CAD file of the library chosen: the symbol's data
+    ''' links it.
+    ''' </summary>
+    <Fact>
+    Public Sub SelectCADFilesLinksTheFile()
+        Library("INSERT OR IGNORE INTO GeometryCategory (CategoryID, CategoryName) VALUES (1, '3D model')")
+        Library("INSERT OR IGNORE INTO Geometry (GeometryID, FileName, CategoryID, FolderID) VALUES (1, 'valve.ipt', 1, 1)")
+        Pick(34)
+        CatalogueFixture.Answering(Sub() Call New PropertyManager().FetchCADFile(),
+            Sub(f)
+                CatalogueFixture.Controls(f).OfType(Of DataGridView)().First().Rows(0).Selected = True
+                CatalogueFixture.Press("butOK")(f)
+            End Sub)
+        Dim oLinked As HyDrawSystem.LinkedData = New SymbolProperty(oDoc).ReadLinkedData(CType(Id(34).GetObject(OpenMode.ForRead), Entity))
+        Assert.Equal({"valve.ipt"}, oLinked.LinkedGeometries.Cast(Of HyDrawSystem.LinkedDocument)().Select(Function(d) d.FileName).ToArray())
     End Sub
 
     ''' <summary>
