@@ -34,7 +34,7 @@ Public Class DataInterfaceTests
             Assert.Equal({"GX-20"}, Rows(oData.GetLinkedCompDataByPartNumber("1", sBoth, "BF", "PUMP_FIXED", 1, Nothing, Nothing, Unit.Metric), "ModelCode"))
             Assert.Equal({"Acme Hydraulics", "Brook Fluid"}, Rows(oData.GetManufacturersWithComponentData(), "Manufacturer"))
             Dim oProps As Properties = oData.GetModelProperties("PV-100-A", Unit.Imperial)
-            Assert.Equal({"Model Code=PV-100-A", "Manufacturer=Acme Hydraulics", "Rated Pressure {psi}=3046", "Max Temperature {degF}=176", "Description=Piston pump"}, oProps.Cast(Of PropertySpec).Select(Function(p) p.Name & "=" & p.Value))
+            Assert.Equal({"Model Code=PV-100-A", "Manufacturer=Acme Hydraulics", "Description=Piston pump", "Rated Pressure {psi}=3046", "Max Temperature {degF}=176"}, oProps.Cast(Of PropertySpec).Select(Function(p) p.Name & "=" & p.Value))
         End Using
     End Sub
 

@@ -47,7 +47,7 @@ Public Class OnlineCatalogueTests
         oService = New OnlineCatalogueService(oCatalogue.Folder)
         ' The local library converts the catalogue's values by its own property definitions.
         Using oLocal As New HyDrawDataManagerForApp.ComponentData(New CUtility().DataPath, Nothing, 0)
-            For Each oProperty In {({"Pressure", 1}), ({"Length", 3})}
+            For Each oProperty In {({"Pressure", 1})}
                 Using oCommand As New Odbc.OdbcCommand("INSERT OR IGNORE INTO Property (ObjectKind, InternalName, DisplayName, PropertyDataType, UnitCategory) VALUES ('Component', ?, ?, 2, ?)", oLocal.oConn)
                     oCommand.Parameters.AddWithValue("?", oProperty(0))
                     oCommand.Parameters.AddWithValue("?", oProperty(0))

@@ -240,7 +240,7 @@ Public Class PropertyManagerTests
         Pick(34)
         Edit("ModelData.ModelCode", "RV-300")
         Assert.Single(CatalogueFixture.Answering(Sub() Click("Save"), CatalogueFixture.Press("OK")))
-        Assert.Equal("Relief valve", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'RV-300' AND v.PropertyID = 103"))
+        Assert.Equal("Relief valve", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'RV-300' AND v.PropertyID = 4"))
     End Sub
 
     ''' <summary>
@@ -270,7 +270,7 @@ Public Class PropertyManagerTests
         oRow.Converter.GetProperties(oRow.GetValue(Nothing))("ModelData.ModelCode").SetValue(Nothing, "FE-20")
         PickLink("Accessories.AccessoryID0")
         Assert.Single(CatalogueFixture.Answering(Sub() Click("Save", 0, True), CatalogueFixture.Press("OK")))
-        Assert.Equal("10 micron element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-20' AND v.PropertyID = 103"))
+        Assert.Equal("10 micron element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-20' AND v.PropertyID = 4"))
     End Sub
 
     ''' <summary>
@@ -315,7 +315,7 @@ Public Class PropertyManagerTests
         oAccessory.ModelData.Item("Description").Value = "Spare element"
         PickLink("Accessories.AccessoryID0", 1)
         Assert.Single(CatalogueFixture.Answering(Sub() Click("Save", 1, True), CatalogueFixture.Press("OK")))
-        Assert.Equal("Spare element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-30' AND v.PropertyID = 103"))
+        Assert.Equal("Spare element", Library("SELECT v.Value FROM ModelCode m JOIN ModelPropertyValue v ON v.ModelCodeID = m.ModelCodeID WHERE m.ModelCode = 'FE-30' AND v.PropertyID = 4"))
         PickLink("Accessories.AccessoryID0", 1)
         Assert.Single(CatalogueFixture.Answering(Sub() Click("Delete", 1, True), CatalogueFixture.Press("Yes")))
         oSystem = New HyDrawSystem.HyDSystem

@@ -139,7 +139,9 @@ CREATE TABLE ComponentTypeDisplayProperty (
     PRIMARY KEY (ComponentTypeID, DisplayPropertyID)
 );
 
--- Reference rows: data types, unit categories, units and conversion factors.
+-- Reference rows: data types, unit categories, units and conversion factors, and the component
+-- model properties that the program looks up by internal name (a catalogue links its component
+-- types to them in ComponentTypeProperty).
 INSERT INTO PropertyDataType (PropertyDataTypeID, InternalName, IsNumeric) VALUES
 (1, 'Text', 0),
 (2, 'Real', 1),
@@ -147,6 +149,12 @@ INSERT INTO PropertyDataType (PropertyDataTypeID, InternalName, IsNumeric) VALUE
 (4, 'Integer', 1),
 (5, 'Currency', 1),
 (6, 'Feet_Inch_Fraction_Length', 1);
+INSERT INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType, UnitCategory) VALUES
+(1, 'ModelCode', 'Model Code', 1, 0),
+(2, 'Manufacturer', 'Manufacturer', 1, 0),
+(3, 'BaseModel', 'Model Family', 1, 0),
+(4, 'Description', 'Description', 1, 0),
+(5, 'Length', 'Length', 2, 3);
 INSERT INTO UnitCategory (UnitCategoryID, InternalName, DisplayName, UnitIDMetric, UnitIDImperial, CurrentUnitType) VALUES
 (1, 'Pressure', 'Pressure', 1, 2, 0),
 (2, 'Flow', 'Flow', 5, 6, 0),

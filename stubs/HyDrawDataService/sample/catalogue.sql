@@ -14,10 +14,9 @@ INSERT INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType, U
 (101, 'Pressure', 'Maximum pressure', 2, 1, 1),
 (102, 'Flow', 'Maximum flow', 2, 2, 2),
 (103, 'PumpMount', 'Pump mount', 1, 0, 3),
-(104, 'FrameSize', 'Motor frame size', 1, 0, 4),
-(105, 'Length', 'Face-to-face length', 2, 3, 5);
+(104, 'FrameSize', 'Motor frame size', 1, 0, 4);
 INSERT INTO ComponentTypeProperty (ComponentTypeID, PropertyID, SortKey) VALUES
-(1, 101, 1), (1, 102, 2), (2, 103, 1), (2, 104, 2), (2, 105, 3);
+(1, 101, 1), (1, 102, 2), (2, 103, 1), (2, 104, 2), (2, 5, 3);
 INSERT INTO Manufacturer (ManufacturerID, Manufacturer) VALUES (1, 'Acme Hydraulics'), (2, 'Northwind Fluid Power');
 INSERT INTO ModelCode (ModelCodeID, ModelCode, ComponentTypeID, ApplicationID, ManufacturerID, BaseModel, PartNumber) VALUES
 (1, 'RV-100', 1, 41, 1, 'RV', 'A-1001'),
@@ -28,7 +27,7 @@ INSERT INTO ModelPropertyValue (ModelCodeID, PropertyID, Value) VALUES
 (1, 101, '210'), (1, 102, '40'),
 (2, 101, '350'), (2, 102, '80'),
 (3, 101, '140'), (3, 102, '20'),
-(4, 103, 'SAE A'), (4, 104, '184TC'), (4, 105, '127');
+(4, 103, 'SAE A'), (4, 104, '184TC'), (4, 5, '127');
 INSERT INTO ModelSymbol (ModelCodeID, SymbolName, LibraryID) VALUES
 (1, 'RELIEF_VALVE', 1), (2, 'RELIEF_VALVE', 1), (3, 'RELIEF_VALVE', 1), (4, 'PUMP_MOTOR_ADAPTOR', 1);
 INSERT INTO DocumentFolder (FolderID, FolderName, FolderPath, isWebFolder) VALUES (1, 'relief-valves', 'http://localhost/datasheets', 1);
