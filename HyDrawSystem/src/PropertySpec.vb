@@ -13,8 +13,8 @@ Public Class PropertySpec
         Real = 2
         RealNumber = 2
         eNumber = 2
-        YesNo = 3
-        [Integer] = 4
+        YesNo = 4
+        [Integer] = 3
         Currency = 5
         eFeet_Inch_Fraction_Length = 6
         ' The objects manager's spellings of the numeric types.
@@ -26,14 +26,14 @@ Public Class PropertySpec
         dtPassThruNumber = 2
         DblWithQty = 2
         OnCounting = 2
-        dtInteger = 4
+        dtInteger = 3
         ' Not kept in the database: a value picked from a list (spelled two ways), and a unit.
         PICKLIST_TYPE = 7
         DotNetList = 7
         UnitType = 8
         ' The property palette's spellings: a number, a Yes/No shown as a check box.
         NUMBER = 2
-        YesNoCheckBox = 3
+        YesNoCheckBox = 4
     End Enum
 
     Public Property InternalName As String = String.Empty

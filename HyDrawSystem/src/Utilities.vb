@@ -18,7 +18,7 @@ Public Class Utilities
     ''' </summary>
     Public Enum EnumCustomPropertyDataType
         Real = 2
-        YesNo = 3
+        YesNo = 4
     End Enum
 
 End Class

@@ -171,6 +171,25 @@ Public Class PartsListTests
     End Sub
 
     ''' <summary>
+    ''' A column of a Yes/No property (data type 4) is exported as text, not as a number.
+    ''' </summary>
+    <Fact>
+    Public Sub YesNoColumnIsExportedAsText()
+        Using oConn As New OdbcConnection("Driver=SQLite3;Database=" & Path.Combine(New HyDrawCAD2022_Utility.CUtility().DataPath, "HyDrawData.db") & ";")
+            oConn.Open()
+            Call New OdbcCommand("INSERT OR IGNORE INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType) VALUES (104, 'Greased', 'Greased', 4)", oConn).ExecuteNonQuery()
+        End Using
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
+        Using oList As FPartsList = ListOf(&H29)
+            oList.DataGridPartsList.Columns.Insert(4, New DataGridViewTextBoxColumn With {.Name = "Greased"})
+            oList.DataGridPartsList.Rows(0).Cells("Greased").Value = "Yes"
+            CatalogueFixture.Answering(Sub() oList.ButtExporttoExcel.PerformClick(), FileName(oList.SaveFileDialog1, sFile))
+        End Using
+        Assert.Equal("@", CStr(Xml.Linq.XDocument.Load(sFile).Descendants("Cell").First(Function(c) CStr(c.Attribute("Value")) = "Yes").Attribute("NumberFormat")))
+    End Sub
+
+    ''' <summary>
     ''' IUU: the first run loads UpdateTable.dwg from the add-in folder as block UpdateTable, the
     ''' second uses that block; each places a reference at the origin.
     ''' </summary>

@@ -145,8 +145,8 @@ CREATE TABLE ComponentTypeDisplayProperty (
 INSERT INTO PropertyDataType (PropertyDataTypeID, InternalName, IsNumeric) VALUES
 (1, 'Text', 0),
 (2, 'Real', 1),
-(3, 'YesNo', 0),
-(4, 'Integer', 1),
+(3, 'Integer', 1),
+(4, 'YesNo', 0),
 (5, 'Currency', 1),
 (6, 'Feet_Inch_Fraction_Length', 1);
 INSERT INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType, UnitCategory) VALUES

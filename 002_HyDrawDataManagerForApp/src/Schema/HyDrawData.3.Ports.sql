@@ -18,7 +18,7 @@ CREATE TABLE PortSize (
 );
 
 -- The port model properties, one per PortSize column (data types and unit categories of the core
--- script: 1 text, 2 real, 3 yes/no; 1 pressure, 2 flow).
+-- script: 1 text, 2 real, 4 yes/no; 1 pressure, 2 flow).
 INSERT INTO Property (ObjectKind, IsDesignProperty, InternalName, DisplayName, PropertyDataType, UnitCategory, SortKey) VALUES
 ('Port', 0, 'PortType', 'Port Type', 1, 0, 1),
 ('Port', 0, 'PortSize', 'Port Size', 1, 0, 2),
@@ -29,5 +29,5 @@ INSERT INTO Property (ObjectKind, IsDesignProperty, InternalName, DisplayName, P
 ('Port', 0, 'CavityName', 'Cavity Name', 1, 0, 7),
 ('Port', 0, 'Mounting', 'Mounting', 1, 0, 8),
 ('Port', 0, 'NominalID', 'Nominal ID', 1, 0, 9),
-('Port', 0, 'WithOring', 'With O-ring', 3, 0, 10),
-('Port', 0, 'WithThroughBoltHoles', 'With Through Bolt Holes', 3, 0, 11);
+('Port', 0, 'WithOring', 'With O-ring', 4, 0, 10),
+('Port', 0, 'WithThroughBoltHoles', 'With Through Bolt Holes', 4, 0, 11);
