@@ -7,18 +7,24 @@ Imports Xunit
 
 ''' <summary>
 ''' Starts the online catalogue stand-in (bin/service/HyDrawDataService.exe) on a new catalogue
-''' with the sample rows (stubs/HyDrawDataService/sample/catalogue.sql) and stops it afterwards.
+''' with the sample rows (stubs/HyDrawDataService/sample/catalogue.sql), at a free port of this
+''' machine, and stops it afterwards.
 ''' </summary>
 Public Class OnlineCatalogue
     Implements IDisposable
 
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "HyDrawDataService-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Server As Process
+    Public ReadOnly Address As String
 
     Public Sub New()
         Dim sRoot As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(OnlineCatalogue).Assembly.Location), "..", ".."))
-        Server = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" --rows ""{2}""", Path.Combine(sRoot, "bin", "service", "HyDrawDataService.exe"), Folder,
-                               Path.Combine(sRoot, "stubs", "HyDrawDataService", "sample", "catalogue.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim oPort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        oPort.Start()
+        Address = "http://localhost:" & CType(oPort.LocalEndpoint, Net.IPEndPoint).Port & "/HyDrawDataService/"
+        oPort.Stop()
+        Server = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" --rows ""{2}"" --address {3}", Path.Combine(sRoot, "bin", "service", "HyDrawDataService.exe"), Folder,
+                               Path.Combine(sRoot, "stubs", "HyDrawDataService", "sample", "catalogue.sql"), Address)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim sLine As String = Server.StandardOutput.ReadLine()
         If sLine Is Nothing OrElse Not sLine.Contains("listening on http://localhost:") Then Throw New InvalidOperationException("The catalogue service did not start: " & sLine)
         CatalogueFixture.UseTestFolders()
@@ -33,18 +39,19 @@ Public Class OnlineCatalogue
 End Class
 
 ''' <summary>
-''' The online catalogue jobs of part 004 with the stand-in of its web service. Mono's WCF can't call
-''' the service's binding (message security with a security context), so 004's client stops at
-''' Open; the operations are called in the stand-in's service class and their results go on
-''' through 004's code as the dialogs take them. The subscription is always refused.
+''' The online catalogue jobs of part 004 with the stand-in of its web service: the search through
+''' part 004's client over the wire, the other operations in the stand-in's service class, their
+''' results on through 004's code as the dialogs take them. The subscription is always refused.
 ''' </summary>
 Public Class OnlineCatalogueTests
     Implements IClassFixture(Of OnlineCatalogue)
 
     Private ReadOnly oService As OnlineCatalogueService
+    Private ReadOnly sAddress As String
 
     Public Sub New(ByVal oCatalogue As OnlineCatalogue)
         oService = New OnlineCatalogueService(oCatalogue.Folder)
+        sAddress = oCatalogue.Address
         ' The local library converts the catalogue's values by its own property definitions.
         Using oLocal As New HyDrawDataManagerForApp.ComponentData(New CUtility().DataPath, Nothing, 0)
             For Each oProperty In {({"Pressure", 1}), ({"Length", 3})}
@@ -64,9 +71,17 @@ Public Class OnlineCatalogueTests
     End Function
 
     <Fact>
-    Public Sub LinkedSymbolSearchAnswersInImperialAndComesBackInTheDrawingsUnits()
-        ' FComponentSelect's online search: criteria in the service's units, asked in imperial.
-        Dim oTable As DataTable = oService.GetLinkedSymbolData2022("HD-1", {"Acme Hydraulics"}, "", "", "RELIEF_VALVE", 41, {"Pressure", "4000", "6000"}, {"="}, EnumUnitType.Imperial, 0, False, "")
+    Public Sub LinkedSymbolSearchThroughPart004sClientAnswersInImperialAndComesBackInTheDrawingsUnits()
+        ' Part 004's client, its endpoint 0 pointed at the fixture's stand-in (a service error's
+        ' message box is closed). FComponentSelect's online search: criteria in the service's
+        ' units, asked in imperial.
+        HyDrawDataServiceClientConfigurator.GetConfiguredClient()
+        GetType(HyDrawDataServiceClientConfigurator).GetField("serviceModelGroup", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing).Client.Endpoints(0).Address = New Uri(sAddress)
+        Dim oTable As DataTable
+        Using oTimer As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler oTimer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+            oTable = New HyDrawComponentDataService().GetLinkedSymbolData("HD-1", {"Acme Hydraulics"}, "", "", "RELIEF_VALVE", 41, {"Pressure", "4000", "6000"}, {"="}, EnumUnitType.Imperial, 0, False, "")
+        End Using
         Assert.Equal({"RV-200|5076.32082"}, Cells(oTable, "ModelCode", "Pressure"))
         MDataInterface.ChangeTableValuesToCurrentUnitForFPT(oTable, EnumUnitType.Metric)
         Assert.Equal({"RV-200|350"}, Cells(oTable, "ModelCode", "Pressure"))
@@ -100,26 +115,6 @@ Public Class OnlineCatalogueTests
         Assert.True(bExpired)
         Assert.False(oService.IsUserOnlineDataAvailable("HD-1"))
         Assert.Empty(oService.UserLicenseUsed("HD-1"))
-    End Sub
-
-    <Fact>
-    Public Sub ThroughPart004sClientMonoStopsAtOpenSoTheSearchEndsBeforeTheSubscriptionForm()
-        Dim oShown As New List(Of String)
-        Dim bValid As Boolean = True, bLoginFailure, bExpired As Boolean, dStart, dExpiry As Date
-        Using oTimer As New Timer With {.Interval = 100}
-            AddHandler oTimer.Tick,
-                Sub()
-                    For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                        oShown.Add(CStr(oForm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(oForm)))
-                        oForm.Close()
-                    Next
-                End Sub
-            oTimer.Start()
-            ' FComponentSelect.ButtSearch_Click's check: a login failure ends the search quietly.
-            bValid = New HyDrawComponentDataService().ValidateVESTOnlineDataUser("HD-1", bLoginFailure, dStart, dExpiry, bExpired)
-        End Using
-        Assert.Equal({False, True, False}, {bValid, bLoginFailure, bExpired})
-        Assert.Equal({"channel type IRequestSessionChannel is not supported."}, oShown)
     End Sub
 
 End Class
