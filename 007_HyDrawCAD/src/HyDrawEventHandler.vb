@@ -1640,6 +1640,7 @@ Public Class HyDrawEventHandler
             HyDrawCAD_CommonFunction.CCommand.UpdateConnectionNearSymbol(oDocument, blkRef.ObjectId, ConnectionLines, FreeCollinearPorts)
         End If
         FreeCollinearPorts = New ObjectIdCollection()
+        BlkRefnew.UpgradeOpen()
         BlkRefnew.Erase()
     End Sub
 

@@ -250,13 +250,17 @@ Public Class EntryPointTests
     End Sub
 
     <Fact>
-    Public Sub MoveTakesTheBalloonAlongAndEraseRemovesIt()
+    Public Sub MoveTakesTheBalloonAlongLeavesNoCopyAndEraseRemovesIt()
         Dim oDoc As Document = OpenSample()
         Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).DrawBalloon(Id(oDoc, &H1E), Settings.EnumBalloonType.Circle, False)
         Dim sBefore As String = Balloons(oDoc).Single()
         RunCommand(oDoc, "MOVE", Sub() Transform(oDoc, Id(oDoc, &H1E), Matrix3d.Displacement(New Vector3d(5, 10, 0))))
         Dim aCentre = sBefore.Split("@"c)(1).Split(","c).Select(Function(s) CDbl(s)).ToArray()
         Assert.Equal({"30@" & (aCentre(0) + 5) & "," & (aCentre(1) + 10)}, Balloons(oDoc))
+        ' The clone that re-checks the connections at the old position is gone again: two symbols.
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.Equal(2, CType(oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId)().Count(Function(i) CType(oTr.GetObject(i, OpenMode.ForRead), Entity).GetXDataForApplication("VESTHyDraw") IsNot Nothing))
+        End Using
         RunCommand(oDoc, "ERASE", Sub()
                                       Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
                                           oTr.GetObject(Id(oDoc, &H1E), OpenMode.ForWrite).Erase()
