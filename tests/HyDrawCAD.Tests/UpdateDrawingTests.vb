@@ -59,9 +59,14 @@ Public Class UpdateDrawingTests
         Assert.Equal(sFirst, File.ReadAllText(oDoc.Name))
     End Sub
 
-    <Fact>
-    Public Sub UpdateDrawingWithoutConnectionsSaysSo()
-        Acad.DocumentManager.Add("")
+    ''' <summary>
+    ''' A new drawing, and part 006's sample (two symbols and a parts-list table, no connection line).
+    ''' </summary>
+    <Theory>
+    <InlineData("")>
+    <InlineData("006_HyDrawCADObjectsManager")>
+    Public Sub UpdateDrawingWithoutConnectionsSaysSo(ByVal sPart As String)
+        If sPart = "" Then Acad.DocumentManager.Add("") Else Acad.DocumentManager.Open(Path.Combine(Path.GetDirectoryName(GetType(UpdateDrawingTests).Assembly.Location), "..", "..", sPart, "sample", "schematic.dwg"), True)
         Dim oShown As List(Of String) = LicenceCheckTests.Dialogs(Sub() Call New ClsUpdateDrawing().UpdateDrawingPorts())
         Assert.Equal({oRes.GetString("UpdateDrawing") & "|" & oRes.GetString("ThereIsNoConnectionInTheDrawing")}, oShown)
     End Sub

@@ -290,7 +290,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
         End Sub
 
-        Public Property BlockTableRecord As ObjectId
+        Public Overridable Property BlockTableRecord As ObjectId
             Get
                 Return mBlockId
             End Get

@@ -150,12 +150,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             RaiseEvent ObjectOpenedForModify(Me, New ObjectEventArgs(o))
         End Sub
 
-        Friend Function AnonymousName() As String
+        Friend Function AnonymousName(Optional ByVal sPrefix As String = "*U") As String
             miAnonymous += 1
-            While BlockTable.Has("*U" & miAnonymous)
+            While BlockTable.Has(sPrefix & miAnonymous)
                 miAnonymous += 1
             End While
-            Return "*U" & miAnonymous
+            Return sPrefix & miAnonymous
         End Function
 
         Public ReadOnly Property TransactionManager As TransactionManager

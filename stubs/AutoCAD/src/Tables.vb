@@ -295,6 +295,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub New()
         End Sub
 
+        ''' <summary>As in the host, a table in a drawing has an anonymous block of its own (*T), made when first asked for.</summary>
+        Public Overrides Property BlockTableRecord As ObjectId
+            Get
+                If mBlockId.IsNull AndAlso Database IsNot Nothing Then
+                    Dim oBlock As New BlockTableRecord With {.Name = Database.AnonymousName("*T")}
+                    Database.AddObject(oBlock, Database.BlockTableId, False)
+                    Database.BlockTable.Records.Add(oBlock.ObjectId)
+                    oBlock.CloseOpen()
+                    mBlockId = oBlock.ObjectId
+                End If
+                Return mBlockId
+            End Get
+            Set(ByVal value As ObjectId)
+                mBlockId = value
+            End Set
+        End Property
+
         Friend ReadOnly Property RowCount As Integer
             Get
                 Return RowHeights.Count
