@@ -171,6 +171,18 @@ Public Class EntryPointTests
     End Sub
 
     <Fact>
+    Public Sub TheIsoLayersKeepTheirColoursInTheSavedDrawing()
+        OpenSample()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
+        Acad.DocumentManager.Add("").Database.SaveAs(sFile, DwgVersion.Current)
+        Dim oDoc As Document = Acad.DocumentManager.Open(sFile, False)
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oLayers As LayerTable = oTr.GetObject(oDoc.Database.LayerTableId, OpenMode.ForRead)
+            Assert.Equal({30, 140, 70}, {"ISO_LIN_PRE", "ISO_LIN_RES", "ISO_LIN_WOR"}.Select(Function(s) CInt(CType(oTr.GetObject(oLayers(s), OpenMode.ForRead), LayerTableRecord).Color.ColorIndex)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnOldDrawingOpensTheUpdateMessage()
         OpenSample()
         Dim oOld As New Database(True, False)

@@ -102,11 +102,10 @@ Namespace Autodesk.AutoCAD.Colors
             Return CInt(ColorMethod) & ":" & miIndex & ":" & moValue.ToArgb()
         End Function
 
+        ''' <summary>The colour a drawing file holds, as written: its method, its index (any of 0-257) and its RGB value.</summary>
         Friend Shared Function Parse(ByVal s As String) As Color
             Dim a = s.Split(":"c)
-            Dim eMethod = CType(CShort(a(0)), ColorMethod)
-            If eMethod = ColorMethod.ByColor Then Return FromColor(Drawing.Color.FromArgb(CInt(a(2))))
-            Return FromColorIndex(eMethod, CShort(a(1)))
+            Return New Color(CType(CShort(a(0)), ColorMethod), CShort(a(1)), Drawing.Color.FromArgb(CInt(a(2))))
         End Function
     End Class
 
