@@ -336,19 +336,26 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Extmax = e.MaxPoint
         End Sub
 
-        ''' <summary>Adds a linetype record; its description comes from the .lin file when the file is found.</summary>
+        ''' <summary>
+        ''' Adds a linetype record from a .lin file (its header "*NAME,description" and the pattern line
+        ''' after it, "A,dash,gap,..."). As in the host, a file named without a folder is looked for on the
+        ''' support path: the working folder, the support folder (that of the main menu, MENUNAME) and
+        ''' the start program's folder; a file not found fails (FilerError), and so does a name the file
+        ''' does not hold (UndefinedLineType).
+        ''' </summary>
         Public Sub LoadLineTypeFile(ByVal ltypeName As String, ByVal filename As String)
             If LinetypeTable.Has(ltypeName) Then Throw New RtException(ErrorStatus.DuplicateRecordName, ltypeName)
-            Dim sDescription = ""
-            Dim sPath = If(IO.File.Exists(filename), filename, IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, filename))
-            If IO.File.Exists(sPath) Then
-                Dim sLine = IO.File.ReadAllLines(sPath).FirstOrDefault(Function(l) l.StartsWith("*" & ltypeName & ",", StringComparison.OrdinalIgnoreCase))
-                If sLine Is Nothing Then Throw New RtException(ErrorStatus.KeyNotFound, ltypeName)
-                sDescription = sLine.Substring(ltypeName.Length + 2)
-            End If
+            Dim sSupport = IO.Path.GetDirectoryName(CStr(ApplicationServices.Core.Application.GetSystemVariable("MENUNAME")))
+            Dim sPath = {"", sSupport, AppDomain.CurrentDomain.BaseDirectory}.Select(Function(d) IO.Path.Combine(d, filename)).FirstOrDefault(AddressOf IO.File.Exists)
+            If sPath Is Nothing Then Throw New RtException(ErrorStatus.FilerError, filename)
+            Dim aLines = IO.File.ReadAllLines(sPath)
+            Dim i = Array.FindIndex(aLines, Function(l) l.StartsWith("*" & ltypeName & ",", StringComparison.OrdinalIgnoreCase))
+            If i < 0 OrElse i + 1 = aLines.Length Then Throw New RtException(ErrorStatus.UndefinedLineType, ltypeName)
+            Dim oRecord As New LinetypeTableRecord With {.Name = ltypeName, .AsciiDescription = aLines(i).Substring(ltypeName.Length + 2)}
+            oRecord.Dashes.AddRange(aLines(i + 1).Split(","c).Skip(1).Select(Function(s) DwgXml.ParseNum(s.Trim())))
             Dim bOpen = LinetypeTable.IsWriteEnabled
             LinetypeTable.mbOpen = True : LinetypeTable.mOpenMode = OpenMode.ForWrite
-            LinetypeTable.Add(New LinetypeTableRecord With {.Name = ltypeName, .AsciiDescription = sDescription})
+            LinetypeTable.Add(oRecord)
             Dim oNew = LinetypeTable.Find(ltypeName).Target
             oNew.CloseOpen()
             If Not bOpen Then LinetypeTable.mbOpen = False : LinetypeTable.mOpenMode = OpenMode.ForRead

@@ -16,6 +16,7 @@ Namespace Autodesk.AutoCAD.Runtime
         NotInDatabase = 52
         FilerError = 90
         DuplicateRecordName = 110
+        UndefinedLineType = 162
         NoActiveTransactions = 190
         UnknownHandle = 273
         InvalidIndex = 25

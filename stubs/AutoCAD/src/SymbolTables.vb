@@ -262,14 +262,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property AsciiDescription As String = ""
 
+        ''' <summary>The pattern: dash lengths (a gap negative, a dot 0), repeated along a line.</summary>
+        Friend ReadOnly Dashes As New List(Of Double)
+
         Friend Overrides Sub WriteXml(ByVal x As XElement)
             MyBase.WriteXml(x)
             x.SetAttributeValue("description", AsciiDescription)
+            x.SetAttributeValue("pattern", String.Join(" ", Dashes.Select(Function(d) DwgXml.Num(d))))
         End Sub
 
         Friend Overrides Sub ReadXml(ByVal x As XElement, ByVal oMap As DwgXml.Reader)
             MyBase.ReadXml(x, oMap)
             AsciiDescription = CStr(x.Attribute("description"))
+            Dashes.Clear()
+            Dashes.AddRange(If(CStr(x.Attribute("pattern")), "").Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) DwgXml.ParseNum(s)))
         End Sub
     End Class
 
