@@ -83,6 +83,8 @@ Friend NotInheritable Class Session
 
     <MethodImpl(MethodImplOptions.NoInlining)>
     Friend Shared Function Run(ByVal sPluginFolder As String, ByVal sDrawing As String) As Integer
+        ' As the host: an exception out of a window's event handler is reported and the session goes on.
+        AddHandler System.Windows.Forms.Application.ThreadException, AddressOf ReportWindowException
         Dim oReader As New Thread(AddressOf ReadTyped) With {.IsBackground = True}
         oReader.Start()
         CommandInput.Reader = AddressOf NextTyped
@@ -111,6 +113,11 @@ Friend NotInheritable Class Session
         oTimer.Stop()
         Return 0
     End Function
+
+    ''' <summary>An exception out of a window's event handler: printed, and the session goes on.</summary>
+    Private Shared Sub ReportWindowException(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
+        Console.WriteLine("; error: " & e.Exception.ToString())
+    End Sub
 
     ''' <summary>Reads standard input on its own thread; the end of input is a QUIT.</summary>
     Private Shared Sub ReadTyped()
