@@ -120,6 +120,41 @@ Public Class EntryPointTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The start program's session, run here: a window that a plug-in shows on the host's idle fails
+    ''' in its Load handler; the exception is printed and the session goes on to the commands the
+    ''' plug-in queued (an unknown one, then QUIT).
+    ''' </summary>
+    <Fact>
+    Public Sub AnExceptionOutOfAWindowIsPrintedAndTheSessionGoesOn()
+        Dim oSession As Type = Assembly.Load("acad").GetType("Host.Session")
+        Dim oReader As PropertyInfo = GetType(Document).Assembly.GetType("Autodesk.AutoCAD.ApplicationServices.CommandInput").GetProperty("Reader", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim oTyped As Object = oReader.GetValue(Nothing), oIn As TextReader = Console.In, oOut As TextWriter = Console.Out, oOutput As New StringWriter
+        Dim bShown As Boolean
+        Dim oIdle As EventHandler = Sub()
+                                        If bShown Then Return
+                                        bShown = True
+                                        Using oForm As New Form
+                                            AddHandler oForm.Load, Sub() Throw New InvalidCastException("in Load")
+                                            oForm.Show()
+                                        End Using
+                                        Acad.DocumentManager.MdiActiveDocument.SendStringToExecute("NOSUCH QUIT ", False, False, False)
+                                    End Sub
+        AddHandler AcadApp.Idle, oIdle
+        Console.SetIn(New StreamReader(New Pipes.AnonymousPipeServerStream(Pipes.PipeDirection.In)))
+        Console.SetOut(oOutput)
+        Try
+            oSession.GetMethod("Run", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {"", ""})
+        Finally
+            Console.SetIn(oIn) : Console.SetOut(oOut) : oReader.SetValue(Nothing, oTyped)
+            RemoveHandler AcadApp.Idle, oIdle
+            RemoveHandler System.Windows.Forms.Application.Idle, CType([Delegate].CreateDelegate(GetType(EventHandler), oSession.GetMethod("OnIdle", BindingFlags.NonPublic Or BindingFlags.Static)), EventHandler)
+        End Try
+        Assert.Contains("InvalidCastException: in Load", oOutput.ToString())
+        Assert.Contains("Unknown command ""NOSUCH""", oOutput.ToString())
+        RemoveHandler System.Windows.Forms.Application.ThreadException, CType([Delegate].CreateDelegate(GetType(Threading.ThreadExceptionEventHandler), oSession.GetMethod("ReportWindowException", BindingFlags.NonPublic Or BindingFlags.Static)), Threading.ThreadExceptionEventHandler)
+    End Sub
+
     <Fact>
     Public Sub TheGateCancelsATypedCommandWithTheOptionsDialogAndLetsQuitPass()
         Dim oDoc As Document = OpenSample()
@@ -167,6 +202,18 @@ Public Class EntryPointTests
             Assert.NotNull(oPressure.GetXDataForApplication("HyDrawLayerSettings"))
             Assert.True({"ISO_LIN_RES", "ISO_LIN_CON", "ISO_LIN_DRA", "ISO_LIN_WOR"}.All(Function(s) oLayers.Has(s)))
             Assert.True(CType(oTr.GetObject(oDoc.Database.RegAppTableId, OpenMode.ForRead), RegAppTable).Has("QuickManifoldsProperties"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheIsoLayersKeepTheirColoursInTheSavedDrawing()
+        OpenSample()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
+        Acad.DocumentManager.Add("").Database.SaveAs(sFile, DwgVersion.Current)
+        Dim oDoc As Document = Acad.DocumentManager.Open(sFile, False)
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oLayers As LayerTable = oTr.GetObject(oDoc.Database.LayerTableId, OpenMode.ForRead)
+            Assert.Equal({30, 140, 70}, {"ISO_LIN_PRE", "ISO_LIN_RES", "ISO_LIN_WOR"}.Select(Function(s) CInt(CType(oTr.GetObject(oLayers(s), OpenMode.ForRead), LayerTableRecord).Color.ColorIndex)))
         End Using
     End Sub
 
@@ -250,13 +297,17 @@ Public Class EntryPointTests
     End Sub
 
     <Fact>
-    Public Sub MoveTakesTheBalloonAlongAndEraseRemovesIt()
+    Public Sub MoveTakesTheBalloonAlongLeavesNoCopyAndEraseRemovesIt()
         Dim oDoc As Document = OpenSample()
         Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).DrawBalloon(Id(oDoc, &H1E), Settings.EnumBalloonType.Circle, False)
         Dim sBefore As String = Balloons(oDoc).Single()
         RunCommand(oDoc, "MOVE", Sub() Transform(oDoc, Id(oDoc, &H1E), Matrix3d.Displacement(New Vector3d(5, 10, 0))))
         Dim aCentre = sBefore.Split("@"c)(1).Split(","c).Select(Function(s) CDbl(s)).ToArray()
         Assert.Equal({"30@" & (aCentre(0) + 5) & "," & (aCentre(1) + 10)}, Balloons(oDoc))
+        ' The clone that re-checks the connections at the old position is gone again: two symbols.
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.Equal(2, CType(oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId)().Count(Function(i) CType(oTr.GetObject(i, OpenMode.ForRead), Entity).GetXDataForApplication("VESTHyDraw") IsNot Nothing))
+        End Using
         RunCommand(oDoc, "ERASE", Sub()
                                       Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
                                           oTr.GetObject(Id(oDoc, &H1E), OpenMode.ForWrite).Erase()
