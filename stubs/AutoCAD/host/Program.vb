@@ -174,9 +174,18 @@ Friend NotInheritable Class Session
     Private Shared Function CommandMethods(ByVal t As Type) As IEnumerable(Of MethodInfo)
         Try
             Return t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).
-                Where(Function(m) m.IsDefined(GetType(CommandMethodAttribute), False)).ToList()
+                Where(AddressOf IsCommand).ToList()
         Catch ex As System.Exception
             Return New MethodInfo() {}
+        End Try
+    End Function
+
+    ''' <summary>A method whose attributes can't be read (a type of a missing assembly, such as WPF's) is no command; the class's others still are.</summary>
+    Private Shared Function IsCommand(ByVal m As MethodInfo) As Boolean
+        Try
+            Return m.IsDefined(GetType(CommandMethodAttribute), False)
+        Catch ex As System.Exception
+            Return False
         End Try
     End Function
 
