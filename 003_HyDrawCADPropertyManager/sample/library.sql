@@ -5,8 +5,8 @@
 INSERT OR IGNORE INTO Application (ApplicationID, ApplicationName) VALUES (41, 'Hydraulic');
 INSERT OR IGNORE INTO Library (LibraryID, LibraryName, ApplicationID) VALUES (11, 'Hydraulic', 41);
 INSERT OR IGNORE INTO ComponentTypeGroup (ComponentTypeGroupID, InternalName, GroupName, ApplicationID, MediumCode) VALUES (11, 'Valves', 'Valves', 41, 'H'), (12, 'Filters', 'Filters', 41, 'F');
-INSERT OR IGNORE INTO ComponentType (ComponentTypeID, ComponentType, ComponentCode, Category, ComponentTypeGroupID, ApplicationID) VALUES
-(11, 'Relief Valve', 'V', 'Valves', 11, 41), (12, 'Filter Element', 'FE', 'Filters', 12, 41);
+INSERT OR IGNORE INTO ComponentType (ComponentTypeID, ComponentType, ComponentCode, Category, ComponentTypeGroupID, ApplicationID, IsAccessory) VALUES
+(11, 'Relief Valve', 'V', 'Valves', 11, 41, 0), (12, 'Filter Element', 'FE', 'Filters', 12, 41, 1);
 INSERT OR IGNORE INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType, UnitCategory, SortKey) VALUES
 (111, 'Pressure', 'Maximum pressure', 2, 1, 1), (112, 'Flow', 'Maximum flow', 2, 2, 2);
 INSERT OR IGNORE INTO ComponentTypeProperty (ComponentTypeID, PropertyID, SortKey) VALUES (11, 111, 1), (11, 112, 2), (11, 4, 3), (12, 4, 1),
@@ -16,6 +16,8 @@ INSERT OR IGNORE INTO ModelCode (ModelCodeID, ModelCode, ComponentTypeID, Applic
 (11, 'RV-100', 11, 41, 1, 'RV', 'A-1001'), (12, 'RV-200', 11, 41, 1, 'RV', 'A-1002'), (13, 'FE-10', 12, 41, 12, 'FE', 'N-10');
 INSERT OR IGNORE INTO ModelPropertyValue (ModelCodeID, PropertyID, Value) VALUES
 (11, 111, '210'), (11, 112, '40'), (11, 4, 'Relief valve'), (12, 111, '350'), (12, 112, '80'), (12, 4, 'Relief valve HP'), (13, 4, '10 micron element');
+-- RV-200 comes with one filter element.
+INSERT OR IGNORE INTO ModelAccessory (ModelCodeID, AccessoryModelCodeID, Quantity) VALUES (12, 13, 1);
 INSERT OR IGNORE INTO ModelSymbol (ModelCodeID, SymbolName, LibraryID) VALUES (11, 'RELIEF_VALVE', 11), (12, 'RELIEF_VALVE', 11);
 INSERT OR IGNORE INTO DocumentFolder (FolderID, FolderName, FolderPath, isWebFolder) VALUES (1, 'relief-valves', 'http://localhost/datasheets', 1);
 INSERT OR IGNORE INTO Document (DocumentID, FileName, Description, DocCategory, FolderID) VALUES (1, 'RV-200.pdf', 'DATA SHEET', 'Data sheet', 1);
