@@ -22,7 +22,7 @@ INSERT OR IGNORE INTO ModelSymbol (ModelCodeID, SymbolName, LibraryID) VALUES (1
 INSERT OR IGNORE INTO DocumentFolder (FolderID, FolderName, FolderPath, isWebFolder) VALUES (1, 'relief-valves', 'http://localhost/datasheets', 1);
 INSERT OR IGNORE INTO Document (DocumentID, FileName, Description, DocCategory, FolderID) VALUES (1, 'RV-200.pdf', 'DATA SHEET', 'Data sheet', 1);
 INSERT OR IGNORE INTO ModelDocument (ModelCodeID, DocumentID) VALUES (12, 1);
--- Pressure lines of steel pipe (outer diameter and wall), and port sizes.
+-- Pressure lines of steel pipe (outer diameter and wall, with the design data of a pipe), and port sizes.
 INSERT OR IGNORE INTO ConnectionType (ConnectionTypeID, InternalName, DisplayName, ApplicationID) VALUES (1, 'Pressure', 'Pressure', 41);
 INSERT OR IGNORE INTO ConnectionTypeLineType (ConnectionTypeID, LineTypeID) VALUES (1, 1);
 INSERT OR IGNORE INTO Property (PropertyID, ObjectKind, IsDesignProperty, InternalName, DisplayName, PropertyDataType, UnitCategory, SortKey) VALUES
@@ -31,7 +31,8 @@ INSERT OR IGNORE INTO Property (PropertyID, ObjectKind, IsDesignProperty, Intern
 (211, 'Connection', 1, 'DesignFlow', 'Design Flow', 2, 2, 1), (212, 'Connection', 1, 'DesignPressure', 'Design Pressure', 2, 1, 2),
 (213, 'Connection', 1, 'DesignVelocity', 'Design Velocity', 2, 0, 3);
 INSERT OR IGNORE INTO ConnectionPropertyLink (ConnectionTypeID, LineTypeID, Scope, PropertyID) VALUES
-(0, 1, '', 201), (0, 1, '', 202), (0, 1, '', 203), (1, 0, '', 204), (1, 0, '', 211), (1, 0, '', 212), (1, 0, '', 213);
+(0, 1, '', 201), (0, 1, '', 202), (0, 1, '', 203), (1, 0, '', 204), (1, 0, '', 211), (1, 0, '', 212), (1, 0, '', 213),
+(0, 1, '', 211), (0, 1, '', 212), (0, 1, '', 213);
 INSERT OR IGNORE INTO PipeTube (LineID, LineTypeID, Material) VALUES (1, 1, 'Steel'), (2, 1, 'Steel'), (3, 1, 'Steel');
 INSERT OR IGNORE INTO PipeTubeValue (LineID, PropertyID, Value) VALUES
 (1, 201, 13.7), (1, 202, 2.24), (1, 203, 400), (2, 201, 21.3), (2, 202, 2.77), (2, 203, 350), (3, 201, 33.4), (3, 202, 3.38), (3, 203, 300);
