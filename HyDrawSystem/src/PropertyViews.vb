@@ -269,10 +269,41 @@ Friend Class DocumentsView : Inherits GridView
 End Class
 
 ''' <summary>
+''' A row of the grids: belongs to a GridView, is never reset and never serialized.
+''' </summary>
+Friend MustInherit Class GridRow : Inherits PropertyDescriptor
+
+    Protected Sub New(ByVal sName As String, ByVal oAttributes As Attribute())
+        MyBase.New(sName, oAttributes)
+    End Sub
+
+    Protected Sub New(ByVal oDescriptor As MemberDescriptor)
+        MyBase.New(oDescriptor)
+    End Sub
+
+    Public Overrides ReadOnly Property ComponentType As Type
+        Get
+            Return GetType(GridView)
+        End Get
+    End Property
+
+    Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
+        Return False
+    End Function
+
+    Public Overrides Sub ResetValue(ByVal component As Object)
+    End Sub
+
+    Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
+        Return False
+    End Function
+End Class
+
+''' <summary>
 ''' A row of one PropertySpec: shows its value as text (or from its list), sets it on an edit and
 ''' then calls oChanged with the property and its value before.
 ''' </summary>
-Friend Class SpecDescriptor : Inherits PropertyDescriptor
+Friend Class SpecDescriptor : Inherits GridRow
     Friend ReadOnly Spec As PropertySpec
     Private ReadOnly oChanged As Action(Of PropertySpec, String)
 
@@ -313,34 +344,17 @@ Friend Class SpecDescriptor : Inherits PropertyDescriptor
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ComponentType As Type
-        Get
-            Return GetType(GridView)
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PropertyType As Type
         Get
             Return GetType(String)
         End Get
     End Property
-
-    Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
-
-    Public Overrides Sub ResetValue(ByVal component As Object)
-    End Sub
-
-    Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
 End Class
 
 ''' <summary>
 ''' A row of a display property: Yes/No, whether its text is shown beside the item.
 ''' </summary>
-Friend Class DisplayDescriptor : Inherits PropertyDescriptor
+Friend Class DisplayDescriptor : Inherits GridRow
     Private ReadOnly oSpec As DisplayPropertySpec
     Private ReadOnly oChanged As Action
 
@@ -373,35 +387,18 @@ Friend Class DisplayDescriptor : Inherits PropertyDescriptor
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ComponentType As Type
-        Get
-            Return GetType(GridView)
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PropertyType As Type
         Get
             Return GetType(Boolean)
         End Get
     End Property
-
-    Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
-
-    Public Overrides Sub ResetValue(ByVal component As Object)
-    End Sub
-
-    Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
 End Class
 
 ''' <summary>
 ''' The same row of several items: the value they share (empty where they differ); an edit sets
 ''' each of them.
 ''' </summary>
-Friend Class CommonDescriptor : Inherits PropertyDescriptor
+Friend Class CommonDescriptor : Inherits GridRow
     Private ReadOnly oRows As List(Of PropertyDescriptor)
 
     Public Sub New(ByVal oRows As List(Of PropertyDescriptor))
@@ -439,35 +436,18 @@ Friend Class CommonDescriptor : Inherits PropertyDescriptor
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ComponentType As Type
-        Get
-            Return GetType(GridView)
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PropertyType As Type
         Get
             Return oRows(0).PropertyType
         End Get
     End Property
-
-    Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
-
-    Public Overrides Sub ResetValue(ByVal component As Object)
-    End Sub
-
-    Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
 End Class
 
 ''' <summary>
 ''' A row holding a model object (an item, an accessory, a linked file) as its value: shows a
 ''' label and opens to the object's rows. Section says which list it is in.
 ''' </summary>
-Friend Class ObjectDescriptor : Inherits PropertyDescriptor
+Friend Class ObjectDescriptor : Inherits GridRow
     Friend ReadOnly Section As String
     Private ReadOnly sDisplay As String
     Private ReadOnly oValue As Object
@@ -506,28 +486,11 @@ Friend Class ObjectDescriptor : Inherits PropertyDescriptor
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ComponentType As Type
-        Get
-            Return GetType(GridView)
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PropertyType As Type
         Get
             Return oValue.GetType()
         End Get
     End Property
-
-    Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
-
-    Public Overrides Sub ResetValue(ByVal component As Object)
-    End Sub
-
-    Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-        Return False
-    End Function
 End Class
 
 ''' <summary>
