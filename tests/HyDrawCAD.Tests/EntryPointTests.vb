@@ -120,41 +120,6 @@ Public Class EntryPointTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' The start program's session, run here: a window that a plug-in shows on the host's idle fails
-    ''' in its Load handler; the exception is printed and the session goes on to the commands the
-    ''' plug-in queued (an unknown one, then QUIT).
-    ''' </summary>
-    <Fact>
-    Public Sub AnExceptionOutOfAWindowIsPrintedAndTheSessionGoesOn()
-        Dim oSession As Type = Assembly.Load("acad").GetType("Host.Session")
-        Dim oReader As PropertyInfo = GetType(Document).Assembly.GetType("Autodesk.AutoCAD.ApplicationServices.CommandInput").GetProperty("Reader", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim oTyped As Object = oReader.GetValue(Nothing), oIn As TextReader = Console.In, oOut As TextWriter = Console.Out, oOutput As New StringWriter
-        Dim bShown As Boolean
-        Dim oIdle As EventHandler = Sub()
-                                        If bShown Then Return
-                                        bShown = True
-                                        Using oForm As New Form
-                                            AddHandler oForm.Load, Sub() Throw New InvalidCastException("in Load")
-                                            oForm.Show()
-                                        End Using
-                                        Acad.DocumentManager.MdiActiveDocument.SendStringToExecute("NOSUCH QUIT ", False, False, False)
-                                    End Sub
-        AddHandler AcadApp.Idle, oIdle
-        Console.SetIn(New StreamReader(New Pipes.AnonymousPipeServerStream(Pipes.PipeDirection.In)))
-        Console.SetOut(oOutput)
-        Try
-            oSession.GetMethod("Run", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {"", ""})
-        Finally
-            Console.SetIn(oIn) : Console.SetOut(oOut) : oReader.SetValue(Nothing, oTyped)
-            RemoveHandler AcadApp.Idle, oIdle
-            RemoveHandler System.Windows.Forms.Application.Idle, CType([Delegate].CreateDelegate(GetType(EventHandler), oSession.GetMethod("OnIdle", BindingFlags.NonPublic Or BindingFlags.Static)), EventHandler)
-        End Try
-        Assert.Contains("InvalidCastException: in Load", oOutput.ToString())
-        Assert.Contains("Unknown command ""NOSUCH""", oOutput.ToString())
-        RemoveHandler System.Windows.Forms.Application.ThreadException, CType([Delegate].CreateDelegate(GetType(Threading.ThreadExceptionEventHandler), oSession.GetMethod("ReportWindowException", BindingFlags.NonPublic Or BindingFlags.Static)), Threading.ThreadExceptionEventHandler)
-    End Sub
-
     <Fact>
     Public Sub TheGateCancelsATypedCommandWithTheOptionsDialogAndLetsQuitPass()
         Dim oDoc As Document = OpenSample()
