@@ -89,8 +89,11 @@ Public Class OnlineCatalogueTests
 
     <Fact>
     Public Sub PumpMotorAdaptorSearchTakesTheLengthInInches()
-        Dim oTable As DataTable = oService.SelectPumpMotorAdaptor({"Northwind Fluid Power"}, "", 5, "184TC", "SAE A", Nothing, Nothing, True, 41)
-        Assert.Equal({"PMA-184|5"}, Cells(oTable, "ModelCode", "Length"))
+        ' 70 + 80 mm as part 004 converts it for the service (5.91 in).
+        Dim oUnits As New HyDrawGenData()
+        Dim dLength As Double = oUnits.GetConvertedValue("150", oUnits.GetUnitIDByInternalName("millimeter"), oUnits.GetUnitIDByInternalName("inches"))
+        Dim oTable As DataTable = oService.SelectPumpMotorAdaptor({"Northwind Fluid Power"}, "", dLength, "215TC", "SAE B", Nothing, Nothing, True, 41)
+        Assert.Equal({"PMA-215|5.905512"}, Cells(oTable, "ModelCode", "Length"))
         Assert.Empty(oService.SelectPumpMotorAdaptor(Nothing, "", 4, "184TC", "SAE A", Nothing, Nothing, True, 41).Rows)
     End Sub
 

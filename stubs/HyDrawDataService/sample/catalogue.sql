@@ -22,14 +22,16 @@ INSERT INTO ModelCode (ModelCodeID, ModelCode, ComponentTypeID, ApplicationID, M
 (1, 'RV-100', 1, 41, 1, 'RV', 'A-1001'),
 (2, 'RV-200', 1, 41, 1, 'RV', 'A-1002'),
 (3, 'CV-50', 1, 41, 2, 'CV', 'N-50'),
-(4, 'PMA-184', 2, 41, 2, 'PMA', 'N-184');
+(4, 'PMA-184', 2, 41, 2, 'PMA', 'N-184'),
+(5, 'PMA-215', 2, 41, 2, 'PMA', 'N-215');
 INSERT INTO ModelPropertyValue (ModelCodeID, PropertyID, Value) VALUES
 (1, 101, '210'), (1, 102, '40'),
 (2, 101, '350'), (2, 102, '80'),
 (3, 101, '140'), (3, 102, '20'),
-(4, 103, 'SAE A'), (4, 104, '184TC'), (4, 5, '127');
+(4, 103, 'SAE A'), (4, 104, '184TC'), (4, 5, '127'),
+(5, 103, 'SAE B'), (5, 104, '215TC'), (5, 5, '150');
 INSERT INTO ModelSymbol (ModelCodeID, SymbolName, LibraryID) VALUES
-(1, 'RELIEF_VALVE', 1), (2, 'RELIEF_VALVE', 1), (3, 'RELIEF_VALVE', 1), (4, 'PUMP_MOTOR_ADAPTOR', 1);
+(1, 'RELIEF_VALVE', 1), (2, 'RELIEF_VALVE', 1), (3, 'RELIEF_VALVE', 1), (4, 'PUMP_MOTOR_ADAPTOR', 1), (5, 'PUMP_MOTOR_ADAPTOR', 1);
 INSERT INTO DocumentFolder (FolderID, FolderName, FolderPath, isWebFolder) VALUES (1, 'relief-valves', 'http://localhost/datasheets', 1);
 INSERT INTO Document (DocumentID, FileName, Description, DocCategory, FolderID) VALUES
 (1, 'RV-200.pdf', 'DATA SHEET', 'Data sheet', 1),

@@ -72,7 +72,12 @@ Public Class OnlineCatalogueService
         Else
             dValue *= oGen.GetUnitConversionFactor(iFrom, iTo)
         End If
-        Return Math.Round(dValue, 6).ToString(CultureInfo.InvariantCulture)
+        If Not bToDatabase Then Return Math.Round(dValue, 6).ToString(CultureInfo.InvariantCulture)
+        ' Into the database's unit as the program rounds a converted value: to that unit's
+        ' precision, then to 0, 1, 2 or 3 decimals for values of 100 or more, 10 to 100, 1 to 10
+        ' and below 1; so a value that went through the program's conversion finds its row.
+        dValue = Math.Round(dValue, oGen.GetUnitPrecision(iTo))
+        Return Math.Round(dValue, If(dValue >= 100, 0, If(dValue >= 10, 1, If(dValue >= 1, 2, 3)))).ToString(CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
