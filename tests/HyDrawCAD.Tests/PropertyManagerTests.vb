@@ -283,7 +283,8 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
-    ''' New accessory (a filter element) on the valve: the symbol's data has it.
+    ''' New accessory (a filter element) on the valve: the symbol's data has it, numbered after the
+    ''' last item ID used in the drawing (1.1).
     ''' </summary>
     <Fact>
     Public Sub NewAccessoryIsSavedOnTheSymbol()
@@ -295,7 +296,7 @@ Public Class PropertyManagerTests
             End Sub)
         Dim oRead As New HyDrawSystem.Component
         Call New SymbolProperty(oDoc).ReadData(Id(34), oRead)
-        Assert.Equal({"AccessoryID1", "Filter Element", "Hydraulic"}, {oRead.Accessories(1).NameID, oRead.Accessories(1).ComponentType, oRead.Accessories(1).Application})
+        Assert.Equal({"AccessoryID1", "Filter Element", "Hydraulic", "1.2"}, {oRead.Accessories(1).NameID, oRead.Accessories(1).ComponentType, oRead.Accessories(1).Application, oRead.Accessories(1).ItemID.Value})
     End Sub
 
     ''' <summary>
