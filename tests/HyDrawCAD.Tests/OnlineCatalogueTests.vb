@@ -81,6 +81,10 @@ Public Class OnlineCatalogueTests
         Using oTimer As New Timer With {.Interval = 100, .Enabled = True}
             AddHandler oTimer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
             oTable = New HyDrawComponentDataService().GetLinkedSymbolData("HD-1", {"Acme Hydraulics"}, "", "", "RELIEF_VALVE", 41, {"Pressure", "4000", "6000"}, {"="}, EnumUnitType.Imperial, 0, False, "")
+            ' "=" on a value that the program rounded when it converted it: 40 l/min sent as 10.6 gpm.
+            Dim oUnits As New HyDrawGenData()
+            Dim sFlow As String = oUnits.GetConvertedValue("40", oUnits.GetUnitIDByInternalName("litersperminute"), oUnits.GetUnitIDByInternalName("gallonsperminute"))
+            Assert.Equal({"RV-100"}, Cells(New HyDrawComponentDataService().GetLinkedSymbolData("HD-1", {"Acme Hydraulics"}, "", "", "RELIEF_VALVE", 41, {"Flow", sFlow, ""}, {"="}, EnumUnitType.Imperial, 0, False, ""), "ModelCode"))
         End Using
         Assert.Equal({"RV-200|5076.32082"}, Cells(oTable, "ModelCode", "Pressure"))
         MDataInterface.ChangeTableValuesToCurrentUnitForFPT(oTable, EnumUnitType.Metric)

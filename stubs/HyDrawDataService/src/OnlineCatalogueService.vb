@@ -52,17 +52,21 @@ Public Class OnlineCatalogueService
 
     ''' <summary>
     ''' A number (text with a point) of unit category iCategory, from the unit system the database
-    ''' keeps the category in to UnitType (with bToDatabase the other way); other text stays.
+    ''' keeps the category in to UnitType (with bToDatabase the other way); other text stays. With
+    ''' iSide -1 or 1 (into the database), the lower or upper end of the values that the program
+    ''' would have sent as sValue: sValue less or plus half its rounding step, converted; a value
+    ''' that isn't converted has no upper end (blank), so it is searched as it is.
     ''' </summary>
-    Private Shared Function ConvertValue(ByVal oGen As HyDrawGenData, ByVal sValue As String, ByVal iCategory As Integer, ByVal UnitType As EnumUnitType, ByVal bToDatabase As Boolean) As String
+    Private Shared Function ConvertValue(ByVal oGen As HyDrawGenData, ByVal sValue As String, ByVal iCategory As Integer, ByVal UnitType As EnumUnitType, ByVal bToDatabase As Boolean, Optional ByVal iSide As Integer = 0) As String
         Dim dValue As Double
         Dim oCategory As DataRow = oGen.GetUnitCategoryWithDefaultUnit(iCategory).Rows.Cast(Of DataRow)().FirstOrDefault()
-        If oCategory Is Nothing OrElse Not Double.TryParse(sValue, NumberStyles.Float, CultureInfo.InvariantCulture, dValue) Then Return sValue
+        If oCategory Is Nothing OrElse Not Double.TryParse(sValue, NumberStyles.Float, CultureInfo.InvariantCulture, dValue) Then Return If(iSide > 0, "", sValue)
         Dim iStored As Integer = CInt(oCategory(If(CInt(oCategory("CurrentUnitType")) = EnumUnitType.Imperial, "UnitIDImperial", "UnitIDMetric")))
         Dim iAsked As Integer = CInt(oCategory(If(UnitType = EnumUnitType.Imperial, "UnitIDImperial", "UnitIDMetric")))
         Dim iFrom As Integer = If(bToDatabase, iAsked, iStored)
         Dim iTo As Integer = If(bToDatabase, iStored, iAsked)
-        If iFrom = iTo Then Return sValue
+        If iFrom = iTo Then Return If(iSide > 0, "", sValue)
+        dValue += iSide * 0.5 * 10 ^ -Math.Min(oGen.GetUnitPrecision(iFrom), Decimals(dValue))
         If oCategory("InternalName").ToString() = "Temperature" Then
             ' Temperature scales by formula, through degrees Celsius.
             Dim oOffset As New Dictionary(Of String, Double()) From {{"degreefahrenheit", {5 / 9, 32}}, {"kelvin", {1, 273.15}}}
@@ -72,28 +76,41 @@ Public Class OnlineCatalogueService
         Else
             dValue *= oGen.GetUnitConversionFactor(iFrom, iTo)
         End If
-        If Not bToDatabase Then Return Math.Round(dValue, 6).ToString(CultureInfo.InvariantCulture)
+        If Not bToDatabase OrElse iSide <> 0 Then Return Math.Round(dValue, 6).ToString(CultureInfo.InvariantCulture)
         ' Into the database's unit as the program rounds a converted value: to that unit's
-        ' precision, then to 0, 1, 2 or 3 decimals for values of 100 or more, 10 to 100, 1 to 10
-        ' and below 1; so a value that went through the program's conversion finds its row.
+        ' precision, then by magnitude; so a value that went through the program's conversion
+        ' finds its row.
         dValue = Math.Round(dValue, oGen.GetUnitPrecision(iTo))
-        Return Math.Round(dValue, If(dValue >= 100, 0, If(dValue >= 10, 1, If(dValue >= 1, 2, 3)))).ToString(CultureInfo.InvariantCulture)
+        Return Math.Round(dValue, Decimals(dValue)).ToString(CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The decimals that the program keeps of a converted value (HyDrawGenData.GetConvertedValue)
+    ''' by its magnitude: 0, 1, 2 or 3 for values of 100 or more, 10 to 100, 1 to 10 and below 1.
+    ''' </summary>
+    Private Shared Function Decimals(ByVal dValue As Double) As Integer
+        Return If(dValue >= 100, 0, If(dValue >= 10, 1, If(dValue >= 1, 2, 3)))
     End Function
 
     ''' <summary>
     ''' The search criteria (triples: property, value or lower bound, upper bound) given in
-    ''' UnitType's units, in the database's.
+    ''' UnitType's units, in the database's. A single value searched with "=" (SearchCondition's
+    ''' operator, "=" when missing), which the program rounded when it converted it, becomes the
+    ''' band of the values that round to it.
     ''' </summary>
-    Private Function CriteriaInDatabaseUnits(ByVal oData As ComponentData, ByVal SearchCriteria() As String, ByVal UnitType As EnumUnitType) As String()
+    Private Function CriteriaInDatabaseUnits(ByVal oData As ComponentData, ByVal SearchCriteria() As String, ByVal SearchCondition() As String, ByVal UnitType As EnumUnitType) As String()
         If SearchCriteria Is Nothing Then Return Nothing
         Dim sCriteria() As String = CType(SearchCriteria.Clone(), String())
         Dim oCategories = UnitCategories(oData, Enumerable.Range(0, sCriteria.Length \ 3).Select(Function(i) If(sCriteria(3 * i), "")))
         Using oGen As New HyDrawGenData(sDataPath, Nothing, 0)
             For i As Integer = 0 To sCriteria.Length \ 3 - 1
                 Dim iCategory As Integer
+                Dim sValue As String = If(sCriteria(3 * i + 1), "").Trim() & If(sCriteria(3 * i + 2), "").Trim()
+                Dim bBand As Boolean = If(SearchCondition IsNot Nothing AndAlso i < SearchCondition.Length, If(SearchCondition(i), "=").Trim(), "=") = "=" AndAlso
+                                       String.IsNullOrWhiteSpace(sCriteria(3 * i + 1)) <> String.IsNullOrWhiteSpace(sCriteria(3 * i + 2))
                 If oCategories.TryGetValue(If(sCriteria(3 * i), ""), iCategory) Then
-                    sCriteria(3 * i + 1) = ConvertValue(oGen, sCriteria(3 * i + 1), iCategory, UnitType, True)
-                    sCriteria(3 * i + 2) = ConvertValue(oGen, sCriteria(3 * i + 2), iCategory, UnitType, True)
+                    sCriteria(3 * i + 1) = ConvertValue(oGen, If(bBand, sValue, sCriteria(3 * i + 1)), iCategory, UnitType, True, If(bBand, -1, 0))
+                    sCriteria(3 * i + 2) = ConvertValue(oGen, If(bBand, sValue, sCriteria(3 * i + 2)), iCategory, UnitType, True, If(bBand, 1, 0))
                 End If
             Next
         End Using
@@ -159,7 +176,7 @@ Public Class OnlineCatalogueService
 
     Public Function GetLinkedCompDataNew2020(ByVal SerialNo As String, ByVal compTypeId As String, ByVal manufacturer() As String, ByVal modelCode As String, ByVal symbolName As String, ByVal libraryID As Integer, ByVal SearchCiteria() As String, ByVal SearchCondition() As String, ByVal UnitType As EnumUnitType, ByRef MaxData As Integer, ByVal IsUserOnlineData As Boolean, ByVal DiskID As String) As DataTable Implements Contract.GetLinkedCompDataNew2020
         Using oData = Catalogue()
-            Return Found(oData, oData.GetLinkedCompData(compTypeId, manufacturer, modelCode, symbolName, libraryID, CriteriaInDatabaseUnits(oData, SearchCiteria, UnitType), SearchCondition, UnitType), UnitType, MaxData)
+            Return Found(oData, oData.GetLinkedCompData(compTypeId, manufacturer, modelCode, symbolName, libraryID, CriteriaInDatabaseUnits(oData, SearchCiteria, SearchCondition, UnitType), SearchCondition, UnitType), UnitType, MaxData)
         End Using
     End Function
 
@@ -169,7 +186,7 @@ Public Class OnlineCatalogueService
     ''' </summary>
     Public Function GetLinkedSymbolData2022(ByVal SerialNo As String, ByVal manufacturer() As String, ByVal modelCode As String, ByVal BaseModel As String, ByVal symbolName As String, ByVal libraryID As Integer, ByVal SearchCiteria() As String, ByVal SearchCondition() As String, ByVal UnitType As EnumUnitType, ByRef MaxData As Integer, ByVal IsUserOnlineData As Boolean, ByVal DiskID As String) As DataTable Implements Contract.GetLinkedSymbolData2022
         Using oData = Catalogue()
-            Dim oTable As DataTable = oData.GetLinkedCompData("", manufacturer, modelCode, symbolName, libraryID, CriteriaInDatabaseUnits(oData, SearchCiteria, UnitType), SearchCondition, UnitType)
+            Dim oTable As DataTable = oData.GetLinkedCompData("", manufacturer, modelCode, symbolName, libraryID, CriteriaInDatabaseUnits(oData, SearchCiteria, SearchCondition, UnitType), SearchCondition, UnitType)
             For Each oRow In oTable.Rows.Cast(Of DataRow)().Where(Function(r) Not r("BaseModel").ToString().StartsWith(If(BaseModel, "").Trim(), StringComparison.OrdinalIgnoreCase)).ToList()
                 oTable.Rows.Remove(oRow)
             Next
@@ -192,7 +209,7 @@ Public Class OnlineCatalogueService
     Public Function GetSearchDataBaseModelNew2021(ByVal SerialNo As String, ByVal ComponentTypeId As Integer, ByVal manufacturer() As String, ByVal modelCode As String, ByVal SearchCriteria() As String, ByRef SearchBy As String, ByVal ApplicationID As Integer, ByVal UnitType As EnumUnitType, ByVal SearchCondition() As String, ByRef MaxData As Integer, ByVal IsUserOnlineData As Boolean, ByVal DiskID As String) As DataTable Implements Contract.GetSearchDataBaseModelNew2021
         Using oData = Catalogue()
             Dim bMultipleModelFamilies As Boolean
-            Return Found(oData, oData.GetSearchDataBaseModel({ComponentTypeId}, manufacturer, modelCode, SearchBy, ApplicationID, UnitType, CriteriaInDatabaseUnits(oData, SearchCriteria, UnitType), SearchCondition, bMultipleModelFamilies), UnitType, MaxData)
+            Return Found(oData, oData.GetSearchDataBaseModel({ComponentTypeId}, manufacturer, modelCode, SearchBy, ApplicationID, UnitType, CriteriaInDatabaseUnits(oData, SearchCriteria, SearchCondition, UnitType), SearchCondition, bMultipleModelFamilies), UnitType, MaxData)
         End Using
     End Function
 
@@ -210,7 +227,7 @@ Public Class OnlineCatalogueService
 
     Public Function GetModelsLinkedByModelFamilyNew2020(ByVal SerialNo As String, ByVal ComponentTypeId As Integer, ByVal manufacturer() As String, ByVal BaseModel As String, ByVal SearchCriteria() As String, ByVal ApplicationID As Integer, ByVal UnitType As EnumUnitType, ByVal SearchCondition() As String, ByRef MaxData As Integer, ByVal IsUserOnlineData As Boolean, ByVal DiskID As String) As DataTable Implements Contract.GetModelsLinkedByModelFamilyNew2020
         Using oData = Catalogue()
-            Return Found(oData, oData.GetModelsLinkedByModelFamily({ComponentTypeId}, manufacturer, BaseModel, CriteriaInDatabaseUnits(oData, SearchCriteria, UnitType), ApplicationID, UnitType, SearchCondition), UnitType, MaxData)
+            Return Found(oData, oData.GetModelsLinkedByModelFamily({ComponentTypeId}, manufacturer, BaseModel, CriteriaInDatabaseUnits(oData, SearchCriteria, SearchCondition, UnitType), ApplicationID, UnitType, SearchCondition), UnitType, MaxData)
         End Using
     End Function
 
@@ -230,10 +247,15 @@ Public Class OnlineCatalogueService
     End Function
 
     Private Function PumpMotorAdaptors(ByVal manufacturers() As String, ByVal modelCodeorpartnumber As String, ByVal FTFLength As Double, ByVal Framesize As String, ByVal pumpmount As String, ByVal SearchCriteria() As String, ByVal SearchCondition() As String, ByVal IsModelCodeSearch As Boolean, ByVal appid As Integer, ByVal isItalian As Boolean) As DataTable
+        ' The length (any when 0) as one more criterion, with "=", so that it is searched as a band.
+        Dim iCount As Integer = If(SearchCriteria Is Nothing, 0, SearchCriteria.Length \ 3)
+        Dim sCondition(iCount) As String
+        If SearchCondition IsNot Nothing Then Array.Copy(SearchCondition, sCondition, Math.Min(iCount, SearchCondition.Length))
+        sCondition(iCount) = "="
+        Dim sCriteria() As String = If(SearchCriteria, {}).Take(3 * iCount).Concat({"Length", If(FTFLength > 0, FTFLength.ToString(CultureInfo.InvariantCulture), ""), ""}).ToArray()
         Using oData = Catalogue()
-            Dim sLength() As String = CriteriaInDatabaseUnits(oData, {"Length", FTFLength.ToString(CultureInfo.InvariantCulture), ""}, ServiceUnitType)
-            Dim oTable As DataTable = oData.SelectPumpMotorAdaptor(manufacturers, modelCodeorpartnumber, Double.Parse(sLength(1), CultureInfo.InvariantCulture), Framesize, pumpmount,
-                                                                   CriteriaInDatabaseUnits(oData, SearchCriteria, ServiceUnitType), SearchCondition, IsModelCodeSearch, appid, isItalian)
+            Dim oTable As DataTable = oData.SelectPumpMotorAdaptor(manufacturers, modelCodeorpartnumber, 0, Framesize, pumpmount,
+                                                                   CriteriaInDatabaseUnits(oData, sCriteria, sCondition, ServiceUnitType), sCondition, IsModelCodeSearch, appid, isItalian)
             Return InUnits(oData, oTable, ServiceUnitType)
         End Using
     End Function
