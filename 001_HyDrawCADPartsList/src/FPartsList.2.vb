@@ -99,7 +99,7 @@ Partial Public Class FPartsList
         If Me.IncludeSystemAccessories = True Then
             ReadSystemAccessories()
         End If
-        If Me.isGroupIdentical = True Then
+        If Me.isGroupIdentical = True AndAlso partsListTable.Columns.Contains("Quantity") Then
             ' When identical items are grouped, the item ID settings choose the numbering.
             ' NoSuffix wins regardless of the separator, then Dash, then Dot. The fourth option
             ' needs both TwoSuffix and NoSeparator. Any other mix leaves the rows unnumbered.
@@ -157,7 +157,7 @@ Partial Public Class FPartsList
         End If
         ' Same numbering choice, merge and price scaling as CreatePartsListForSelectedItems, but
         ' only when the caller asks for grouping.
-        If Me.isGroupIdentical = True Then
+        If Me.isGroupIdentical = True AndAlso partsListTable.Columns.Contains("Quantity") Then
             If Me.oSettings.CompGroupIdenticalItems = True Then
                 If oSettings.ComponentItemIDCount = HyDrawCAD2022_Utility.Settings.EnumItemIDCount.NoSuffix Then
                     NamingFormatOption1()
@@ -261,6 +261,7 @@ Partial Public Class FPartsList
     ''' whose Quantity is exactly "NA" are removed.
     ''' </summary>
     Private Sub RemoveDublicateRow()
+        If Not partsListTable.Columns.Contains("Quantity") Then Return
         For i As Integer = partsListTable.Rows.Count - 1 To 0 Step -1
             If partsListTable.Rows(i).Item("Quantity") = "NA" Then
                 partsListTable.Rows.RemoveAt(i)
@@ -288,7 +289,7 @@ Partial Public Class FPartsList
                         Dim sPropertyName As String = partsListTable.Columns(j).ColumnName
                         If oComponentData.IsPropertyCurencyType(sPropertyName) Then
                             Dim sCurrency As String
-                            ' A comma decimal is swapped to a dot for CDbl and swapped back
+                            ' A comma decimal is swapped to a dot for invariant parsing and swapped back
                             ' afterwards. For example, "12,5" with quantity 3 becomes "12.5", then
                             ' 37.5, then "37,5".
                             If partsListTable.Rows(i).Item(j).ToString.Contains(",") Then
@@ -296,12 +297,12 @@ Partial Public Class FPartsList
                                 End If
                                 sCurrency = partsListTable.Rows(i).Item(j).ToString
                                 sCurrency = sCurrency.Replace(",", ".")
-                                sCurrency = CStr(CDbl(sCurrency) * qty)
+                                sCurrency = (Double.Parse(sCurrency, System.Globalization.CultureInfo.InvariantCulture) * qty).ToString(System.Globalization.CultureInfo.InvariantCulture)
                                 sCurrency = sCurrency.Replace(".", ",")
                             Else
-                                ' Without a comma, the cell is multiplied directly through late
-                                ' binding and the product is stored as a string.
-                                sCurrency = partsListTable.Rows(i).Item(j) * qty
+                                ' Without a comma, the cell is parsed invariantly and the product is
+                                ' stored as a string.
+                                sCurrency = (Double.Parse(partsListTable.Rows(i).Item(j).ToString, System.Globalization.CultureInfo.InvariantCulture) * qty).ToString(System.Globalization.CultureInfo.InvariantCulture)
                             End If
                             partsListTable.Rows(i).Item(j) = sCurrency
                         End If
