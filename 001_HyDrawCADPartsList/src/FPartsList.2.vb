@@ -147,7 +147,7 @@ Partial Public Class FPartsList
         Me.isGroupIdentical = oIsgroupIdentical
         ReadPartsListSettings(Me.oSettings)
         If Me.IncludeComponents Or Me.IncludeCompAccessories Then
-            ReadSymbols(selType, CancelledSelection)
+            If Not ReadSymbols(selType, CancelledSelection) Then CancelledSelection = True
             ' A cancelled selection stops here, before system accessories, numbering and duplicate
             ' removal, so the table keeps only what was read so far.
             If CancelledSelection Then Return

@@ -88,6 +88,7 @@ Partial Public Class FPartsList
         acTrans.Commit()
       Catch asyncEx3 As Autodesk.AutoCAD.Runtime.Exception
         acTrans.Abort()
+        Return False
       End Try
     Finally
       acTrans.Dispose()
@@ -102,7 +103,7 @@ Partial Public Class FPartsList
   ''' </summary>
   Private Sub InsertXDataToChildEntities(ByVal acTrans As Transaction, ByVal acDoc As Document,
                                          ByVal oChildEntity As Entity, ByVal ParentHandle As String)
-    Dim buffer As New ResultBuffer
+    Using buffer As New ResultBuffer
 
     buffer.Add(New TypedValue(DxfCode.ExtendedDataRegAppName, "ParentHandle"))
     buffer.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, ParentHandle))
@@ -128,6 +129,7 @@ Partial Public Class FPartsList
     ' Assigning XData replaces only this application's group on the entity; groups of other
     ' applications stay.
     oChildEntity.XData = buffer
+    End Using
   End Sub
 
   ''' <summary>
@@ -484,10 +486,12 @@ Partial Public Class FPartsList
     Dim reader As New System.IO.StreamReader(filePath)
     Try
       Me.oPartsList = DirectCast(formatter.Deserialize(reader), ListSettings)
-    Catch ex As Autodesk.AutoCAD.Runtime.Exception
+    Catch ex As System.Exception
       MsgBox(resManager.GetString( _
                                  "NoPartsListFormatExistsCreateAPartsListFormatAndTryAgain"))
       Return
+    Finally
+      reader.Dispose()
     End Try
 
     ' The settings must contain a list named "PartsList", which every later lookup reads.
