@@ -45,12 +45,12 @@ Partial Public Class FPartsList
                 Dim ComponentName = GetChildEntitiesXdata(partsListTable.Rows(i)("Name"))
                 Dim partValue As String = partsListTable.Rows(i)(0)
 
-                ' The prefix is removed only when the trimmed item number starts with it. Replace
-                ' removes every occurrence, not just the leading one: with AssemblyID "A" and item
-                ' number "A1A" the parsed value is "1".
+                ' The prefix is removed only when the trimmed item number starts with it. Only the
+                ' leading occurrence is removed: with AssemblyID "A" and item number "A1A" the
+                ' parsed value is "1A".
                 If textOverrideValue.Trim() <> "" Then
                     If partsListTable.Rows(i)(0).Trim().StartsWith(textOverrideValue) Then
-                        partValue = partsListTable.Rows(i)(0).ToString().Replace(textOverrideValue, "")
+                        partValue = partsListTable.Rows(i)(0).ToString().TrimStart().Substring(textOverrideValue.Length)
                     End If
                 End If
 
@@ -78,7 +78,7 @@ Partial Public Class FPartsList
 
                                 If textOverrideValue1.Trim() <> "" Then
                                     If partsListTable.Rows(j)(0).Trim().StartsWith(textOverrideValue1) Then
-                                        partValue1 = partsListTable.Rows(j)(0).ToString().Replace(textOverrideValue1, "")
+                                        partValue1 = partsListTable.Rows(j)(0).ToString().TrimStart().Substring(textOverrideValue1.Length)
                                     End If
                                 End If
 
@@ -284,8 +284,8 @@ Partial Public Class FPartsList
                 If textOverrideValue.Trim() <> "" Then
                     If partsListTable.Rows(i)(0).Trim().StartsWith(textOverrideValue) Then
                         ' Substring drops exactly the prefix's length from the start. With
-                        ' AssemblyID "A" and item number "A1A" the parsed value is "1A", unlike
-                        ' the Replace used by options 1 and 3.
+                        ' AssemblyID "A" and item number "A1A" the parsed value is "1A", as in
+                        ' options 1 and 3.
                         partValue = partsListTable.Rows(i)(0).ToString().Substring(textOverrideValue.Length)
                     End If
                 End If
@@ -380,7 +380,7 @@ Partial Public Class FPartsList
     End Function
     ''' <summary>
     ''' Same merge as NamingFormatOption1, with the third numbering format parsed by
-    ''' isItemNoInNamingFormat3 and the prefix removed by Replace.
+    ''' isItemNoInNamingFormat3 and the leading prefix removed by length.
     ''' </summary>
     Public Sub NamingFormatOption3()
         Dim i As Int16
@@ -401,8 +401,8 @@ Partial Public Class FPartsList
 
                 If textOverrideValue.Trim() <> "" Then
                     If partsListTable.Rows(i)(0).Trim().StartsWith(textOverrideValue) Then
-                        ' Replace removes every occurrence of the prefix, as in option 1.
-                        partValue = partsListTable.Rows(i)(0).ToString().Replace(textOverrideValue, "")
+                        ' Only the leading occurrence of the prefix is removed, as in option 1.
+                        partValue = partsListTable.Rows(i)(0).ToString().TrimStart().Substring(textOverrideValue.Length)
                     End If
                 End If
 
@@ -418,7 +418,7 @@ Partial Public Class FPartsList
 
                                 If textOverrideValue1.Trim() <> "" Then
                                     If partsListTable.Rows(j)(0).Trim().StartsWith(textOverrideValue1) Then
-                                        partValue1 = partsListTable.Rows(j)(0).ToString().Replace(textOverrideValue1, "")
+                                        partValue1 = partsListTable.Rows(j)(0).ToString().TrimStart().Substring(textOverrideValue1.Length)
                                     End If
                                 End If
 
