@@ -55,7 +55,7 @@ Partial Public Class FPartsList
                 ' the item's own numbering decides the base part.
                 If asscID.Trim <> "" Then
                     If partsListTable.Rows(i).Item(0).Trim.StartsWith(asscID) Then
-                        ItemNo = partsListTable.Rows(i).Item(0).ToString.Replace(asscID, "")
+                        ItemNo = partsListTable.Rows(i).Item(0).ToString.TrimStart.Substring(asscID.Length)
                     End If
                 End If
 
@@ -73,7 +73,7 @@ Partial Public Class FPartsList
 
                             If asscID1.Trim <> "" Then
                                 If partsListTable.Rows(j).Item(0).Trim.StartsWith(asscID1) Then
-                                    ItemNo1 = partsListTable.Rows(j).Item(0).ToString.Replace(asscID1, "")
+                                    ItemNo1 = partsListTable.Rows(j).Item(0).ToString.TrimStart.Substring(asscID1.Length)
                                 End If
                             End If
 
