@@ -64,6 +64,7 @@ Partial Public Class FPartsList
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Dim g As Graphics
         g = Me.CreateGraphics()
+        g.Dispose()
         Me.Width = PanelTop.Width + CUtility.ChangeDimValueAccordingToDPI(15, Me)
         Me.Height = PanelTop.Height + CUtility.ChangeDimValueAccordingToDPI(30, Me)
 
@@ -343,7 +344,7 @@ Partial Public Class FPartsList
                     oCells(iFromRowAddData + iRow, iColSetting + iCol) = DataGridPartsList.Rows(iRow).Cells(iCol).Value.ToString
                 End If
 
-                oCells.Columns(iRowsetting + iRow).AutoFit()
+                oCells.Columns(iColSetting + iCol).AutoFit()
             Next
         Next
 
@@ -521,7 +522,9 @@ Partial Public Class FPartsList
                     Else
                         Dim arrStringToComapre As Char() = StringToComapre.ToCharArray()
                         Dim arrStringComapreWith As Char() = StringComapreWith.ToCharArray()
-                        If IsNumeric(arrStringToComapre(2)) And IsNumeric(arrStringComapreWith(2)) Then
+                        If arrStringToComapre.Length < 3 OrElse arrStringComapreWith.Length < 3 Then
+                            _IsGreaterInPosition = UCase(StringToComapre) > UCase(StringComapreWith)
+                        ElseIf IsNumeric(arrStringToComapre(2)) And IsNumeric(arrStringComapreWith(2)) Then
                             If Math.Abs(CDbl(arrStringToComapre(2).ToString())) > Math.Abs(CDbl(arrStringComapreWith(2).ToString())) Then
                                 _IsGreaterInPosition = True
                             Else
