@@ -138,8 +138,9 @@ Public Class FSelectSymbol
             oSymbolLibraryData = Nothing
 
             If IsNothing(linkedSymbolDetailTable) = False Then
-                ' The last row whose Path can be read wins; rows that throw are ignored, and then
-                ' the folder name keeps its earlier value.
+                ' The last row whose Path can be read wins; rows that throw are ignored, and if
+                ' none can be read the folder name stays empty.
+                linkedSymbolFolderName = String.Empty
                 For k = 0 To linkedSymbolDetailTable.Rows.Count - 1
                     Try
                         linkedSymbolFolderName = linkedSymbolDetailTable.Rows(k)("Path")
@@ -189,7 +190,9 @@ Public Class FSelectSymbol
             If System.IO.File.Exists(kvp.Value & "\" & kvp.Key & ".gif") Then
 
                 Dim fs As New System.IO.FileStream(kvp.Value & "\" & kvp.Key & ".gif", IO.FileMode.Open, IO.FileAccess.Read)
-                Dim myImage As Bitmap = RemoveWhiteSpaceFromImage(Image.FromStream(fs))
+                Dim sourceImage As Image = Image.FromStream(fs)
+                Dim myImage As Bitmap = RemoveWhiteSpaceFromImage(sourceImage)
+                sourceImage.Dispose()
                 ' The stream is closed only after the image has been copied into a new Bitmap,
                 ' because an image from Image.FromStream needs its stream while its pixels are
                 ' read.
@@ -198,6 +201,7 @@ Public Class FSelectSymbol
 
                 Width = myImage.Width
                 Height = myImage.Height
+                myImage.Dispose()
                 If Width > 256 Then
                     Width = 256
                 End If
@@ -231,7 +235,9 @@ Public Class FSelectSymbol
         For Each kvp As KeyValuePair(Of String, String) In linkedSymbols
             If System.IO.File.Exists(kvp.Value & "\" & kvp.Key & ".gif") Then
                 fs = New System.IO.FileStream(kvp.Value & "\" & kvp.Key & ".gif", IO.FileMode.Open, IO.FileAccess.Read)
-                oImage = RemoveWhiteSpaceFromImage(Image.FromStream(fs))
+                Dim sourceImage As Image = Image.FromStream(fs)
+                oImage = RemoveWhiteSpaceFromImage(sourceImage)
+                sourceImage.Dispose()
                 fs.Close()
                 fs.Dispose()
 
@@ -249,6 +255,7 @@ Public Class FSelectSymbol
                     End If
                     grfx.DrawImage(oImage, 0, 0, CInt(oImage.Width * ratio) - 1, CInt(oImage.Height * ratio) - 1)
                 End If
+                grfx.Dispose()
                 ImageListImage.Images.Add(bm)
                 oImage.Dispose()
 
@@ -263,6 +270,7 @@ Public Class FSelectSymbol
                 bm = New Bitmap(ImageListImage.ImageSize.Width, ImageListImage.ImageSize.Height)
                 grfx = Graphics.FromImage(bm)
                 grfx.DrawImage(oImage, 0, 0)
+                grfx.Dispose()
                 ImageListImage.Images.Add(bm)
 
                 oItem = New ListViewItem("", cnt)
@@ -289,7 +297,9 @@ Public Class FSelectSymbol
         ' throws, the uncropped copy is returned.
         Try
             Dim myRectangle As New Rectangle(iLeft, iTopLeft, iRight - iLeft, iTop - iTopLeft)
-            Return myBitmap.Clone(myRectangle, myBitmap.PixelFormat)
+            Dim croppedBitmap As Bitmap = myBitmap.Clone(myRectangle, myBitmap.PixelFormat)
+            myBitmap.Dispose()
+            Return croppedBitmap
         Catch exp As Exception
             Return myBitmap
         End Try
