@@ -150,6 +150,7 @@ Friend Class fInsertfromBOM
             ' Reset per file so the column count built up by ConvertArraytoStringArray starts
             ' fresh.
             usedColumnNumber = 0
+            QTYColumnNo = 0
             ' The text box holds the header row, or the first data row when ChkHeader is off; it
             ' is converted implicitly to Integer and defaults to 1 when empty.
             If TxtStartingRowNo.Text <> "" Then
@@ -483,7 +484,9 @@ Friend Class fInsertfromBOM
                     Next
                     ' Restores the AutoCAD command prompt after the inserts.
                     HyDrawCAD_CommonFunction.MiscMethods.acedPostCommandPrompt()
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
+                    LVBOM.SelectedItems(0).BackColor = Color.Red
+                    AddLogText("Row No. " & LVBOM.SelectedItems(0).Index + 1 & " : " & ex.Message)
                 Finally
                     Me.Visible = True
                 End Try
@@ -599,11 +602,18 @@ Friend Class fInsertfromBOM
                 Dim NoOfComps As Integer = 1
                 ' As in single insert, the quantity cell decides how many symbols this row gets,
                 ' and 0 inserts none.
-                If QTYColumnNo = 1 Then
-                    NoOfComps = LVBOM.Items(index).Text.Trim
-                ElseIf QTYColumnNo > 1 Then
-                    NoOfComps = LVBOM.Items(index).SubItems(QTYColumnNo - 1).Text.Trim
-                End If
+                Try
+                    If QTYColumnNo = 1 Then
+                        NoOfComps = LVBOM.Items(index).Text.Trim
+                    ElseIf QTYColumnNo > 1 Then
+                        NoOfComps = LVBOM.Items(index).SubItems(QTYColumnNo - 1).Text.Trim
+                    End If
+                Catch ex As InvalidCastException
+                    NoOfComps = 0
+                    AddLogText("Row No. " & index + 1 & " : " & ex.Message)
+                    LVBOM.Items(index).BackColor = Color.Red
+                    boolIsAllSymbolsInserted = False
+                End Try
 
                 For compIndex As Integer = 1 To NoOfComps
                     ' Only the first symbol of the whole run is placed interactively; later rows
@@ -849,6 +859,7 @@ Friend Class fInsertfromBOM
             Else
                 AddLogText("Row No. " & RowNumber + 1 & " : " & resManager.GetString("PartNumber") & " '" & modelCode & "' " & resManager.GetString("DoesNotExistsInTheLibraryOrNoSymboIIsLinkedWithIt"))
             End If
+            CElecData.Dispose()
             Return False
         Else
             ' Several candidate symbols open fSelectSymbol modally; an empty choice returns False
@@ -869,6 +880,7 @@ Friend Class fInsertfromBOM
                         End If
                     Next
                 Else
+                    CElecData.Dispose()
                     Return False
                 End If
 
@@ -885,6 +897,8 @@ Friend Class fInsertfromBOM
             If LibraryID = 0 Then LibraryID = CGen.GetLibraryID("Hydraulic Symbols")
             If LibraryID = 0 Then
                 AddLogText(resManager.GetString("TheSymbolDoesnotExistInYourLibrary"))
+                CGen.Dispose()
+                CElecData.Dispose()
                 Return False
             End If
 
@@ -965,6 +979,8 @@ Friend Class fInsertfromBOM
                 End If
             Else
                 utility = Nothing
+                CGen.Dispose()
+                CElecData.Dispose()
                 AddLogText(resManager.GetString("TheSymbolDoesnotExistInYourLibrary"))
                 Return False
             End If
@@ -1053,16 +1069,18 @@ Friend Class fInsertfromBOM
         Settings = HyDrawCAD2022_Utility.CUtility.ReadData(Core.Application.DocumentManager.MdiActiveDocument)
         LoadPartslistFormats()
         Dim Templates As Formats = Nothing
-        Dim DefaultTmplt As String = oPartsList.Lists("PartsList").DefaultFormat
-        ' Format names are compared after trimming, and the first match is taken.
-        For TemplatesCount As Integer = 0 To oPartsList.Lists("PartsList").Format.Length - 1
-            If oPartsList.Lists("PartsList").Format(TemplatesCount).Name.Trim = DefaultTmplt.Trim Then
-                Templates = oPartsList.Lists("PartsList").Format(TemplatesCount)
-                Exit For
-            End If
-        Next
+        If oPartsList IsNot Nothing AndAlso oPartsList.Lists("PartsList").Format IsNot Nothing Then
+            Dim DefaultTmplt As String = oPartsList.Lists("PartsList").DefaultFormat
+            ' Format names are compared after trimming, and the first match is taken.
+            For TemplatesCount As Integer = 0 To oPartsList.Lists("PartsList").Format.Length - 1
+                If oPartsList.Lists("PartsList").Format(TemplatesCount).Name.Trim = DefaultTmplt.Trim Then
+                    Templates = oPartsList.Lists("PartsList").Format(TemplatesCount)
+                    Exit For
+                End If
+            Next
+        End If
         ' The format's start row and column are applied only when it names a template.
-        If Templates.TemplatePath <> "" Then
+        If Templates IsNot Nothing AndAlso Templates.TemplatePath <> "" Then
             TxtStartingRowNo.Text = Templates.StartRow
             TxtModelCode.Text = Templates.StartColumn
         End If
@@ -1089,9 +1107,12 @@ Friend Class fInsertfromBOM
             Dim SettingFile As String = utility.SearchCriteriaSettingsFile
             Dim R As StreamReader = Nothing
             R = New StreamReader(SettingFile)
-            oSearchCriteria = CType(x.Deserialize(R), SearchCriteria)
-            R.Close()
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Try
+                oSearchCriteria = CType(x.Deserialize(R), SearchCriteria)
+            Finally
+                R.Close()
+            End Try
+        Catch ex As Exception
 
         End Try
         Return oSearchCriteria
@@ -1110,9 +1131,11 @@ Friend Class fInsertfromBOM
         Dim reader As New StreamReader(settingsFile)
         Try
             oPartsList = CType(serializer.Deserialize(reader), ListSettings)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As InvalidOperationException
             MsgBox(resManager.GetString("NoPartsListFormatExistsCreateAPartsListFormatAndTryAgain"), MsgBoxStyle.OkOnly, Nothing)
             Exit Sub
+        Finally
+            reader.Close()
         End Try
 
         ' A null Format array means no formats exist yet, so the user is told to create one first.
