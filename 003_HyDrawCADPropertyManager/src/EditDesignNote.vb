@@ -36,6 +36,7 @@ Public Class EditDesignNote
         Else
             EditNote = False
         End If
+        _frmEditNote.Dispose()
 
     End Function
 
