@@ -333,9 +333,9 @@ Public Class FManageAccessories
             If IsAccessoryAdded Then
                 UpdatedAddedAccessory(oEntity)
             End If
-            ' Linked-file edits exist only in memory until this point. Envelope symbols and
+            ' Linked-file and model-data edits exist only in memory until this point. Envelope symbols and
             ' ordinary symbols are stored through different SymbolProperty methods.
-            If IsLinkedFilesEdited Then
+            If IsLinkedFilesEdited Or IsAccessoryEdited Then
                 If oSymbolProperty.IsEnvelope(oEntity) Then
                     oSymbolProperty.SaveEnvelopeAccessories(oEntity, SelectedComponent.Accessories)
                 Else
@@ -375,7 +375,7 @@ Public Class FManageAccessories
             End If
             HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdateActiveHyDrawSystem(oEntity.ObjectId)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -398,7 +398,7 @@ Public Class FManageAccessories
             End If
             HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdateActiveHyDrawSystem(oEntity.ObjectId)
         Catch ex As Exception
-
+            Throw
 
         End Try
 
@@ -476,7 +476,7 @@ Public Class FManageAccessories
             End If
             HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdateActiveHyDrawSystem(oEntity.ObjectId)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -995,8 +995,11 @@ Public Class FManageAccessories
             If IO.File.Exists(path) Then
                 Dim objStreamReader As IO.StreamReader = Nothing
                 objStreamReader = New IO.StreamReader(path)
-                SearchCriteriaSettings = DirectCast(xmlSerializer.Deserialize(objStreamReader), HyDrawCAD_Settings.SearchCriteria)
-                objStreamReader.Close()
+                Try
+                    SearchCriteriaSettings = DirectCast(xmlSerializer.Deserialize(objStreamReader), HyDrawCAD_Settings.SearchCriteria)
+                Finally
+                    objStreamReader.Close()
+                End Try
             Else
                 SearchCriteriaSettings = Nothing
             End If
