@@ -61,6 +61,7 @@ Partial Class FetchPortFromLibrary
         Me.Cancel_Button.Size = New System.Drawing.Size(75, 25)
         Me.Cancel_Button.TabIndex = 1
         Me.Cancel_Button.Text = "Cancel"
+        Me.Cancel_Button.CausesValidation = False
         '
         'RadReturnLine
         '

@@ -35,7 +35,7 @@ Public Class FetchPortFromLibrary
     ''' </summary>
     Private Shared resManager As VestLocalization.ResManager
     ''' <summary>
-    ''' Gate for PortDataRefresh, and only the property-grid constructor sets it. It also keeps
+    ''' Gate for PortDataRefresh; both constructors set it after InitializeComponent. It also keeps
     ''' CheckedChanged events raised inside InitializeComponent, when RadPressureLine is checked,
     ''' from querying the library before oPort is assigned.
     ''' </summary>
@@ -80,6 +80,7 @@ Public Class FetchPortFromLibrary
         resManager.UpdateFromResourceFile(Me.Controls, Me.Text)
         Me.Text = resManager.GetString("ConfigureExternalPort")
         ' Add any initialization after the InitializeComponent() call.
+        IsIntialize = True
 
     End Sub
 
@@ -99,9 +100,9 @@ Public Class FetchPortFromLibrary
         '----------------
         Dim gr As Graphics = Me.CreateGraphics()
 
-        ' Compares the device DpiX with the scaled value 120 and picks the taller of the two
+        ' Compares the device DpiX with 120 and picks the taller of the two
         ' layouts, 380, when they match; otherwise 300 is used.
-        If gr.DpiX = HyDrawCAD2022_Utility.CUtility.ChangeDimValueAccordingToDPI(120, Me) Then
+        If gr.DpiX = 120 Then
             Me.Height = HyDrawCAD2022_Utility.CUtility.ChangeDimValueAccordingToDPI(380, Me)
         Else
             Me.Height = HyDrawCAD2022_Utility.CUtility.ChangeDimValueAccordingToDPI(300, Me)
@@ -336,8 +337,8 @@ Public Class FetchPortFromLibrary
 
     Private Sub PortDataRefresh(Optional ByVal FromLoad As Boolean = False)
 
-        ' With the entity constructor IsIntialize stays False, so the method returns here and the
-        ' size list is never built.
+        ' Until a constructor sets IsIntialize, the method returns here and the
+        ' size list is not built.
         If IsIntialize = False Then
             Exit Sub
         End If
@@ -578,13 +579,14 @@ Public Class FetchPortFromLibrary
     End Sub
 
     Private Sub TxtFlow_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TxtFlow.Validating
-        ' Empty text refreshes with no flow value. Non-numeric text shows a message and returns
-        ' without setting e.Cancel, so focus still leaves the box and the list is not rebuilt.
+        ' Empty text refreshes with no flow value. Non-numeric text shows a message and sets
+        ' e.Cancel, so focus stays in the box and the list is not rebuilt.
         If TxtFlow.Text = "" Then
 
         Else
             If Not IsNumeric(TxtFlow.Text) Then
                 MsgBox(resManager.GetString("EnterNumericValueForFlow"), MsgBoxStyle.OkOnly, Me.Text)
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -592,13 +594,14 @@ Public Class FetchPortFromLibrary
     End Sub
 
     Private Sub txtPressure_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtPressure.Validating
-        ' Same handling as flow: empty text refreshes, and non-numeric text shows a message and
-        ' skips the refresh without cancelling the focus change.
+        ' Same handling as flow: empty text refreshes, and non-numeric text shows a message,
+        ' cancels the focus change and skips the refresh.
         If txtPressure.Text = "" Then
 
         Else
             If Not IsNumeric(txtPressure.Text) Then
                 MsgBox(resManager.GetString("EnterNumericValueForFlow"), MsgBoxStyle.OkOnly, Me.Text)
+                e.Cancel = True
                 Exit Sub
             End If
         End If
