@@ -104,6 +104,8 @@ Public Class HyDrawPropertyManager
             ' a re-show.
             UpdateVisibilityUserData(True)
 
+            RemoveHandler Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.DocumentDestroyed, AddressOf CloseLibraryExplorerPalette
+            RemoveHandler Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.DocumentBecameCurrent, AddressOf oDocsManager_BecameCurrent
             AddHandler Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.DocumentDestroyed, AddressOf CloseLibraryExplorerPalette
             AddHandler Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.DocumentBecameCurrent, AddressOf oDocsManager_BecameCurrent
 
