@@ -42,7 +42,7 @@ Public Class PaletteSetWithCloseEvent
 
     ''' <summary>
     ''' idleHandled is True while onIdle is subscribed to Application.Idle, so Show and Hide
-    ''' transitions each add or remove that handler at most once. wasRolledUp is the RolledUp
+    ''' transitions each add that handler at most once. wasRolledUp is the RolledUp
     ''' value captured at the moment of showing.
     ''' </summary>
     Private idleHandled As Boolean = False
@@ -60,10 +60,10 @@ Public Class PaletteSetWithCloseEvent
 
             AddHandler Application.Idle, AddressOf onIdle
             'When we are in the show state hook the Idle event
-        ElseIf Me.idleHandled And e.NewState = Autodesk.AutoCAD.Windows.StateEventIndex.Hide Then
-            'When we become hidden we can unhook the Idle event
-            Me.idleHandled = False
-            RemoveHandler Application.Idle, AddressOf onIdle
+        ElseIf Not Me.idleHandled And e.NewState = Autodesk.AutoCAD.Windows.StateEventIndex.Hide Then
+            'When we become hidden we hook the Idle event so the hidden state is seen
+            Me.idleHandled = True
+            AddHandler Application.Idle, AddressOf onIdle
         End If
     End Sub
     'Here we can respond to the first Idle event while in the show
