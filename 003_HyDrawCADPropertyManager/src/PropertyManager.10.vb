@@ -268,15 +268,17 @@ Partial Public Class PropertyManager
                     Dim lApplicationTypeID As Int32
                     Dim ocompType As String = oSymbolProperty.GetComponentType(oObjectEntity)
                     lApplicationTypeID = oSymbolProperty.GetApplicationTypeID(oObjectEntity)
-                    ' Visibility comes from the grid's selected object. Any selection that is not
-                    ' a Component is treated as a Port.
+                    ' Visibility comes from the grid's selected object when it is a Component or
+                    ' a Port, otherwise from the changed object itself.
                     Dim isVisible As Boolean = False
                     If TypeOf HyDrawPropertyGrid.SelectedObject Is HyDrawSystem.Component Then
                         Dim oComp As HyDrawSystem.Component = HyDrawPropertyGrid.SelectedObject
                         isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
-                    Else
+                    ElseIf TypeOf HyDrawPropertyGrid.SelectedObject Is HyDrawSystem.Port Then
                         Dim oComp As HyDrawSystem.Port = HyDrawPropertyGrid.SelectedObject
                         isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
+                    Else
+                        isVisible = e.ObjectChanged.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
                     End If
                     ' New display text is created with the size and offset computed above and an
                     ' empty text string.
