@@ -60,10 +60,9 @@ Partial Public Class PropertyManager
                     Dim msbtr As DatabaseServices.BlockTableRecord = mytransaction.GetObject(objblk(DatabaseServices.BlockTableRecord.ModelSpace), DatabaseServices.OpenMode.ForRead)
 
                     For Each ObjId As DatabaseServices.ObjectId In msbtr
-                        ' Each entity is opened for write. If any GetObject call throws, the Catch
-                        ' aborts the whole transaction and stops the loop, so the entities after
-                        ' it stay highlighted.
-                        Dim entity As DatabaseServices.Entity = mytransaction.GetObject(ObjId, DatabaseServices.OpenMode.ForWrite)
+                        ' Each entity is opened for write, even on a locked layer, so it can be
+                        ' unhighlighted.
+                        Dim entity As DatabaseServices.Entity = mytransaction.GetObject(ObjId, DatabaseServices.OpenMode.ForWrite, False, True)
                         entity.Unhighlight()
                     Next
                     mytransaction.Commit()
@@ -191,6 +190,7 @@ Partial Public Class PropertyManager
                 HyDrawPropertyGridSystem.SelectedObject = obj
 
             End If
+            SelAccDlg.Dispose()
             DrgSetting = Nothing
         End If
     End Sub
@@ -252,6 +252,7 @@ Partial Public Class PropertyManager
 
                     End If
                 End If
+                flinkcaddoc.Dispose()
                 oSymbolProperty.SavelinkedData(ent, obj.LinkedData)
 
                 HyDrawPropertyGrid.SelectedObject = obj
@@ -304,6 +305,7 @@ Partial Public Class PropertyManager
 
                     End If
                 End If
+                frmFLink.Dispose()
 
                 ' The save runs even after a cancelled dialog. Unlike the CAD-file handler, this
                 ' one then refreshes the active system from the entity's ObjectId.
