@@ -149,7 +149,7 @@ Partial Public Class PropertyManager
 						' gives _OPEN and then _PLUGGED. The first custom-folder file whose
 						' upper-cased path contains that text wins.
 						Dim ind As Integer = SymbolName.LastIndexOf("_")
-						Dim newSymName As String = SymbolName.Substring(ind)
+						Dim newSymName As String = SymbolName.Substring(Math.Max(ind, 0))
 						newSymName = newSymName.Replace("OPEN", "PLUGGED")
 
 						Dim fls() As String = System.IO.Directory.GetFiles(externalPath + custompath)
@@ -169,7 +169,7 @@ Partial Public Class PropertyManager
 						ExternalSymbolOutsideName = externalPath + dpath + SymbolName + ".dwg"
 					ElseIf SymbolName.ToUpperInvariant.Contains("PLUGGED") Then
 						Dim ind As Integer = SymbolName.LastIndexOf("_")
-						Dim newSymName As String = SymbolName.Substring(ind)
+						Dim newSymName As String = SymbolName.Substring(Math.Max(ind, 0))
 						newSymName = newSymName.Replace("PLUGGED", "OPEN")
 						Dim fls() As String = System.IO.Directory.GetFiles(externalPath + custompath)
 						For Each path As String In fls
@@ -223,13 +223,13 @@ Partial Public Class PropertyManager
 
 					' The port drawing is read into a side database, merged into the document
 					' by Insert, and then disposed.
-					Dim newPortDatabase As New Database(False, True)
+					Using newPortDatabase As New Database(False, True)
 
 					newPortDatabase.ReadDwgFile(NewExternalPortSymbolName, FileShare.Read, True, "")
 
 					Dim insertedBlockId As ObjectId = oDocument.Database.Insert(String.Empty, newPortDatabase, True)
 
-					newPortDatabase.Dispose()
+					End Using
 
 					Dim oInsertSy As New CInsertSymbol
 					' The midpoint of oldPosition becomes the insertion point; for example,
@@ -283,7 +283,9 @@ Partial Public Class PropertyManager
 
 						alignmentStatus = CInt(rbArray(2).Value)
 
+						newPortBlkRef.UpgradeOpen()
 						newPortBlkRef.XData = prop_rb
+						newPortBlkRef.DowngradeOpen()
 
 						Dim rotationAngle As Double = 0
 
@@ -314,6 +316,7 @@ Partial Public Class PropertyManager
 					HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdatePartListTableForReplace(OldSymbolId.Handle.Value.ToString, NewPortID.Handle.Value.ToString, "VESTHyDrawPortsList")
 					acTrans.Commit()
 				Catch ex As Exception
+					NewPortID = New ObjectId
 					acTrans.Abort()
 				End Try
 
