@@ -218,6 +218,7 @@ Partial Public Class PropertyManager
                 Dim nRes As PromptSelectionResult
                 Dim oSelectionSet As SelectionSet
 
+                oHydrwSystem.Accessories.RemoveAll()
                 .ReadSystemAccessory(oHydrwSystem)
 
                 ' The filter matches on the two registered application names in the entities'
