@@ -140,8 +140,8 @@ Partial Public Class PropertyManager
                 ' False.
                 If DrgSetting.DisplayItemIDAsNo1 = True Then
                     If strItemIDSeed.EndsWith(strIDSeparator & "1") Then
-                        If strItemIDSeed.Length > 2 Then
-                            Dim strTempIDSeed As String = strItemIDSeed.Remove(strItemIDSeed.Length - 2)
+                        If strItemIDSeed.Length > strIDSeparator.Length + 1 Then
+                            Dim strTempIDSeed As String = strItemIDSeed.Remove(strItemIDSeed.Length - (strIDSeparator.Length + 1))
                             strItemIDSeed = strTempIDSeed
                             IsMainComponentIDAddedWith1orA = True
                         Else
