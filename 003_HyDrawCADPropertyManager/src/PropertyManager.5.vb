@@ -80,6 +80,7 @@ Partial Public Class PropertyManager
                     ' ShowModalDialog blocks until the sizing dialog closes, so the reassignment
                     ' below sees any changes it made.
                     Call Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(lfrmconnectionlinesize)
+                    lfrmconnectionlinesize.Dispose()
                     lfrmconnectionlinesize = Nothing
                 End With
 
@@ -112,6 +113,7 @@ Partial Public Class PropertyManager
                 EditPortConnData.SetResourceManager(resManager)
                 Dim lfrmEditPortConnData As New EditPortConnData(lobjCn, lentity, DrgSetting.DrawingUnit)
                 Call Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(lfrmEditPortConnData)
+                lfrmEditPortConnData.Dispose()
                 lfrmEditPortConnData = Nothing
             End If
             ' Runs for every non-null selection, whether or not the port dialog was shown.
@@ -200,7 +202,7 @@ Partial Public Class PropertyManager
 
             Else
                 FExcludeAccessories.SetResourceManager(resManager)
-                Dim lfrm As New FExcludeAccessories(DrgSetting)
+                Using lfrm As New FExcludeAccessories(DrgSetting)
 
                 ' The settings are saved on both outcomes, so whatever the dialog changed in
                 ' DrgSetting is kept.
@@ -212,6 +214,7 @@ Partial Public Class PropertyManager
                     CUtility.SaveData(DrgSetting, oDocument)
                     Return False
                 End If
+                End Using
 
 
             End If
