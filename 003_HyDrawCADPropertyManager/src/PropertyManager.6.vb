@@ -201,9 +201,9 @@ Partial Public Class PropertyManager
                         End If
 
                         ' Uses the same merge rules as the adapter branch: overwrite or append,
-                        ' skip ModelCodeID, append nothing when modeldata is empty.
+                        ' skip ModelCodeID. Selected data is still merged when modeldata is empty.
                         For Each oModelispec As PropertySpec In mk
-                            For i As Integer = 0 To SelectedComp.modeldata.count - 1
+                            For i As Integer = 0 To Math.Max(SelectedComp.modeldata.count - 1, 0)
                                 If SelectedComp.modeldata.PropertyExists(oModelispec.InternalName) = False Then
                                     If oModelispec.InternalName.ToUpperInvariant <> "MODELCODEID" Then
                                         oModelispec.SortKey = SelectedComp.modeldata.count
@@ -328,6 +328,7 @@ Partial Public Class PropertyManager
                 ' The dialog is modal and gets the property grid along with the port, so any grid
                 ' refresh for ports happens inside it.
                 AcadApp.ShowModalDialog(portlibrary)
+                portlibrary.Dispose()
                 portlibrary = Nothing
 
 
