@@ -113,8 +113,10 @@ Partial Public Class PropertyManager
                     ' Nothing was modified, so committing only ends the read transaction.
                     acTrans.Commit()
                 Catch ex As Exception
-                    ' Any failure during the scan is swallowed; blocks matched before the error
-                    ' stay assigned and are still used below.
+                    ' Any failure during the scan discards blocks matched before the error, so
+                    ' the check below reports that no pump and motor pair was found.
+                    PumpBlkref = Nothing
+                    MotorBlkref = Nothing
                     acTrans.Abort()
                 End Try
             End Using
