@@ -227,14 +227,17 @@ Partial Public Class PropertyManager
                             End If
                         End If
                     Else
-                        ' For plain symbols only the show case does anything here: an existing
-                        ' text is toggled, or a missing one is added. When hiding, only the
-                        ' balloon deletion below applies.
+                        ' For plain symbols an existing text is toggled. A missing one is added
+                        ' only when showing.
                         If CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1 Then
                             If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName & index1) Then
                                 oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
                             Else
                                 oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName & index1, e.PropertyChanged.InternalName & index1, e.ObjectChanged.Accessories.Item(index1).ItemID.Value, FontSize, True, 0.25)
+                            End If
+                        Else
+                            If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName & index1) Then
+                                oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
                             End If
                         End If
                     End If
@@ -249,13 +252,13 @@ Partial Public Class PropertyManager
             ElseIf e.PropertyChanged.InternalName = "ItemID" Then
             ElseIf e.PropertyChanged.InternalName = "FerruleNumber" Then
                 ' The ferrule text is toggled if it exists. Otherwise it is created from the
-                ' symbol's FerruleID value, whatever Visible is.
+                ' symbol's FerruleID value, shown or hidden as Visible asks.
                 If oSymbolProperty.DisplayTextExist(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName) Then
                     oSymbolProperty.ShowHideDisplayText(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
                 Else
                     Dim difference As String = String.Empty
                     difference = e.ObjectChanged.Symbol.FerruleID.Value
-                    oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName, e.PropertyChanged.InternalName, difference, FontSize, True, 0.2)
+                    oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName, e.PropertyChanged.InternalName, difference, FontSize, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1, 0.2)
                 End If
             Else
 
@@ -307,11 +310,11 @@ Partial Public Class PropertyManager
                         oSymbolProperty.ShowHideDisplayText(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
                     Else
                         ' With no text yet, AddDisplayProperties builds one from the entity's
-                        ' component type and application type ID, with an empty value string. It
-                        ' passes True for the text whatever Visible is.
+                        ' component type and application type ID, with an empty value string. The
+                        ' text is shown or hidden as Visible asks.
                         Dim ComponentType As String = oSymbolProperty.GetComponentType(ent)
                         Dim ApplicationID As Integer = oSymbolProperty.GetApplicationTypeID(ent)
-                        oSymbolProperty.AddDisplayProperties(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, ApplicationID, ComponentType, FontSize, FixedWidth, True, difference, False, False, False)
+                        oSymbolProperty.AddDisplayProperties(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, ApplicationID, ComponentType, FontSize, FixedWidth, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1, difference, False, False, False)
                     End If
                 End If
 
