@@ -81,8 +81,8 @@ Module PublicModule
                     ' ShapeID is a handle string for the parent symbol. GetEntityFromHandle
                     ' converts it with CLng, and a failure there ends this method through the
                     ' outer Catch.
-                    Dim strShapeID As String = SelectedComp.Symbol.ShapeID
-                    Dim oBlockEntity As Entity = GetEntityFromHandle(strShapeID, oDocument)
+                    Dim strShapeID As String = If(SelectedComp IsNot Nothing, SelectedComp.Symbol.ShapeID, String.Empty)
+                    Dim oBlockEntity As Entity = If(SelectedComp IsNot Nothing, GetEntityFromHandle(strShapeID, oDocument), Nothing)
                     Dim strItemID As String
                     Dim blnSubSymbolExisted As Boolean = False
                     If SelectedComp IsNot Nothing Then
@@ -106,8 +106,8 @@ Module PublicModule
                     ' such as "-1" instead gets the separator and "A" appended.
                     If DrgSetting.DisplayItemIDAsNo1 = True Then
                         If strItemID.EndsWith(strSeparator & "1") Then
-                            If strItemID.Length > 2 Then
-                                strNewTag = strItemID.Remove(strItemID.Length - 2)
+                            If strItemID.Length > strSeparator.Length + 1 Then
+                                strNewTag = strItemID.Remove(strItemID.Length - (strSeparator.Length + 1))
                                 strItemID = strNewTag
                                 blnSubSymbolExisted = True
                             Else
@@ -166,12 +166,11 @@ Module PublicModule
                                             strLastChar = strPreviousTagID.Substring(strItemID.Length, 2)
                                         Else
                                             If strPreviousTagID.Contains(strSeparator) Then
-                                                ' The HyDrawCAD style takes the text from the last
-                                                ' separator onward, including the separator itself,
-                                                ' so the check below always sends it to the
-                                                ' single-character split.
+                                                ' The HyDrawCAD style takes the text after the last
+                                                ' separator, so a numeric suffix such as "10" is
+                                                ' kept whole.
                                                 If oSettings.NamingStyle = HyDrawCAD2022_Utility.Settings.EnumNamingStyle.HyDrawCAD Then
-                                                    strLastChar = strPreviousTagID.Substring(strPreviousTagID.LastIndexOf(strSeparator))
+                                                    strLastChar = strPreviousTagID.Substring(strPreviousTagID.LastIndexOf(strSeparator) + 1)
                                                 Else
                                                     ' Other styles take two characters after the first
                                                     ' separator, which only succeeds for two-character
