@@ -99,7 +99,7 @@ Public Class SelectCavity
             End If
 
         Catch ex As Exception
-
+            Windows.Forms.MessageBox.Show(ex.Message, Me.Text, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
         End Try
 
     End Sub
