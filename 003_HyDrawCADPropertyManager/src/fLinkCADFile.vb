@@ -226,6 +226,11 @@ Public Class fLinkCADFile
         foldername = DGVSearchResults.Rows(e.RowIndex).Cells("FolderName").Value
         folderpath = DGVSearchResults.Rows(e.RowIndex).Cells("FolderPath").Value
         Image1.Image = Nothing
+        If Image1.BackgroundImage IsNot Nothing Then
+            Dim oldImage As Image = Image1.BackgroundImage
+            Image1.BackgroundImage = Nothing
+            oldImage.Dispose()
+        End If
 
         If filename = String.Empty Then
             Exit Sub
@@ -283,8 +288,8 @@ Public Class fLinkCADFile
 
     Private Sub ShowPreviewWinAPI(ByVal strFileName As String, ByRef oPictureBox As PictureBox)
 
+        Dim pictureImage As WinApi.ShellFile = Nothing
         Try
-            Dim pictureImage As WinApi.ShellFile
             Dim bmpNew As Bitmap
 
             pictureImage = WinApi.ShellFile.FromFilePath(strFileName)
@@ -292,7 +297,9 @@ Public Class fLinkCADFile
             ' The pixel at (2,2) is taken as the background colour and made transparent, so the
             ' thumbnail blends into the box.
             bmpNew.MakeTransparent(bmpNew.GetPixel(2, 2))
+            Dim oldBackground As Image = oPictureBox.BackgroundImage
             oPictureBox.BackgroundImage = bmpNew
+            If oldBackground IsNot Nothing Then oldBackground.Dispose()
             oPictureBox.BackgroundImageLayout = ImageLayout.Zoom
             oPictureBox.Refresh()
             bmpNew = Nothing
@@ -304,6 +311,8 @@ Public Class fLinkCADFile
             ' Unlike the Inventor path, a shell thumbnail failure is reported to the user in a
             ' message box.
             MsgBox(ex.Message)
+        Finally
+            If pictureImage IsNot Nothing Then pictureImage.Dispose()
         End Try
 
     End Sub
