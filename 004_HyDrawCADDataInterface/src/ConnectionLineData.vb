@@ -61,10 +61,12 @@ Public Class ConnectionLineData
                         Catch ex As Exception
                         Finally
                             ' Close is called only in the Created or Opened state. Calling Close
-                            ' on a faulted WCF channel throws, so a faulted client is just dropped
-                            ' when the reference is cleared below.
+                            ' on a faulted WCF channel throws, so a client in any other state is
+                            ' aborted before the reference is cleared below.
                             If clientHyDraw32BitDataService.State = CommunicationState.Created Or clientHyDraw32BitDataService.State = CommunicationState.Opened Then
                                 clientHyDraw32BitDataService.Close()
+                            Else
+                                clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
 
@@ -136,6 +138,10 @@ Public Class ConnectionLineData
                 clientHyDraw32BitDataService.OpenConnection_ConnectionLineData(oCUtil.DataPath.ToString)
 
             Catch ex As Exception
+                If Not clientHyDraw32BitDataService Is Nothing Then
+                    clientHyDraw32BitDataService.Abort()
+                    clientHyDraw32BitDataService = Nothing
+                End If
                 ' Exception types are matched by simple name, as strings. A protocol or endpoint
                 ' failure shows the restart-service message and any other error shows its text. In
                 ' both cases the constructor still completes, and
@@ -209,6 +215,9 @@ Public Class ConnectionLineData
             ' The error is shown, but the method still goes on to build a fresh client below, so
             ' the caller still gets a client back.
             MsgBox(oResManager.GetString("Error") + ex.Message, MsgBoxStyle.OkOnly)
+            If Not clientHyDraw32BitDataService Is Nothing Then
+                clientHyDraw32BitDataService.Abort()
+            End If
 
         End Try
 
@@ -227,6 +236,7 @@ Public Class ConnectionLineData
             oCUtil = Nothing
 
         Catch ex As Exception
+            If Not clientHyDraw32BitDataService Is Nothing Then clientHyDraw32BitDataService.Abort()
 
             ' Same name-based matching as the constructor, but this path uses "ConnectionData" as
             ' the caption key.
