@@ -61,10 +61,12 @@ Public Class ExternalPortData : Implements IDisposable
                             End Try
                         Finally
                             ' Close is tried only in the Created or Opened state, because closing
-                            ' a faulted WCF channel throws; a client in any other state is just
-                            ' dropped by clearing the field below.
+                            ' a faulted WCF channel throws; a client in any other state is
+                            ' aborted before the field is cleared below.
                             If clientHyDraw32BitDataService.State = CommunicationState.Created Or clientHyDraw32BitDataService.State = CommunicationState.Opened Then
                                 clientHyDraw32BitDataService.Close()
+                            Else
+                                clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
                     End If
@@ -98,13 +100,17 @@ Public Class ExternalPortData : Implements IDisposable
         Dim oCAdUtil As New CUtility
         If MDataInterface.UseWCFService() Then
             clientHyDraw32BitDataService = HyDrawDataServiceClientConfigurator.GetConfiguredClient32BitService()
-            ' Connection errors are not rethrown: the user sees a message, the client keeps
-            ' whatever state it reached, and returnClientHyDraw32BitDataService rebuilds it on the
+            ' Connection errors are not rethrown: the user sees a message, the client is
+            ' aborted and dropped, and returnClientHyDraw32BitDataService rebuilds it on the
             ' next call.
             Try
                 clientHyDraw32BitDataService.Open()
                 clientHyDraw32BitDataService.OpenConnection_ExternalPortData(oCAdUtil.DataPath.ToString())
             Catch ex As Exception
+                If Not clientHyDraw32BitDataService Is Nothing Then
+                    clientHyDraw32BitDataService.Abort()
+                    clientHyDraw32BitDataService = Nothing
+                End If
 
                 ' Matches on the type name alone, so ProtocolException and
                 ' EndpointNotFoundException get the restart-the-service message; any other error
@@ -153,9 +159,10 @@ Public Class ExternalPortData : Implements IDisposable
                 End If
             End If
         Catch ex As Exception
-            ' An error while inspecting or opening the current client only shows a message;
-            ' control falls through to build a fresh client below.
+            ' An error while inspecting or opening the current client shows a message and aborts
+            ' the client; control falls through to build a fresh client below.
             MsgBox(Me.oResManager.GetString("Error") & ex.Message)
+            If Not clientHyDraw32BitDataService Is Nothing Then clientHyDraw32BitDataService.Abort()
         End Try
         ' Reached by every path that did not return above, so whatever client was held is
         ' discarded here.
@@ -170,6 +177,7 @@ Public Class ExternalPortData : Implements IDisposable
             clientHyDraw32BitDataService.OpenConnection_ExternalPortData(oCAdUtil.DataPath.ToString())
             oCAdUtil = Nothing
         Catch ex As Exception
+            If Not clientHyDraw32BitDataService Is Nothing Then clientHyDraw32BitDataService.Abort()
 
             If ex.GetType.Name = "ProtocolException" Or ex.GetType.Name = "EndpointNotFoundException" Then
                 MsgBox(Me.oResManager.GetString("ErrorInConnectingToWindowsServiceHyDraw32BitDataServicePleaseRestartService"), 0, Me.msgCaption)
@@ -326,7 +334,7 @@ Public Class ExternalPortData : Implements IDisposable
                     Next
                     ' Answering No here leaves the Try block without a Return, so the function
                     ' ends with the Boolean default, False.
-                    If clientHyDraw32BitDataService.IsPortExists(portType) Then
+                    If Me.returnClientHyDraw32BitDataService.IsPortExists(portType) Then
                         If MsgBox(Me.oResManager.GetString("PortSizeAlreadyExistsWantToOverwrite"), MsgBoxStyle.YesNo, Me.msgCaption) = MsgBoxResult.Yes Then
                             ' The write goes through returnClientHyDraw32BitDataService, which
                             ' opens or replaces the client if it is no longer open.
