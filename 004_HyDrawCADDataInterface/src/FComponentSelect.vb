@@ -244,9 +244,12 @@ Public Class FComponentSelect
             Dim sFileName As String = oUtil.SearchCriteriaSettingsFile
 
             Dim ReadFromFile As System.IO.StreamReader = Nothing
-            ReadFromFile = New System.IO.StreamReader(sFileName)
-            SearchCriteriaSettings = CType(xmlSearchCriteriaDeseriltralization.Deserialize(ReadFromFile), HyDrawCAD_Settings.SearchCriteria)
-            ReadFromFile.Close()
+            Try
+                ReadFromFile = New System.IO.StreamReader(sFileName)
+                SearchCriteriaSettings = CType(xmlSearchCriteriaDeseriltralization.Deserialize(ReadFromFile), HyDrawCAD_Settings.SearchCriteria)
+            Finally
+                If ReadFromFile IsNot Nothing Then ReadFromFile.Close()
+            End Try
         Catch ex As Exception
 
         End Try
@@ -310,7 +313,7 @@ Public Class FComponentSelect
                     End If
                 Next
                 PopulatedPropertyCount = j - 1
-                If j = 0 Then
+                If PopulatedPropertyCount = 0 Then
                     PanelFirstSearchProperty.Visible = False
                 Else
                     PanelFirstSearchProperty.Visible = True
@@ -528,7 +531,7 @@ Public Class FComponentSelect
                 End If
             Next
             If Flag Then
-                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(0).IsChecked = False And ComManufacturer.Items.Count > 1 Then
+                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(0).IsChecked = False And ComManufacturer.Items.Count > 1 And ComManufacturer.Items.Contains(resManager.GetString("All")) = False Then
                     ComManufacturer.Items.Insert(0, resManager.GetString("All"))
                 End If
                 ComManufacturer.SetItemChecked(0, True)
@@ -550,7 +553,8 @@ Public Class FComponentSelect
     ''' <summary>
     ''' Loads the online manufacturer settings from the local settings folder, or uses empty
     ''' settings when the file is absent. Flag is worked out before the file is deserialized. A
-    ''' failed deserialize is swallowed and leaves the previous settings in place.
+    ''' failed deserialize is swallowed and leaves the previous settings in place, or empty
+    ''' settings with Flag False when there were none.
     ''' </summary>
     Private Function GetOnlineManufacturer() As Boolean
         Dim oCUtility As New HyDrawCAD2022_Utility.CUtility
@@ -561,13 +565,20 @@ Public Class FComponentSelect
             If System.IO.File.Exists(filePath) Then
                 Dim DataAccessSettingsSer As New System.Xml.Serialization.XmlSerializer(GetType(ManufacturersSettings))
                 Dim ReadFromFile As System.IO.StreamReader = Nothing
-                ReadFromFile = New System.IO.StreamReader(filePath)
-                mvarVESTOnlineDataSettings = CType(DataAccessSettingsSer.Deserialize(ReadFromFile), ManufacturersSettings)
-                ReadFromFile.Close()
+                Try
+                    ReadFromFile = New System.IO.StreamReader(filePath)
+                    mvarVESTOnlineDataSettings = CType(DataAccessSettingsSer.Deserialize(ReadFromFile), ManufacturersSettings)
+                Finally
+                    If ReadFromFile IsNot Nothing Then ReadFromFile.Close()
+                End Try
             Else
                 mvarVESTOnlineDataSettings = New ManufacturersSettings()
             End If
         Catch ex As Exception
+            If mvarVESTOnlineDataSettings Is Nothing Then
+                mvarVESTOnlineDataSettings = New ManufacturersSettings()
+                Flag = False
+            End If
         End Try
         Return Flag
     End Function
@@ -917,17 +928,17 @@ Public Class FComponentSelect
             Dim Row As Int32
             ' Each row gets a catalog icon, with its datasheet path in the cell Tag, and an oDict
             ' entry under its ModelCode. The DataBindingComplete and Sorted handlers use oDict to
-            ' reapply the icons after the row order changes. Add throws on a repeated model code,
-            ' and the catch then ends the loop, leaving later rows without icons.
+            ' reapply the icons after the row order changes. A repeated model code keeps the
+            ' entry of its last row.
             For Row = 0 To tempTable.Rows.Count - 1
                 If tempTable.Rows(Row).Item("DataSheet").ToString() <> String.Empty Then
                     DGVModelProperties.Rows(Row).Cells(0).Value = My.Resources.Catalog_Alternate
                     DGVModelProperties.Rows(Row).Cells(0).Tag = tempTable.Rows(Row).Item("DataSheet").ToString()
-                    Me.oDict.Add(tempTable.Rows(Row).Item("ModelCode").ToString(), tempTable.Rows(Row).Item("DataSheet").ToString)
+                    Me.oDict(tempTable.Rows(Row).Item("ModelCode").ToString()) = tempTable.Rows(Row).Item("DataSheet").ToString
                 Else
                     DGVModelProperties.Rows(Row).Cells(0).Value = My.Resources.Catalog
                     DGVModelProperties.Rows(Row).Cells(0).Tag = String.Empty
-                    Me.oDict.Add(tempTable.Rows(Row).Item("ModelCode").ToString(), String.Empty)
+                    Me.oDict(tempTable.Rows(Row).Item("ModelCode").ToString()) = String.Empty
                 End If
             Next
             Dim ColCount As Int32
@@ -937,6 +948,7 @@ Public Class FComponentSelect
                 If tempTable.Columns(ColCount).DataType Is System.Type.GetType("System.Boolean") Then
                     DGVModelProperties.Columns(ColCount + 1).ValueType = System.Type.GetType("System.String")
                     For h As Integer = 0 To tempTable.Rows.Count - 1
+                        If tempTable.Rows(h).IsNull(ColCount) Then Continue For
                         If CBool((tempTable.Rows(h).Item(ColCount).ToString().Trim)) Then
                             DGVModelProperties.Rows(h).Cells(ColCount + 1).Value = "Yes"
                         Else
@@ -1264,7 +1276,9 @@ Public Class FComponentSelect
         If ownerForm.RadAdd.Checked Then AddAcc = True Else AddAcc = False
         DataSheet = ownerForm.SelectModelDataSheet
         OnLineData = ownerForm.rbVESTOnlineData.Checked
-        Return ownerForm.oCompdata
+        Dim locCompdata As HyDrawSystem.ModelData = ownerForm.oCompdata
+        ownerForm.Dispose()
+        Return locCompdata
     End Function
 
     ''' <summary>
@@ -1700,7 +1714,7 @@ Public Class FComponentSelect
             Me.Cursor = Cursors.WaitCursor
             Dim ofrmManufacturers As New ManufacturerNames(HyDrawLicenceSerialNo, IsUserOnlineData)
             ofrmManufacturers.ShowSettingsOption()
-            ofrmManufacturers = Nothing
+            ofrmManufacturers.Dispose()
         Catch ex As Exception
         Finally
             Me.Cursor = Cursors.Default
