@@ -283,6 +283,7 @@ Public Class FLinkedAccessories
     ''' </summary>
     Public Function SelectLinkedAccessories(ByRef Accesories As Accessories, ByVal ModelCode As String, ByVal applicationType As String, ByVal UnitType As EnumUnitType, ByVal oFetchAccessory As Boolean) As String
         Dim oLinkedAccessoryFrm As New FLinkedAccessories
+        Try
         oLinkedAccessoryFrm.drawingCalled = True
         Dim docDg As New HyDrawGenData
         oLinkedAccessoryFrm.appID = docDg.GetApplicationID(applicationType)
@@ -391,6 +392,9 @@ Public Class FLinkedAccessories
             End If
             Return "Cancel"
         End If
+        Finally
+            oLinkedAccessoryFrm.Dispose()
+        End Try
     End Function
 
     Private Sub ButSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButSave.Click
