@@ -49,6 +49,10 @@ Public Class GeometryData
                 clientHyDraw32BitDataService.Open()
                 clientHyDraw32BitDataService.OpenConnection_GeometryData(oUtility.DataPath.ToString)
             Catch ex As System.Exception
+                If Not clientHyDraw32BitDataService Is Nothing Then
+                    clientHyDraw32BitDataService.Abort()
+                    clientHyDraw32BitDataService = Nothing
+                End If
                 ' Matching by type name sends both a WCF protocol failure and an unreachable
                 ' endpoint to the restart-service message; every other exception shows its own
                 ' text after the localized error prefix.
@@ -82,10 +86,12 @@ Public Class GeometryData
                             MsgBox("Error Dispose Geometry")
                         Finally
                             ' Close is called only in Created or Opened, because closing a
-                            ' faulted channel throws; any other client is simply dropped when
+                            ' faulted channel throws; any other client is aborted before
                             ' the field is cleared below.
                             If clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Created Or clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Opened Then
                                 clientHyDraw32BitDataService.Close()
+                            Else
+                                clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
                     End If
@@ -128,6 +134,7 @@ Public Class GeometryData
             End If
         Catch ex As System.Exception
             MsgBox(oResManager.GetString("Error") + ex.Message)
+            If Not clientHyDraw32BitDataService Is Nothing Then clientHyDraw32BitDataService.Abort()
         End Try
 
         ' Reached for every case other than a working Opened or Created client, including
@@ -142,6 +149,9 @@ Public Class GeometryData
             clientHyDraw32BitDataService.OpenConnection_GeometryData(oUtility.DataPath.ToString)
             oUtility = Nothing
         Catch ex As System.Exception
+            If Not clientHyDraw32BitDataService Is Nothing Then
+                clientHyDraw32BitDataService.Abort()
+            End If
             If ex.GetType.Name = "ProtocolException" Or ex.GetType.Name = "EndpointNotFoundException" Then
                 MsgBox(oResManager.GetString("ErrorInConnectingToWindowsServiceHyDraw32BitDataServicePleaseRestartService"), MsgBoxStyle.OkOnly, msgCaption)
             Else
