@@ -412,7 +412,7 @@ Module MDataInterface
 
                         ' If the FPT unit already equals the target unit, nothing in this column
                         ' changes.
-                        If Not oCurrentUnitID = oUnitID Then
+                        If oCurrentUnitRows.Length > 0 AndAlso oCurrentUnitValueRows.Length > 0 AndAlso Not oCurrentUnitID = oUnitID Then
 
                             Dim oUnitPrecision As Integer = CInt(oCurrentUnitValueRows(0)("UnitPrecision"))
 
@@ -430,13 +430,12 @@ Module MDataInterface
                             For x = 0 To oTempTable.Rows.Count - 1
                                 If Not oTempTable.Rows(x).Item(oProp).ToString = String.Empty Then
                                     If Double.TryParse(oTempTable.Rows(x).Item(oProp).ToString, oValue) Then
-                                        ' The factor is looked up before the temperature test, so
-                                        ' a conversion row for the pair must exist even for
-                                        ' temperature, where the factor is not used.
-                                        oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
+                                        ' The factor is looked up only for non-temperature
+                                        ' categories, where it is used.
                                         If oUnitName = "Temperature" Then
                                             oTempTable.Rows(x).Item(oProp) = GetConversionFactorForTemparature(oTempTable.Rows(x).Item(oProp).ToString, oUnitNameCurrent, oCurrentUnitValue, oUnitPrecision)
                                         Else
+                                            oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
                                             oTempTable.Rows(x).Item(oProp) = GetConvertedValue(oTempTable.Rows(x).Item(oProp).ToString, oFactor, oUnitPrecision)
                                         End If
 
@@ -585,11 +584,11 @@ Module MDataInterface
                                 If Double.TryParse(oTempTable.Rows(x).Item(oProp).ToString, oValue) Then
 
                                     ' As in the FPT method, a factor row is required for the pair
-                                    ' even when the temperature branch ignores it.
-                                    oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
+                                    ' only outside the temperature branch.
                                     If oUnitName = "Temperature" Then
                                         oTempTable.Rows(x).Item(oProp) = GetConversionFactorForTemparature(oTempTable.Rows(x).Item(oProp).ToString, oUnitNameCurrent, oCurrentUnitValue, oUnitPrecision)
                                     Else
+                                        oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
                                         oTempTable.Rows(x).Item(oProp) = GetConvertedValue(oTempTable.Rows(x).Item(oProp).ToString, oFactor, oUnitPrecision)
                                     End If
 
@@ -731,11 +730,11 @@ Module MDataInterface
                             If Not oTempTable.Rows(x).Item(oProp).ToString = String.Empty Then
                                 If Double.TryParse(oTempTable.Rows(x).Item(oProp).ToString, oValue) Then
                                     ' A conversion row is needed for every source/target pair,
-                                    ' including temperature.
-                                    oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
+                                    ' except temperature.
                                     If oUnitName = "Temperature" Then
                                         oTempTable.Rows(x).Item(oProp) = GetConversionFactorForTemparature(oTempTable.Rows(x).Item(oProp).ToString, oUnitNameCurrent, oCurrentUnitValue, oUnitPrecision)
                                     Else
+                                        oFactor = GetUnitConversionFactor(oCurrentUnitID, oUnitID, oUnitConversion)
                                         oTempTable.Rows(x).Item(oProp) = GetConvertedValue(oTempTable.Rows(x).Item(oProp).ToString, oFactor, oUnitPrecision)
                                     End If
                                 End If
@@ -1039,7 +1038,7 @@ Module MDataInterface
             ' A comma decimal separator becomes a point before parsing, so "12,5" is read as 12.5.
             oValue = oValue.Replace(",", ".") ''Fix for issue ID : 4580
             ' Example: 12.5 × 25.4 = 317.5.
-            oResultValue = CDbl(oValue) * ConversionFactor
+            oResultValue = Double.Parse(oValue, System.Globalization.CultureInfo.InvariantCulture) * ConversionFactor
             ' At precision 2, 317.5 stays 317.5. The next step then rounds it to 318 because it is
             ' at least 100.
             oResultValue = Math.Round(oResultValue, UnitPrecision)
