@@ -50,11 +50,13 @@ Public Class ManufacturerNames
 
         Cursor = Cursors.WaitCursor
         Try
-            ' A failing service call is swallowed, leaving the empty table created above, so the
-            ' dialog then lists no manufacturers.
+            ' A failing service call is reported and the dialog is not shown.
             dtmanufacturers = HyDrawService.GetManufacturersService(HyDrawSerialNo, oIsUserOnlineData)
 
         Catch ex As System.Exception
+            Cursor = Cursors.Default
+            MsgBox(ex.Message, , Me.Text)
+            Return DResult
         End Try
 
         ' Tells whether the saved file records IsChecked per manufacturer; below, this decides
@@ -71,13 +73,14 @@ Public Class ManufacturerNames
         Try
             If System.IO.File.Exists(path) Then
                 Dim oSerialize As XmlSerializer = New XmlSerializer(GetType(ManufacturersSettings))
-                Dim oStreamReader As StreamReader = New StreamReader(path)
-                mvarVESTOnlineDataSettings = CType(oSerialize.Deserialize(oStreamReader), ManufacturersSettings)
-                oStreamReader.Close()
+                Using oStreamReader As StreamReader = New StreamReader(path)
+                    mvarVESTOnlineDataSettings = CType(oSerialize.Deserialize(oStreamReader), ManufacturersSettings)
+                End Using
             Else
                 mvarVESTOnlineDataSettings = New ManufacturersSettings
             End If
         Catch ex As System.Exception
+            mvarVESTOnlineDataSettings = New ManufacturersSettings
         End Try
 
         ' Items are added with their check state below; without detaching, each Add would run
@@ -86,7 +89,7 @@ Public Class ManufacturerNames
         Dim IsCheckAll As Boolean = True 'to find check all
         '*********add from datatable to checklistbox for Count>1 
 
-        If mvarVESTOnlineDataSettings.Manufacturers.Count > 1 Then
+        If dtmanufacturers.Rows.Count > 1 Then
             ' The "All" entry sits at index 0, which the check at the end and the index-1 start in
             ' SelectAll rely on.
             chkLstBxManufacturers.Items.Add(resManager.GetString("All"))
@@ -119,9 +122,9 @@ Public Class ManufacturerNames
 
             chkLstBxManufacturers.Items.Add(Manufacturer, bIsSelected)
         Next
-        If IsCheckAll Then
+        If IsCheckAll And chkLstBxManufacturers.Items.Count > 0 Then
             chkLstBxManufacturers.SetItemChecked(0, True)
-        Else
+        ElseIf chkLstBxManufacturers.Items.Count > 0 Then
             chkLstBxManufacturers.SetItemChecked(0, False)
         End If
         AddHandler chkLstBxManufacturers.ItemCheck, AddressOf Me.SelectAll
