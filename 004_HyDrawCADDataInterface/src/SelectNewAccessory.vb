@@ -126,17 +126,18 @@ Public Class SelectNewAccessory
     ''' closes with OK.
     ''' </summary>
     Public Function SelectAccessory(ByRef Accesories As HyDrawSystem.Accessories, ByVal ApplicationType As String) As Boolean
-        Dim F As New SelectNewAccessory
-        F.dataComponent = New ComponentData
-        F.appType = ApplicationType
-        If Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(F) = Windows.Forms.DialogResult.OK Then
-            F.oAccessory.NameID = "AccessoryID" & CStr(Accesories.Count)
-            If F.oAccessory IsNot Nothing Then
-                Accesories.Add(F.oAccessory, False)
+        Using F As New SelectNewAccessory
+            F.dataComponent = New ComponentData
+            F.appType = ApplicationType
+            If Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(F) = Windows.Forms.DialogResult.OK Then
+                F.oAccessory.NameID = "AccessoryID" & CStr(Accesories.Count)
+                If F.oAccessory IsNot Nothing Then
+                    Accesories.Add(F.oAccessory, False)
+                End If
+                oNewAccessory = F.oAccessory
+                Return True
             End If
-            oNewAccessory = F.oAccessory
-            Return True
-        End If
+        End Using
         Return False
     End Function
 
