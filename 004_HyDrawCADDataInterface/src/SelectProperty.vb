@@ -26,12 +26,13 @@ Public Class SelectProperty
     ''' items {"Width","Height"}, picking Height and pressing OK returns 1.
     ''' </summary>
     Public Function SelectPropert(ByVal Properties() As String) As Integer
-        Dim Selectform As New SelectProperty
-        Selectform.ListBox1.Items.AddRange(Properties)
+        Using Selectform As New SelectProperty
+            Selectform.ListBox1.Items.AddRange(Properties)
 
-        If Selectform.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Return Selectform.ListBox1.SelectedIndex
-        End If
+            If Selectform.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Return Selectform.ListBox1.SelectedIndex
+            End If
+        End Using
 
         ' Cancel, Esc or closing the window all end here.
         Return -1
