@@ -71,6 +71,10 @@ Public Class Subsystems
                 clientHyDraw32BitDataService.Open()
                 clientHyDraw32BitDataService.OpenConnection_SubSystemsData(otempUtility.SubSystemDataPath, otempUtility.DataPath.ToString)
             Catch ex As Exception
+                If clientHyDraw32BitDataService IsNot Nothing Then
+                    clientHyDraw32BitDataService.Abort()
+                    clientHyDraw32BitDataService = Nothing
+                End If
                 ' Matching on the type name keeps these two failures apart without catching their
                 ' types directly. The constructor never rethrows, so the object is still created
                 ' when the service is unreachable, and the next call goes through
@@ -113,10 +117,12 @@ Public Class Subsystems
                             
                         Finally
                             ' Close is attempted only from Created or Opened. In WCF, Close on a
-                            ' Faulted channel throws, so a faulted client is left as it is and
-                            ' simply dropped on the next line.
+                            ' Faulted channel throws, so a client in any other state is aborted
+                            ' before the field is cleared below.
                             If clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Created Or clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Opened Then
                                 clientHyDraw32BitDataService.Close()
+                            Else
+                                clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
 
@@ -172,9 +178,10 @@ Public Class Subsystems
             End If
 
         Catch ex As Exception
-            ' An exception while checking or reopening the existing client is shown and then
-            ' ignored, and the method goes on to build a new client.
+            ' An exception while checking or reopening the existing client is shown, the client
+            ' is aborted, and the method goes on to build a new client.
             MsgBox(oResManager.GetString("Error") & ex.Message)
+            If clientHyDraw32BitDataService IsNot Nothing Then clientHyDraw32BitDataService.Abort()
         End Try
         ' Reached only when the existing client could not be returned. The old reference is
         ' dropped and a newly configured client replaces it in the field, so later calls reuse it.
@@ -188,6 +195,7 @@ Public Class Subsystems
             clientHyDraw32BitDataService.OpenConnection_SubSystemsData(otempUtility.SubSystemDataPath, otempUtility.DataPath.ToString)
             otempUtility = Nothing
         Catch ex As Exception
+            If clientHyDraw32BitDataService IsNot Nothing Then clientHyDraw32BitDataService.Abort()
             If ex.GetType().Name = "ProtocolException" Or ex.GetType().Name = "EndpointNotFoundException" Then
                 MsgBox(oResManager.GetString("ErrorInConnectingToWindowsServiceHyDraw32BitDataServicePleaseRestartService"), MsgBoxStyle.OkOnly, msgCaption)
             Else
@@ -639,7 +647,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.InsertMasterPropertyValue(internalName, PropertyValue)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.InsertMasterPropertyValue(internalName, PropertyValue)
@@ -659,7 +667,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.DeletePropertyValueFromMaster(internalName, valueData)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.DeletePropertyValueFromMaster(internalName, valueData)
@@ -680,7 +688,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateMasterPropertyValue(internalName, oldPropertyValue, newPropertyValue)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateMasterPropertyValue(internalName, oldPropertyValue, newPropertyValue)
@@ -695,7 +703,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.AddCategory(CategoryName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.AddCategory(CategoryName)
@@ -711,7 +719,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateCategory(CStr(CategoryID), CategoryName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
 
         Else
@@ -727,7 +735,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateCategory(OldName, NewName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateCategory(OldName, NewName)
@@ -743,7 +751,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateProperty(InternalName, DisplayName, dataType, UnitCategoryId, UsedWithHydraulic, UsedWithPneumatic, UsedWithElectrical)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateProperty(InternalName, DisplayName, dataType, UnitCategoryId, UsedWithHydraulic, UsedWithPneumatic, UsedWithElectrical)
@@ -758,7 +766,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateSortKey(InternalName, sortKey)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateSortKey(InternalName, sortKey)
@@ -773,7 +781,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.DeleteCategory(CategoryID)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.DeleteCategory(CategoryID)
@@ -789,7 +797,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.DeleteSubSystem(subsystemID)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.DeleteSubSystem(subsystemID)
@@ -808,7 +816,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.DeleteSubSystem(subsystemID)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.DeleteSubSystemFolder(subsystemID, SymbolLibraryPath, SymbolLibrary)
@@ -825,7 +833,7 @@ Public Class Subsystems
 
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.AddSubSystem(DrawingName, Category, ModelCode, Description, Manufacturer, Application)
@@ -847,7 +855,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.GetMasterPropertyID(PropertyTableName, columnName, propertyData)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return 0
             End Try
         Else
             Return oSubsystemsData.GetMasterPropertyID(PropertyTableName, columnName, propertyData)
@@ -869,7 +877,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateMandatoryProperty(PropertyInternalName, subsystemID, Value)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateMandatoryProperty(PropertyInternalName, subsystemID, Value)
@@ -885,7 +893,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.UpdateOptionalProperty(InternalName, SubSystemID, Value)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.UpdateOptionalProperty(InternalName, SubSystemID, Value)
@@ -900,7 +908,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.DeleteOptionalProperty(InternalName, SubSystemID)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.DeleteOptionalProperty(InternalName, SubSystemID)
@@ -919,7 +927,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsPropertyExist(DisplayName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsPropertyExist(DisplayName)
@@ -935,7 +943,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsSubSysPropertyExist(InternalName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsSubSysPropertyExist(InternalName)
@@ -955,7 +963,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsCategoryExist(CategoryName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsCategoryExist(CategoryName)
@@ -970,7 +978,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsModelCodeExist(modelcode)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsModelCodeExist(modelcode)
@@ -985,7 +993,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsMasterPropValueUsed(PropertyName, Value)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsMasterPropValueUsed(PropertyName, Value)
@@ -997,10 +1005,10 @@ Public Class Subsystems
     Public Function IsCategoryUsed(ByVal CategoryName As String) As Boolean
         If UseWCFService() Then
             Try
-                Return returnClientHyDraw32BitDataService.IsCategoryExist(CategoryName)
+                Return returnClientHyDraw32BitDataService.IsMasterPropValueUsed("Category", CategoryName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsCategoryUsed(CategoryName)
@@ -1017,7 +1025,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.GetPropertyUnitCategoryID(InternalName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return 0
             End Try
         Else
             Return oSubsystemsData.GetPropertyUnitCategoryID(InternalName)
@@ -1032,7 +1040,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.GetPropertyDataTypeID(InternalName)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return 0
             End Try
         Else
             Return oSubsystemsData.GetPropertyDataTypeID(InternalName)
@@ -1051,7 +1059,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.GetCurrentDataUnitType
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return Nothing
             End Try
         Else
             Return oSubsystemsData.GetCurrentDataUnitType
@@ -1071,7 +1079,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.SetCurrentUnit_SubSystem(unitType)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.SetCurrentUnit(unitType)
@@ -1093,7 +1101,7 @@ Public Class Subsystems
                 Return returnClientHyDraw32BitDataService.IsMasterPropertyValueExists(TableName, FiledName, Value)
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
-                Return String.Empty
+                Return False
             End Try
         Else
             Return oSubsystemsData.IsMasterPropertyValueExists(TableName, FiledName, Value)
@@ -1405,9 +1413,10 @@ Public Class Subsystems
                             StoredUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).PrimaryUnitMetric
                             StoredAltUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).AlternateUnitMetric
                         End If
+                        DisplayUnit = String.Empty
                         Try
-                            ' If this lookup throws, DisplayUnit keeps the value it had before,
-                            ' since it is set once outside the loop.
+                            ' DisplayUnit is cleared first, so if this lookup throws, the
+                            ' property keeps its plain name.
                             DisplayUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).UnitByInternalName(StoredUnit).DisplayName
                             Displayaltunit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).UnitByInternalName(StoredAltUnit).DisplayName
                         Catch ex As Exception
@@ -1542,6 +1551,7 @@ Public Class Subsystems
                             StoredUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).PrimaryUnitMetric
                             StoredAltUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).AlternateUnitMetric
                         End If
+                        DisplayUnit = String.Empty
                         Try
                             DisplayUnit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).UnitByInternalName(StoredUnit).DisplayName
                             Displayaltunit = objCategory.UnitCategory(oHyDrawPropertySpec.UnitCategory).UnitByInternalName(StoredAltUnit).DisplayName
