@@ -61,6 +61,7 @@ Public Class SymbolLibraryData
                 clientHyDraw32BitDataService.Open()
                 clientHyDraw32BitDataService.OpenConnection_LibrariesData(libraryDataPath, d.DataPath.ToString())
             Catch ex As Exception
+                If clientHyDraw32BitDataService IsNot Nothing Then clientHyDraw32BitDataService.Abort()
 
                 ' Matching is done on the exact type name, so derived exception types fall
                 ' into the generic branch and get the raw message.
@@ -113,6 +114,8 @@ Public Class SymbolLibraryData
                             ' exception.
                             If (clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Created Or clientHyDraw32BitDataService.State = ServiceModel.CommunicationState.Opened) Then
                                 clientHyDraw32BitDataService.Close()
+                            Else
+                                clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
                     End If
@@ -178,6 +181,9 @@ Public Class SymbolLibraryData
             ' An error while reusing the existing client is shown to the user and then handled
             ' like an unusable client, by building a new one.
             MsgBox(oResManager.GetString("Error") & ex.Message)
+            If clientHyDraw32BitDataService IsNot Nothing Then
+                clientHyDraw32BitDataService.Abort()
+            End If
         End Try
         ' Every path that did not return above ends here, e.g. Faulted → Abort → new client →
         ' Open → OpenConnection_LibrariesData.
@@ -189,6 +195,7 @@ Public Class SymbolLibraryData
             clientHyDraw32BitDataService.OpenConnection_LibrariesData(Me.providedLibraryPath, d.DataPath.ToString())
             d = Nothing
         Catch ex As Exception
+            If clientHyDraw32BitDataService IsNot Nothing Then clientHyDraw32BitDataService.Abort()
             ' Same error handling as the constructor: a protocol or missing-endpoint failure
             ' asks the user to restart the service, and anything else shows the raw message.
             If ex.GetType().Name = "ProtocolException" Or ex.GetType().Name = "EndpointNotFoundException" Then
