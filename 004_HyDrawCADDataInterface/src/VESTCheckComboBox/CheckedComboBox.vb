@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Collections.Generic
 
 Namespace VESTCheckComboBox
     Public Class CheckedComboBox
@@ -303,7 +304,7 @@ Namespace VESTCheckComboBox
             Private checkedStateArr() As Boolean
             Private odropdownClosed As Boolean = True
             ''' <summary>
-            ''' A fixed ";" used only by CustomCheckedListBox_ASDE, independent of ValueSeparator.
+            ''' A fixed ";" independent of ValueSeparator; CustomCheckedListBox_ASDE uses ValueSeparator instead.
             ''' </summary>
             Private separator As String = ";"
             Private resManager As New VestLocalization.ResManager
@@ -545,9 +546,9 @@ Namespace VESTCheckComboBox
                                     Dim sb As StringBuilder = New StringBuilder("")
                                     Dim CheckedString As String = GetCheckedItemsStringValue()
                                     For i As Integer = 0 To cclb.Items.Count - 1
-                                        ' Joins every item except the literal "All" and the one
+                                        ' Joins every item except the "All" row's text and the one
                                         ' being checked.
-                                        If cclb.GetItemText(cclb.Items(i)) <> "All" And cclb.GetItemText(cclb.Items(i)) <> sendtext Then
+                                        If cclb.GetItemText(cclb.Items(i)) <> resManager.GetString("All") And cclb.GetItemText(cclb.Items(i)) <> sendtext Then
                                             sb.Append(cclb.GetItemText(cclb.Items(i))).Append(ccbParent.ValueSeparator)
                                         End If
                                     Next
@@ -570,8 +571,8 @@ Namespace VESTCheckComboBox
             End Sub
 
             Private Sub CustomCheckedListBox_ASDE(ByVal senderText As String)
-                ' Toggles senderText inside the parent's Text, always using the fixed ";"
-                ' separator.
+                ' Toggles senderText inside the parent's Text, using the parent's ValueSeparator.
+                Dim separator As String = ccbParent.ValueSeparator
                 Dim ContainItSelf As Boolean = False
                 Dim FinalString As String = String.Empty
 
@@ -584,20 +585,21 @@ Namespace VESTCheckComboBox
                     FinalString = ccbParent.Text.Trim() + separator + senderText.Trim()
                 End If
 
-                If ccbParent.Text.Contains(senderText) Then
+                Dim parts As New List(Of String)(ccbParent.Text.Split(New String() {separator}, StringSplitOptions.None))
+                If parts.Contains(senderText) Then
 
                     ' "X;X" means Text was exactly the sender, so removing it leaves nothing and
                     ' Text becomes "None".
                     If FinalString.Equals(senderText + separator + senderText) Then
                         ContainItSelf = True
                     ElseIf FinalString.EndsWith(senderText + separator + senderText) Then
-                        ' The sender was last. Every occurrence is removed and one trailing ";" is
-                        ' dropped, so "A;X" becomes "A;" and then "A".
-                        FinalString = ccbParent.Text.Replace(senderText, "")
-                        If FinalString.EndsWith(separator) Then FinalString = FinalString.Remove(FinalString.Length - 1, 1)
+                        ' The sender was last. Its entry is removed, so "A;X" becomes "A".
+                        parts.Remove(senderText)
+                        FinalString = String.Join(separator, parts)
                     Else
-                        ' Otherwise "X;" is removed, so "X;A" becomes "A".
-                        FinalString = ccbParent.Text.Replace(senderText + separator, "").Trim()
+                        ' Otherwise the sender's entry is removed, so "X;A" becomes "A".
+                        parts.Remove(senderText)
+                        FinalString = String.Join(separator, parts).Trim()
                     End If
 
                 End If
