@@ -58,6 +58,7 @@ Partial Public Class HyDrawObjectsManager
                             Dim SetDirty As Boolean = False
                             For rc As Integer = 0 To TblPartList.Rows.Count - 1
                                 Dim SymbHndl As String = ""
+                                Dim RowDirty As Boolean = False
                                 ' Any failure reading the Handle entry leaves SymbHndl empty, so
                                 ' the row is skipped.
                                 Try
@@ -81,6 +82,19 @@ Partial Public Class HyDrawObjectsManager
                                             Dim HyD_Sym As HyDrawSystem.Accessory = ActiveHydrawSystem.Accessories.Item(SymbName)
                                             If Not (HyD_Sym Is Nothing) Then
 
+                                                QTY = 1
+                                                For QtyCol As Integer = 0 To TblPartList.Columns.Count - 1
+                                                    Dim QtyColName As String = ""
+                                                    Try
+                                                        QtyColName = TblPartList.Columns(QtyCol).GetCustomData("ColumnName")
+                                                    Catch ex As Exception
+
+                                                    End Try
+                                                    If (QtyColName.ToUpperInvariant = "QTY" Or QtyColName.ToUpperInvariant = "QUANTITY") AndAlso Not HyD_Sym.ModelData.PropertyExists(QtyColName) Then
+                                                        QTY = CInt(TblPartList.Cells(rc, QtyCol).Value)
+                                                    End If
+                                                Next
+
                                                 ' RowCnt indexes columns here, and rc is the row; a
                                                 ' column is only filled when it carries a ColumnName
                                                 ' entry.
@@ -97,15 +111,15 @@ Partial Public Class HyDrawObjectsManager
                                                         ' A named model property takes precedence over the
                                                         ' ITEMID column name. QTY and QUANTITY columns are
                                                         ' not compared; they only supply the multiplier for
-                                                        ' later float properties.
+                                                        ' float properties.
                                                         If HyD_Sym.ModelData.PropertyExists(ColCellName) Then
                                                             TmpProp = HyD_Sym.ModelData.Item(ColCellName)
                                                         ElseIf ColCellName.ToUpperInvariant.Equals("ITEMID") Then
                                                             TmpProp = HyD_Sym.ItemID
                                                         Else
                                                             If ColCellName.ToUpperInvariant = "QTY" Or ColCellName.ToUpperInvariant = "QUANTITY" Then
-                                                                ' QTY keeps the value last read from a quantity
-                                                                ' column until another one is read. CInt fails on
+                                                                ' QTY was read for this row before the column loop,
+                                                                ' so this gives the same value. CInt fails on
                                                                 ' non-numeric cell text, which ends in the abort
                                                                 ' below.
                                                                 QTY = CInt(TblPartList.Cells(rc, RowCnt).Value)
@@ -152,6 +166,7 @@ Partial Public Class HyDrawObjectsManager
                                                                 ' when the compared value was multiplied by QTY.
                                                                 SetCustomData(TblPartList, rc, RowCnt, TmpProp.InternalName.ToUpperInvariant, TmpProp.Value, CStr(TmpProp.Datatype))
                                                                 SetDirty = True
+                                                                RowDirty = True
                                                             End If
                                                         End If
                                                     End If
@@ -162,9 +177,9 @@ Partial Public Class HyDrawObjectsManager
                                     End If
 
                                 End If
-                                ' SetDirty is not cleared between rows, so once a row changes,
-                                ' every later row in the same table is also marked IsChanged.
-                                If SetDirty = True Then
+                                ' RowDirty is set per row, so only rows that changed are marked
+                                ' IsChanged.
+                                If RowDirty = True Then
                                     TblPartList.Rows(rc).SetCustomData("IsChanged", CObj("True"))
                                 End If
                             Next
