@@ -334,8 +334,7 @@ Partial Public Class HyDrawObjectsManager
 
                         ' True marks the object as an envelope for GetNewItemIDForComponent.
                         strItemId = ItemIDUtility.GetNewItemIDForComponent(ENVE, True, UpdateEquivalentCompItemID, ISOPrefix, DrgSetting, SymbolID, pNoOfDigits)
-                    End If
-                Else
+                    Else
                     'get new comp itemID
                     Dim compo As New HyDrawSystem.Component
                     SymbolProp.ReadData(oEntity, compo)
@@ -350,6 +349,7 @@ Partial Public Class HyDrawObjectsManager
                         ' False marks the object as an ordinary component rather than an envelope.
                         strItemId = ItemIDUtility.GetNewItemIDForComponent(compo, False, UpdateEquivalentCompItemID, ISOPrefix, DrgSetting, SymbolID, pNoOfDigits)
                     End If
+                End If
                 End If
             Else 'get envelop new item id
                 ' Envelopes are checked here as well, so an envelope that IsValidSymbol rejects is
