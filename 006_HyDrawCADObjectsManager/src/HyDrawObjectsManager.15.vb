@@ -264,10 +264,16 @@ Partial Public Class HyDrawObjectsManager
                     'For Performance Enhancement, that is if cell is new Symbol added
                     'For multiple instance faster
                     If SymbolRowNo <> -1 Then
-                        ' With a cached index, the loop counter is overwritten with that row on
-                        ' every pass. Example: a cached value of 5 makes the row examined row 5,
-                        ' whatever i held.
-                        i = SymbolRowNo
+                        ' With a cached index, the first pass examines that row. Example: a cached
+                        ' value of 5 makes the first row examined row 5. If that row is not
+                        ' used, the scan restarts from row 0.
+                        If SymbolRowNo >= 0 AndAlso SymbolRowNo < oTable.Rows.Count - 1 Then
+                            i = SymbolRowNo
+                            SymbolRowNo = -2
+                        Else
+                            i = 0
+                            SymbolRowNo = -1
+                        End If
                     End If
 
                     Dim CellOK As Boolean = True
@@ -289,9 +295,9 @@ Partial Public Class HyDrawObjectsManager
                         End Try
                         If IsErased.ToUpperInvariant = "TRUE" Then Continue For
 
-                        ' This is a substring test over the whole Handle string, not a compare of
-                        ' individual keys.
-                        If oHandles.Contains(oSymbolHandle) = True Then
+                        ' Each ";"- or ","-separated key of the Handle string, with any "KEY" marker
+                        ' removed, is compared with the symbol's handle.
+                        If Array.Exists(oHandles.ToUpperInvariant.Replace("KEY", "").Split(";"c, ","c), Function(h As String) h.Trim = oSymbolHandle) Then
                             For j As Integer = 0 To oTable.Columns.Count - 1
                                 Dim cellOKColumn As Boolean = True
                                 Dim oColumnName As String
@@ -329,9 +335,9 @@ Partial Public Class HyDrawObjectsManager
                                             Dim CellItemIDValue As String
                                             If CellAssemblyIDValue <> String.Empty = True Then
                                                 ' Strips "assembly + separator" to leave the item
-                                                ' part, so "A1.12" gives "12". Replace removes every
-                                                ' occurrence of that prefix, not only the first.
-                                                CellItemIDValue = oTable.Cells(i, j).Value.ToString.Replace(CellAssemblyIDValue & AssemblyID_Separator, "")
+                                                ' part, so "A1.12" gives "12". Only the leading
+                                                ' prefix is removed.
+                                                CellItemIDValue = oTable.Cells(i, j).Value.ToString.Substring(CellAssemblyIDValue.Length + AssemblyID_Separator.Length)
                                             Else
                                                 CellItemIDValue = oTable.Cells(i, j).Value
                                             End If
