@@ -112,9 +112,12 @@ Partial Public Class HyDrawObjectsManager
                                                     Dim oCellContent As CellContent = oTable.Cells(I, J).Contents(0)
                                                     Try
                                                         ' The cell's current color index is saved as
-                                                        ' CellColor before recoloring, so the original color
+                                                        ' CellColor before recoloring, unless the cell already
+                                                        ' shows the highlight color, so the original color
                                                         ' stays recorded on the cell.
-                                                        CType(oTable.Cells(I, J), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
+                                                        If Not oCellContent.ContentColor = If(oTable.Cells(0, 0).Contents(0).ContentColor = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red), Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.White), Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red)) Then
+                                                            CType(oTable.Cells(I, J), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
+                                                        End If
                                                         ' The highlight color contrasts with the title cell
                                                         ' at row 0, column 0. If the title is red, erased
                                                         ' cells turn white; otherwise they turn red. This
@@ -154,7 +157,7 @@ Partial Public Class HyDrawObjectsManager
                                                         Try
                                                             ' Same save-then-toggle scheme as the fully erased
                                                             ' case, applied to just this one cell.
-                                                            CType(oTable.Cells(I, K), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
+                                                            If Not oCellContent.ContentColor = If(oTable.Cells(0, 0).Contents(0).ContentColor = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red), Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.White), Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red)) Then CType(oTable.Cells(I, K), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
                                                             If oTable.Cells(0, 0).Contents(0).ContentColor =
                                                                 Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red) Then
                                                                 oCellContent.ContentColor = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.White)
@@ -264,7 +267,7 @@ Partial Public Class HyDrawObjectsManager
                             For I = 0 To oTable.Rows.Count - 1
                                 ' Replaces the loop counter with the cached row index, so the
                                 ' checks below run against that row first.
-                                If iRow <> -1 Then I = iRow
+                                If iRow <> -1 Then I = iRow : iRow = -1
 
                                 Dim IsHoseHandleExist As Boolean = True
                                 Dim strSymbolHandle As String
@@ -376,9 +379,9 @@ Partial Public Class HyDrawObjectsManager
 
                                         Else
                                             ' Normal mode only handles the row whose Handle list
-                                            ' contains the changed symbol's handle. The match is a
-                                            ' substring test on the comma-separated list.
-                                            If strSymbolHandle.Contains(oSymbolHandle) Then
+                                            ' contains the changed symbol's handle. Each ";"- or ","-separated
+                                            ' entry, with any "KEY" marker removed, is compared with it.
+                                            If Array.Exists(strSymbolHandle.ToUpperInvariant.Replace("KEY", "").Split(";"c, ","c), Function(h As String) h.Trim = oSymbolHandle) Then
                                                 Dim iQty As Integer
                                                 'found the row for its symbol, start to check data in each col
                                                 For J = 0 To oTable.Columns.Count - 1
@@ -516,7 +519,7 @@ Partial Public Class HyDrawObjectsManager
                                                                             If strTag.ToUpperInvariant <> oProp.Value.ToUpperInvariant And strAsyID <> "" Then
                                                                                 Call SetCustomData(oTable, I, J, "HOSEID", strAsyID & sSep & strPropValue, oProp.Datatype)
                                                                             Else
-                                                                                If strTag.ToUpperInvariant <> strPropValue Then
+                                                                                If strTag.ToUpperInvariant <> strPropValue.ToUpperInvariant Then
                                                                                     Call SetCustomData(oTable, I, J, "HOSEID", strPropValue, oProp.Datatype)
                                                                                 End If
                                                                             End If
