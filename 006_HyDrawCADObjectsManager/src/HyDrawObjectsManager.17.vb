@@ -125,7 +125,7 @@ Partial Public Class HyDrawObjectsManager
                                                         Dim oCellContent As CellContent = oTable.Cells(oHoseListRowIndex, jh).Contents(0)
                                                         Try
                                                             'Save cell color
-                                                            TryCast(oTable.Cells(oHoseListRowIndex, jh), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
+                                                            If Not oCellContent.ContentColor = If(oTable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red), Color.FromColor(System.Drawing.Color.White), Color.FromColor(System.Drawing.Color.Red)) Then TryCast(oTable.Cells(oHoseListRowIndex, jh), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
                                                             'Toggle red and white text
                                                             If (oTable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red)) Then
                                                                 ' Any exception while saving or setting the colour
@@ -165,7 +165,7 @@ Partial Public Class HyDrawObjectsManager
                                                             Dim oCellContent As CellContent = oTable.Cells(oHoseListRowIndex, jh).Contents(0)
                                                             Try
                                                                 'Save cell color
-                                                                TryCast(oTable.Cells(oHoseListRowIndex, jh), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
+                                                                If Not oCellContent.ContentColor = If(oTable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red), Color.FromColor(System.Drawing.Color.White), Color.FromColor(System.Drawing.Color.Red)) Then TryCast(oTable.Cells(oHoseListRowIndex, jh), CellRange).SetCustomData("CellColor", oCellContent.ContentColor.ColorIndex)
                                                                 'Toggle red and white text
                                                                 If (oTable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red)) Then
                                                                     oCellContent.ContentColor = Color.FromColor(System.Drawing.Color.White)
@@ -387,7 +387,7 @@ Partial Public Class HyDrawObjectsManager
                                                 End If
                                             Else
                                                 'update by using component item
-                                                If oHandleList.Contains(oSymbolHandle) Then
+                                                If oHandleList.Split(";"c).Any(Function(h) h.Trim.ToUpperInvariant.Replace("KEY", "") = oSymbolHandle.Trim.ToUpperInvariant.Replace("KEY", "")) Then
                                                     'If oSymbolHandle = oid for sourcesymbol, get column with fieldname Qty and asmid
                                                     Dim oQty As Integer
                                                     For c As Integer = 0 To oTable.Columns.Count - 1
@@ -434,7 +434,7 @@ Partial Public Class HyDrawObjectsManager
                                                                         ' Removing the "A1." prefix from "A1.3" leaves "3".
                                                                         ' Without a prefix the whole cell text is the line
                                                                         ' ID, and a null value becomes "".
-                                                                        oLineId = oTable.Cells(i, c).Value.ToString.Replace(oOriginalAssemblyID & oSeparator, "")
+                                                                        oLineId = oTable.Cells(i, c).Value.ToString.Substring(oOriginalAssemblyID.Length + oSeparator.Length)
                                                                     Else
                                                                         oLineId = CStr(oTable.Cells(i, c).Value)
                                                                     End If
@@ -513,7 +513,7 @@ Partial Public Class HyDrawObjectsManager
                                                                             ' the stripped one.
                                                                             If oLineId.ToUpperInvariant <> oProp.Value.ToUpperInvariant And oOriginalAssemblyID <> "" Then
                                                                                 SetCustomData(oTable, i, c, "LINEID", oOriginalAssemblyID & oSeparator & oItemIDWithOutLineID, CStr(CInt(oProp.Datatype)))
-                                                                            ElseIf oLineId.ToUpperInvariant <> oItemIDWithOutLineID Then
+                                                                            ElseIf oLineId.ToUpperInvariant <> oItemIDWithOutLineID.ToUpperInvariant Then
                                                                                 SetCustomData(oTable, i, c, "LINEID", oItemIDWithOutLineID, CStr(CInt(oProp.Datatype)))
                                                                             End If
                                                                         Else
