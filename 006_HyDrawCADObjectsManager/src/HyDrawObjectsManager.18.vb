@@ -57,6 +57,7 @@ Partial Public Class HyDrawObjectsManager
         Dim RowHandles As String()
         Dim oRowHandle As String
         Dim UpdatedProp As Boolean
+        Dim TableUpdated As Boolean
 
         Dim mtable As Table
         Dim I As Integer
@@ -93,12 +94,13 @@ Partial Public Class HyDrawObjectsManager
                         ' Upgraded once per table so cells and row data can be written later in
                         ' the loop.
                         mtable.UpgradeOpen()
-                        ' Reset only per table, not per row. Once a row sets it, every later row
-                        ' of the same table that holds a listed component is also flagged
-                        ' IsChanged.
+                        ' UpdatedProp is reset per row; TableUpdated records whether any row of
+                        ' the table was flagged IsChanged.
                         UpdatedProp = False
+                        TableUpdated = False
                         For I = 0 To mtable.Rows.Count - 1
                             HandStr = ""
+                            UpdatedProp = False
                             ' A row without "Handle" custom data throws, which is swallowed;
                             ' HandStr stays empty and the row is skipped.
                             Try
@@ -129,6 +131,17 @@ Partial Public Class HyDrawObjectsManager
                                             ' Columns are matched through their "ColumnName"
                                             ' custom data. Columns without it read as empty and
                                             ' are skipped.
+                                            ComponentQTY = 1
+                                            For qtyIDX As Integer = 0 To mtable.Columns.Count - 1
+                                                Try
+                                                    ColString = CType(mtable.Columns(qtyIDX), CellRange).GetCustomData("ColumnName")
+                                                    If ColString.ToUpperInvariant = "QTY" Or ColString.ToUpperInvariant = "QUANTITY" Then
+                                                        ComponentQTY = mtable.Cells(I, qtyIDX).Value
+                                                        Exit For
+                                                    End If
+                                                Catch ex As System.Exception
+                                                End Try
+                                            Next
                                             For J = 0 To mtable.Columns.Count - 1
                                                 ColString = ""
                                                 Try
@@ -156,11 +169,9 @@ Partial Public Class HyDrawObjectsManager
 
                                                             Else
                                                                 If ColString.ToUpperInvariant = "QTY" Or ColString.ToUpperInvariant = "QUANTITY" Then
-                                                                    ' ComponentQTY keeps its value across columns and
-                                                                    ' rows. The multiplication at the Datatype 3 branch
-                                                                    ' uses the quantity from the most recently visited
-                                                                    ' QTY column, which on the same row must lie to the
-                                                                    ' left of that column.
+                                                                    ' ComponentQTY is read for this row before the column
+                                                                    ' loop, so the multiplication at the Datatype 3 branch
+                                                                    ' uses this row's quantity.
                                                                     ComponentQTY = mtable.Cells(I, J).Value
                                                                 End If
                                                                 Continue For
@@ -181,8 +192,8 @@ Partial Public Class HyDrawObjectsManager
                                                                     ' Scans the same row for a QTY/QUANTITY column and
                                                                     ' parses it with Integer.Parse. Columns that lack
                                                                     ' custom data or hold non-integers throw and are
-                                                                    ' passed over. If none is found, ItemQTY keeps its
-                                                                    ' earlier value, which starts at 0.
+                                                                    ' passed over. If none is found, ItemQTY stays 0.
+                                                                    ItemQTY = 0
                                                                     For colIDX = 0 To mtable.Columns.Count - 1
                                                                         Dim Checkdata As Boolean = True
                                                                         Try
@@ -202,10 +213,9 @@ Partial Public Class HyDrawObjectsManager
                                                                     ' property's current value and datatype.
                                                                     If ItemQTY > 1 Then
                                                                         ConnectorLineID = oPropSpecSymbol.Value.ToString
-                                                                        ' The cell text is upper-cased but ConnectorLineID
-                                                                        ' is not, so the comparison is case-sensitive on the
-                                                                        ' property side.
-                                                                        If Not ComponentItemID.ToUpperInvariant = ConnectorLineID Then
+                                                                        ' Both sides are upper-cased, so the comparison
+                                                                        ' ignores case.
+                                                                        If Not ComponentItemID.ToUpperInvariant = ConnectorLineID.ToUpperInvariant Then
                                                                             SetCustomData(mtable, I, J, "LINEID", ConnectorLineID, oPropSpecSymbol.Datatype)
                                                                         End If
                                                                     Else
@@ -303,6 +313,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' UpdatedProp is true at the end of the row, per the
                                                 ' reset rule above.
                                                 CType(mtable.Rows(I), CellRange).SetCustomData("IsChanged", "True")
+                                                TableUpdated = True
                                             End If
                                         End If
 
@@ -311,7 +322,7 @@ Partial Public Class HyDrawObjectsManager
                                 Next
                             End If
                         Next
-                        If UpdatedProp = True Then
+                        If TableUpdated = True Then
                             ' The regapp must be registered before xdata can name it. The table's
                             ' whole xdata is then replaced with the app name and a real-coded
                             ' False entry, which keeps it found by the selection filter.
@@ -402,7 +413,7 @@ Partial Public Class HyDrawObjectsManager
                                 HandStr = HandStr.ToUpper.Replace("KEY", "")
                                 If HandStr = oSymbolHandle Then
 
-                                    mtable.UpgradeOpen()
+                                    If Not mtable.IsWriteEnabled Then mtable.UpgradeOpen()
                                     ' A matching row is marked erased and its changed flag is
                                     ' cleared, whatever state earlier updates left.
                                     CType(mtable.Rows(I), CellRange).SetCustomData("IsErased", "True")
@@ -419,7 +430,7 @@ Partial Public Class HyDrawObjectsManager
                                             ' recoloured.
                                             CellContent = mtable.Cells(I, J).Contents(0)
                                             Try
-                                                CType(mtable.Cells(I, J), CellRange).SetCustomData("CellColor", CellContent.ContentColor.ColorIndex())
+                                                If Not CellContent.ContentColor = If(mtable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red), Color.FromColor(System.Drawing.Color.White), Color.FromColor(System.Drawing.Color.Red)) Then CType(mtable.Cells(I, J), CellRange).SetCustomData("CellColor", CellContent.ContentColor.ColorIndex())
                                                 ' The colour depends on the first content of cell
                                                 ' (0,0). If that is red, rows are marked white;
                                                 ' otherwise they are marked red. Errors for a single
@@ -518,24 +529,26 @@ Partial Public Class HyDrawObjectsManager
                                 countErased = 0
 
                                 Try
-                                    ' The first three characters, such as a "KEY" prefix, are
-                                    ' dropped and the rest is converted to Long. A row holding
-                                    ' several ";"-joined handles fails to convert, so the failure
-                                    ' is swallowed and the row stays unmarked.
-                                    oRowObjID = acDoc.Database.GetObjectId(False, New Handle(CType(HandStr.Substring(3), Long)), 0)
-                                    ' GetObjectId without create returns the existing id, and
-                                    ' IsErased is true only if that component has been erased. An
-                                    ' unresolved handle throws into the empty Catch and leaves
-                                    ' countErased at 0.
-                                    If oRowObjID.IsErased = True Then
-                                        countErased += 1
-                                    End If
+                                    ' The "KEY" markers are removed, the text is split on ";",
+                                    ' and each non-empty handle is converted to Long.
+                                    For Each oRowHandle As String In HandStr.ToUpper.Replace("KEY", "").Split(";"c)
+                                        If Not oRowHandle = "" Then
+                                            oRowObjID = acDoc.Database.GetObjectId(False, New Handle(CType(oRowHandle, Long)), 0)
+                                            ' GetObjectId without create returns the existing id, and
+                                            ' IsErased is true only if that component has been erased. An
+                                            ' unresolved handle throws into the empty Catch and stops
+                                            ' the check of the remaining handles.
+                                            If oRowObjID.IsErased = True Then
+                                                countErased += 1
+                                            End If
+                                        End If
+                                    Next
                                 Catch ex As System.Exception
 
                                 End Try
                                 If countErased > 0 Then
 
-                                    mtable.UpgradeOpen()
+                                    If Not mtable.IsWriteEnabled Then mtable.UpgradeOpen()
                                     ' Only "IsErased" is set here; the row's "IsChanged" flag is
                                     ' left as it was.
                                     CType(mtable.Rows(I), CellRange).SetCustomData("IsErased", "True")
@@ -549,7 +562,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' before recolouring. The red/white choice follows
                                                 ' cell (0,0) in the same way as
                                                 ' UpdateConnectorChange.
-                                                CType(mtable.Cells(I, J), CellRange).SetCustomData("CellColor", CellContent.ContentColor.ColorIndex())
+                                                If Not CellContent.ContentColor = If(mtable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red), Color.FromColor(System.Drawing.Color.White), Color.FromColor(System.Drawing.Color.Red)) Then CType(mtable.Cells(I, J), CellRange).SetCustomData("CellColor", CellContent.ContentColor.ColorIndex())
 
                                                 If mtable.Cells(0, 0).Contents(0).ContentColor = Color.FromColor(System.Drawing.Color.Red) Then
                                                     CellContent.ContentColor = Color.FromColor(System.Drawing.Color.White)
