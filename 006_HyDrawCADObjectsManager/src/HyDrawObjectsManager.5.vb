@@ -156,9 +156,9 @@ Partial Public Class HyDrawObjectsManager
 
 
                                 For Each oChildId In acBlkTblRec
-                                    ' Children are opened for write because MirrorSingleSymbol,
-                                    ' RemoveNetListInfo and TransformBy all modify them in place.
-                                    Dim oChildEntity = acTrans.GetObject(oChildId, OpenMode.ForWrite)
+                                    ' Children are opened for read, like top-level entities;
+                                    ' each step upgrades them where it modifies them in place.
+                                    Dim oChildEntity = acTrans.GetObject(oChildId, OpenMode.ForRead)
                                     If Not lstProcessedSybm.Contains(oChildEntity.ObjectId) Then
                                         lstProcessedSybm.Add(oChildEntity.ObjectId)
 
@@ -210,6 +210,7 @@ Partial Public Class HyDrawObjectsManager
                                             ' the block. Z is forced to 0, which assumes the text
                                             ' lies in the XY plane.
                                             Dim oMatrix3d = Matrix3d.Mirroring(oLineCommonEdge)
+                                            oMtext.UpgradeOpen()
                                             oMtext.TransformBy(oMatrix3d)
                                         End If
 
@@ -439,6 +440,7 @@ Partial Public Class HyDrawObjectsManager
         ' side whose intersection finds any point. A port circle that touches a corner is
         ' therefore reported as TOP or BOTTOM.
         For Each elem As KeyValuePair(Of String, Line) In dicLinePosion
+            If oPortCircle Is Nothing Then Exit For
             ' All sides share one point collection. A side that finds nothing adds nothing, so a
             ' non-zero count always belongs to the side just tested.
             elem.Value.IntersectWith(oPortCircle, Intersect.OnBothOperands, acIntPoints, intptr3, intptr4)
@@ -465,7 +467,10 @@ Partial Public Class HyDrawObjectsManager
 
         ' The circle was added to model space only so it could be intersected, and it is erased
         ' again once the side is known.
-        oPortCircle.Erase()
+        If oPortCircle IsNot Nothing Then oPortCircle.Erase()
+        For Each oEdge As Line In acLine
+            oEdge.Dispose()
+        Next
 
         Return bResult
     End Function
@@ -474,11 +479,11 @@ Partial Public Class HyDrawObjectsManager
     ''' Copies the port definition's Circle into model space and moves it to world position with the
     ''' reference's BlockTransform, so it can be intersected with envelope edges in world
     ''' coordinates. The copy is committed in its own transaction, and the caller must erase it. If
-    ''' the definition has several circles, the last copy is returned. If it has none, the port
-    ''' reference itself is returned.
+    ''' the definition has several circles, only the first is copied and returned. If it has none,
+    ''' Nothing is returned.
     ''' </summary>
     Private Function GetPortCircleEntity(ByVal ExternalPort As BlockReference) As Entity
-        Dim oCircleEntity As Entity = ExternalPort
+        Dim oCircleEntity As Entity = Nothing
         Dim acTrans As Transaction = ActiveDWGDocument.Database.TransactionManager.StartTransaction
         Try
             Dim acBlkTbl As BlockTable = acTrans.GetObject(ActiveDWGDocument.Database.BlockTableId, OpenMode.ForWrite)
@@ -494,6 +499,7 @@ Partial Public Class HyDrawObjectsManager
                     oCircleEntity.TransformBy(ExternalPort.BlockTransform)
                     Dim oId As ObjectId = acBlkTblRec.AppendEntity(oCircleEntity)
                     acTrans.AddNewlyCreatedDBObject(oCircleEntity, True)
+                    Exit For
                 End If
             Next
 
