@@ -544,7 +544,9 @@ Partial Public Class HyDrawObjectsManager
                         conprop.ReadData(OrigSym, Ptinfo)
                         If Ptinfo IsNot Nothing Then
                             ActiveHydrawSystem.Connections.Add(Ptinfo)
-                            UpdateforObjectManager_Connection(SymbolID, Ptinfo)
+                            If IgnorePartsList = False Then
+                                UpdateforObjectManager_Connection(SymbolID, Ptinfo)
+                            End If
                         End If
                     ElseIf symProp.IsEnvelope(OrigSym) Then
                         Dim Ptinfo As New Envelope
