@@ -131,9 +131,10 @@ Partial Public Class HyDrawObjectsManager
                 ' The commit happens only if every entity in the batch was processed.
                 oTransaction.Commit()
             Catch ex As Exception
-                ' Any exception aborts the transaction, but items already added to the in-memory
-                ' model stay there, and the update event below is still raised.
+                ' Any exception aborts the transaction and ends the method, so the update event below
+                ' is not raised. Items already added to the in-memory model stay there.
                 oTransaction.Abort()
+                Exit Sub
             End Try
         End Using
         oConnectionProperties = Nothing
@@ -217,6 +218,7 @@ Partial Public Class HyDrawObjectsManager
                 ' An aborted transaction does not undo the model additions made before the
                 ' failure.
                 oTransaction.Abort()
+                Exit Sub
             End Try
         End Using
         oConnectionProperties = Nothing
