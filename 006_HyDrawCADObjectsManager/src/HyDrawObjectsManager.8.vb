@@ -115,6 +115,19 @@ Partial Public Class HyDrawObjectsManager
                                         ' Only rows that reference one of the edited symbols are
                                         ' updated. All other rows keep their contents.
                                         If oSymbolCol.Contains(objID) Then
+                                            Dim wTableChanged As Boolean = wIsChanged
+                                            wIsChanged = False
+                                            intSymbolCount = 1
+                                            For q As Integer = 0 To acTable.Columns.Count - 1
+                                                Try
+                                                    Dim qtyKey As String = DirectCast(acTable.Columns(q), CellRange).GetCustomData("ColumnName")
+                                                    If qtyKey.ToUpperInvariant = "QTY" Or qtyKey.ToUpperInvariant = "QUANTITY" Then
+                                                        intSymbolCount = CInt(acTable.Cells(i, q).Value)
+                                                        Exit For
+                                                    End If
+                                                Catch
+                                                End Try
+                                            Next
                                             For j = 0 To acTable.Columns.Count - 1
                                                 Dim strDictKey As String = ""
                                                 Try
@@ -129,8 +142,7 @@ Partial Public Class HyDrawObjectsManager
                                                     ' For accessories, the key is looked up in the
                                                     ' accessory's ModelData, and "ITEMID" falls back to
                                                     ' the accessory's ItemID. Any exception here is
-                                                    ' swallowed, and processing then continues with
-                                                    ' whatever PropertyItem already holds.
+                                                    ' swallowed, and the column is then skipped.
                                                     If isAccessoriesCount Then
                                                         Try
                                                             Dim acc As Accessory = acadObject.Accessories(aID)
@@ -150,6 +162,7 @@ Partial Public Class HyDrawObjectsManager
                                                                 Continue For
                                                             End If
                                                         Catch ex As Exception
+                                                            PropertyItem = Nothing
                                                         End Try
                                                     Else
                                                         ' For components, ModelData takes precedence over
@@ -222,7 +235,7 @@ Partial Public Class HyDrawObjectsManager
                                                                     End If
                                                                 ElseIf PropertyItem.InternalName.ToUpperInvariant = "ITEMID" Then
                                                                     'Check auf den Column MENGE/QTY soll immer auf 1 stehen
-                                                                    Dim celMenge As Integer
+                                                                    Dim celMenge As Integer = 0
                                                                     Dim colValue As String
                                                                     ' The quantity is searched for in the same row.
                                                                     ' Columns without "ColumnName" throw and are passed
@@ -269,7 +282,7 @@ Partial Public Class HyDrawObjectsManager
                                                                         ' Port
                                                                         If oldItemID.ToUpperInvariant <> PropertyItem.Value.ToUpperInvariant And oldAssemID <> "" Then
                                                                             SetCustomData(acTable, i, j, "ITEMID", oldAssemID & oldSep & strTemp, PropertyItem.Datatype)
-                                                                        ElseIf oldItemID.ToUpperInvariant <> strTemp Then
+                                                                        ElseIf oldItemID.ToUpperInvariant <> strTemp.ToUpperInvariant Then
                                                                             SetCustomData(acTable, i, j, "ITEMID", strTemp, PropertyItem.Datatype)
                                                                         End If
                                                                     Else
@@ -311,9 +324,9 @@ Partial Public Class HyDrawObjectsManager
                                                             ' For number properties, the value is multiplied by
                                                             ' the quantity read earlier in the row. The string
                                                             ' converts to a number and back, so "2.5" with
-                                                            ' quantity 4 gives "10". If no quantity column comes
-                                                            ' before this column in the row, the last quantity
-                                                            ' read (initially 0) is used.
+                                                            ' quantity 4 gives "10". The quantity is read from
+                                                            ' the row before its columns are processed, and is
+                                                            ' 1 when the row has none.
                                                             If PropertyItem.Datatype = PropertySpec.EnumDataType.fltNumber Then
                                                                 If PropertyItem.Value.Trim <> "" Then
                                                                     TableContentValue *= intSymbolCount
@@ -379,12 +392,13 @@ Partial Public Class HyDrawObjectsManager
                                                     End If
                                                 End If
                                             Next
-                                            ' wIsChanged is never reset between rows. Once any
-                                            ' cell in a table changes, every later matching row of
-                                            ' that table is also marked "IsChanged".
+                                            ' wIsChanged is reset for each matching row and merged
+                                            ' back into the table flag afterwards, so only rows with
+                                            ' a changed cell are marked "IsChanged".
                                             If wIsChanged Then
                                                 DirectCast(acTable.Rows(i), CellRange).SetCustomData("IsChanged", "True")
                                             End If
+                                            wIsChanged = wIsChanged Or wTableChanged
 
                                         End If
                                     End If
