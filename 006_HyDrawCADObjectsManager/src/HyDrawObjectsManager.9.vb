@@ -81,8 +81,10 @@ Partial Public Class HyDrawObjectsManager
             oHoseListTable.UpgradeOpen()
 
             Dim bChanged As Boolean = False
+            Dim bTableChanged As Boolean = False
 
             For nRowIndex = 0 To oHoseListTable.Rows.Count - 1
+              bChanged = False
 
               Dim sHandleString As String = ""
               ' Rows without "Handle" data, such as title or header rows, either throw or return
@@ -105,6 +107,17 @@ Partial Public Class HyDrawObjectsManager
                 ' Only rows whose component is in the changed set are touched; all other rows keep
                 ' their current text.
                 If oSymbolCol.Contains(CompID) Then
+                  nQuantity = 1
+                  For nQtyColumn As Integer = 0 To oHoseListTable.Columns.Count - 1
+                    Try
+                      Dim sQtyName As String = oHoseListTable.Columns(nQtyColumn).GetCustomData("ColumnName")
+                      If sQtyName.ToUpperInvariant = "QTY" Or sQtyName.ToUpperInvariant = "QUANTITY" Then
+                        nQuantity = oHoseListTable.Cells(nRowIndex, nQtyColumn).Value
+                        Exit For
+                      End If
+                    Catch
+                    End Try
+                  Next
                   For nColumnIndex = 0 To oHoseListTable.Columns.Count - 1
                     Dim sColName As String = ""
                     Try
@@ -125,9 +138,8 @@ Partial Public Class HyDrawObjectsManager
                     ElseIf sColName.ToUpperInvariant.Equals("HOSEID") Then
                       oPropSpec = oComp.Symbol.ItemID
                     Else
-                      ' A quantity column matches no property, so its cell is read into nQuantity
-                      ' and the column is passed over; the value then scales numeric properties in
-                      ' later columns.
+                      ' A quantity column matches no property and is passed over; nQuantity
+                      ' already holds its value, read before the row's columns.
                       If sColName.ToUpperInvariant = "QTY" Or sColName.ToUpperInvariant = "QUANTITY" Then
                         nQuantity = oHoseListTable.Cells(nRowIndex, nColumnIndex).Value
                       End If
@@ -147,7 +159,7 @@ Partial Public Class HyDrawObjectsManager
                         If drgSettings.ComponentItemIDSeparator = Settings.EnumItemIDSeparator.escLine Then
                           sConn1Symbol = "-"
                         End If
-                        Dim nQty As Integer
+                        Dim nQty As Integer = 0
                         Dim sConn1 As String
                         Dim sConn2 As String
 
@@ -216,7 +228,7 @@ Partial Public Class HyDrawObjectsManager
                             '------------------------------------------------------------------------------------------------------
                             If sConn2.ToUpperInvariant <> oPropSpec.Value.ToUpperInvariant And sConn1 <> "" Then
                               SetCustomData(oHoseListTable, nRowIndex, nColumnIndex, "HOSEID", sConn1 & sConn1Symbol & sConn2Base, oPropSpec.Datatype)
-                            ElseIf sConn2.ToUpperInvariant <> sConn2Base Then
+                            ElseIf sConn2.ToUpperInvariant <> sConn2Base.ToUpperInvariant Then
                               SetCustomData(oHoseListTable, nRowIndex, nColumnIndex, "HOSEID", sConn2Base, oPropSpec.Datatype)
                             End If
                           Else
@@ -252,7 +264,7 @@ Partial Public Class HyDrawObjectsManager
 
                       Dim sNewCompPropValue As String = oPropSpec.Value
 
-                      If oPropSpec.Datatype = PropertySpec.EnumDataType.dtPassThruNumber + PropertySpec.EnumDataType.dtDoubleNumber + PropertySpec.EnumDataType.dtInteger Then
+                      If oPropSpec.Datatype = PropertySpec.EnumDataType.dtPassThruNumber Or oPropSpec.Datatype = PropertySpec.EnumDataType.dtDoubleNumber Or oPropSpec.Datatype = PropertySpec.EnumDataType.dtInteger Then
                         ' This branch multiplies a non-blank numeric value by nQuantity. Blank
                         ' values stay blank, so CDbl is never given empty text.
                         If oPropSpec.Value.Trim <> String.Empty Then sNewCompPropValue = CDbl(oPropSpec.Value) * nQuantity
@@ -316,12 +328,13 @@ Partial Public Class HyDrawObjectsManager
                     ' The row is flagged through "IsChanged" custom data, which other code can
                     ' read to find the changed rows.
                     oHoseListTable.Rows(nRowIndex).SetCustomData("IsChanged", "True")
+                    bTableChanged = True
                   End If
                 End If
 
               Next
             Next
-            If bChanged = True Then
+            If bTableChanged = True Then
               ' The application name is registered in the same transaction before it is used as
               ' the first entry of the table's XData.
               RegisterXDataApp(oDoc, oTransx, "VESTHyDrawHoseList")
