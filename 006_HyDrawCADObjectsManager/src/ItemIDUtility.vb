@@ -334,6 +334,7 @@ Class ItemIDUtility
                     End If
                     If isEnvelope Then
                         oSymbolProperty.UpdateEnvelopeDisplayText(IdenticalItemDetails.ObjectID, "ItemID", sItemIDValue)
+                        CType(oHydrawSystem.Envelopes.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.ItemID.Value = IdenticalItemDetails.ItemID
                         If CType(oHydrawSystem.Envelopes.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.AssemblyID Is Nothing = False Then
                             sAssemblyID = CType(oHydrawSystem.Envelopes.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.AssemblyID.Value
                         Else
@@ -343,6 +344,7 @@ Class ItemIDUtility
                         ' The identical component's AssemblyID is written back with the value read
                         ' from it.
                         oSymbolProperty.UpadateItemID(IdenticalItemDetails.ObjectID, sItemIDValue)
+                        CType(oHydrawSystem.Components.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.ItemID.Value = IdenticalItemDetails.ItemID
                         If CType(oHydrawSystem.Components.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.AssemblyID Is Nothing = False Then
                             CType(oHydrawSystem.Components.ItembyNameID(IdenticalItemDetails.Handle), ComponentBase).Symbol.AssemblyID.Value = sAssemblyID
                         End If
@@ -534,7 +536,7 @@ Class ItemIDUtility
             End If
             ' With DisplayItemIDAsNo1 the component itself carries sub-item 1 (see
             ' AssignNewItemIDToComponent), so 1 is reserved.
-            If DRGSetting.DisplayItemIDAsNo1 Then
+            If DRGSetting.DisplayItemIDAsNo1 And Not ItemSeqNumberSortedList.ContainsKey(1) Then
                 ItemSeqNumberSortedList.Add(1, 1)
             End If
 
@@ -806,9 +808,9 @@ Class ItemIDUtility
 
                                         If IsEnvelop = True Then
                                             If sAssemblyID <> "" And strItemIDOfAccessory <> "" Then
-                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, oAccessory.NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
+                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, oAccessory.NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
                                             Else
-                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, oAccessory.NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
+                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, oAccessory.NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
                                             End If
                                             If IncludeAccessoryItemID Then
                                                 If ischildentity Then
@@ -819,9 +821,9 @@ Class ItemIDUtility
                                             End If
                                         Else
                                             If sAssemblyID <> "" And strItemIDOfAccessory <> "" Then
-                                                oSymbolProperty.UpdateAccessoryItemID(SymbolID, oAccessory.NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
+                                                oSymbolProperty.UpdateAccessoryItemID(SymbolID, oAccessory.NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
                                             Else
-                                                oSymbolProperty.UpdateAccessoryItemID(SymbolID, oAccessory.NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
+                                                oSymbolProperty.UpdateAccessoryItemID(SymbolID, oAccessory.NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
                                             End If
                                             If IncludeAccessoryItemID Then
                                                 If ischildentity Then
@@ -841,9 +843,9 @@ Class ItemIDUtility
                                         HydAccessories.Item(j).ItemID.Value = strItemIDOfAccessory
                                         If IsEnvelop = True Then
                                             If sAssemblyID <> "" And strItemIDOfAccessory <> "" Then
-                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, HydAccessories.Item(j).NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
+                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, HydAccessories.Item(j).NameID, sAssemblyID & sDot & strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
                                             Else
-                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, HydAccessories.Item(j).NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, i)
+                                                oSymbolProperty.UpdateEnvelopeAccessoryID(SymbolID, HydAccessories.Item(j).NameID, strItemIDOfAccessory, DRGSetting.ItemIDTextSize, IncludeAccessoryItemID, j)
                                             End If
                                             If IncludeAccessoryItemID Then
                                                 If ischildentity Then
@@ -1210,7 +1212,11 @@ Class ItemIDUtility
 
         End Try
 
-        Return itemID
+        Dim parsedItemID As Integer
+        If Integer.TryParse(itemID, parsedItemID) Then
+            Return parsedItemID
+        End If
+        Return -1
 
     End Function
 
@@ -1902,7 +1908,7 @@ Class ItemIDUtility
                         'For calculating the seq no based on Accssory
                         strTmp = RemoveCompIDFromAccessoryItemID(strTmp, CompItemID, DRGSettings)
 
-                        If DRGSettings.AccessoryItemIDCount <> Settings.EnumItemIDCount.Count_Alphabetic Or Not IsNumeric(strTmp.Substring(0, 1)) Then
+                        If strTmp <> String.Empty AndAlso (DRGSettings.AccessoryItemIDCount <> Settings.EnumItemIDCount.Count_Alphabetic Or Not IsNumeric(strTmp.Substring(0, 1))) Then
                             If DRGSettings.GroupByComponentCode = False Then
                                 GetItemIDDetailsOfAccessory(strTmp, oAccessory, oEnvelope.Symbol.ShapeID, CompCodeOrISOPrefix, ForAccessory, ItemSeqNumberSortedList, ItemCountList, DRGSettings, ModelCode, IdenticalItemDetails, ItemSeqNumCollection)
                             Else
@@ -2520,18 +2526,24 @@ Class ItemIDUtility
             Return String.Empty
         End If
         Dim NewNumFound As String = String.Empty
+        Dim BelowStartCount As Integer = 0
+        For i As Integer = 0 To ItemSeqNumberSortedList.Count - 1
+            If ItemSeqNumberSortedList.GetByIndex(i) < ItemSeqStartNum Then
+                BelowStartCount = BelowStartCount + 1
+            End If
+        Next
 
-        If ItemSeqNumberSortedList.GetByIndex(ItemSeqNumberSortedList.Count - 1) = ItemSeqStartNum + (ItemSeqNumberSortedList.Count - 1) Then
+        If ItemSeqNumberSortedList.GetByIndex(ItemSeqNumberSortedList.Count - 1) = ItemSeqStartNum + (ItemSeqNumberSortedList.Count - 1 - BelowStartCount) Then
             'No Gap is there
             NewNumFound = CStr(ItemSeqNumberSortedList.GetByIndex(ItemSeqNumberSortedList.Count - 1) + 1)
             Return NewNumFound
         Else
             'Gap is there
             For i As Integer = 0 To ItemSeqNumberSortedList.Count - 1
-                ' Numbers below the start still take up positions: start 10 with {3,10,11} gives
-                ' 12.
-                If ItemSeqNumberSortedList.GetByIndex(i) > ItemSeqStartNum And ItemSeqNumberSortedList.GetByIndex(i) <> i + ItemSeqStartNum Then
-                    NewNumFound = CStr(i + ItemSeqStartNum)
+                ' Numbers below the start take up no positions: start 10 with {3,10,12} gives
+                ' 11.
+                If ItemSeqNumberSortedList.GetByIndex(i) > ItemSeqStartNum And ItemSeqNumberSortedList.GetByIndex(i) <> i - BelowStartCount + ItemSeqStartNum Then
+                    NewNumFound = CStr(i - BelowStartCount + ItemSeqStartNum)
                     Return NewNumFound
                 End If
             Next
@@ -2737,17 +2749,13 @@ Class ItemIDUtility
                         End If
                     Next
                 Else
-                    Dim decimalpart As Integer = 0
+                    Dim decimalpart As Integer = Asc(ChrPart) - 64
                     Dim wholepart As String = ChrPart
-                    For j As Integer = ItemIDStratWith.Length - 2 To 1 Step -1
+                    For j As Integer = ItemIDStratWith.Length - 2 To 0 Step -1
 
                         Dim alphaPart As String = ItemIDStratWith.Substring(j, 1)
                         If Not IsNumeric(alphaPart) Then
-                            If decimalpart = 0 Then
-                                decimalpart = Asc(alphaPart) - 64
-                            Else
-                                decimalpart = Asc(alphaPart) - 1664 + decimalpart
-                            End If
+                            decimalpart = decimalpart + (Asc(alphaPart) - 64) * 26 ^ wholepart.Length
                             wholepart = alphaPart & wholepart
                         Else
                             Return decimalpart
