@@ -181,8 +181,7 @@ Public Class ClsUpdateDrawing
     Dim maxpt As Point3d = chBlocRef.GeometryExtentsBestFit.MaxPoint
     ' The rectangle is built flat at Z = 0 from the best-fit extents.
     Dim midPt As Point3d = New Point3d((minpt.X + maxpt.X) / 2, (minpt.Y + maxpt.Y) / 2, 0)
-    Dim acPoly As Autodesk.AutoCAD.DatabaseServices.Polyline
-    acPoly = CreatePolyline(minpt, maxpt, midPt)
+    Using acPoly As Autodesk.AutoCAD.DatabaseServices.Polyline = CreatePolyline(minpt, maxpt, midPt)
     Dim blkTblRecEnum As BlockTableRecordEnumerator = blkTblRec.GetEnumerator()
     While blkTblRecEnum.MoveNext()
       Dim objDbObject As DBObject = acTrans.GetObject(blkTblRecEnum.Current, OpenMode.ForRead)
@@ -202,6 +201,7 @@ Public Class ClsUpdateDrawing
         End If
       End If
     End While
+    End Using
     Return String.Empty
   End Function
 
@@ -622,7 +622,7 @@ Public Class ClsUpdateDrawing
         AppendStr += " InternalName = " & Chr(34) & "ConnectionType" & Chr(34)
         AppendStr += " DisplayName = " & Chr(34) & oresManager.GetString("Connector") & Chr(34)
         If oLineType <> "" Then
-          AppendStr += " Value = " & Chr(34) & oLineType & Chr(34)
+          AppendStr += " Value = " & Chr(34) & System.Security.SecurityElement.Escape(oLineType) & Chr(34)
         Else
           AppendStr += " Value = " & Chr(34) & "" & Chr(34)
         End If
@@ -640,7 +640,7 @@ Public Class ClsUpdateDrawing
         ElseIf oConnectionType.ToUpperInvariant = "PILOT" Then
           AppendStr += " Value = " & Chr(34) & "Control" & Chr(34)
         Else
-          AppendStr += " Value = " & Chr(34) & oConnectionType & Chr(34)
+          AppendStr += " Value = " & Chr(34) & System.Security.SecurityElement.Escape(oConnectionType) & Chr(34)
         End If
         AppendStr += " SortKey = " & Chr(34) & String.Empty & Chr(34)
         AppendStr += " DataType = " & Chr(34) & String.Empty & Chr(34)
