@@ -205,9 +205,9 @@ Partial Public Class HyDrawObjectsManager
                                                     End If
 
                                                 Else
-                                                    ' Symbol path: the row must also contain the
-                                                    ' symbol's own handle, compared case-sensitively.
-                                                    If oHandle.Contains(oSymbolHandle) Then
+                                                    ' Symbol path: one of the row's keys must hold the
+                                                    ' symbol's own handle, e.g. "Key26_Comp" for 26.
+                                                    If oHandle.ToUpperInvariant.Split(";"c).Any(Function(h) h.Replace("KEY", "").Split("_"c)(0) = oSymbolHandle) Then
 
                                                         For clmIndex = 0 To mPartListTable.Columns.Count - 1
                                                             Dim css As Boolean = True
