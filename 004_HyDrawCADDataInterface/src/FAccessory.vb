@@ -239,11 +239,14 @@ Public Class FAccessory
             Dim filePath As String = oUtil.SearchCriteriaSettingsFile
             If File.Exists(filePath) Then
                 Dim reader As IO.StreamReader = Nothing
-                reader = New StreamReader(filePath)
-                ' The whole settings object is replaced by the file contents; nothing from the
-                ' empty instance is kept.
-                SearchCriteriaSettings = CType(xSerial.Deserialize(reader), SearchCriteria)
-                reader.Close()
+                Try
+                    reader = New StreamReader(filePath)
+                    ' The whole settings object is replaced by the file contents; nothing from the
+                    ' empty instance is kept.
+                    SearchCriteriaSettings = CType(xSerial.Deserialize(reader), SearchCriteria)
+                Finally
+                    If reader IsNot Nothing Then reader.Close()
+                End Try
             Else
                 ' A missing file leaves the caller holding the defaults (no property fields).
                 SearchCriteriaSettings = New SearchCriteria

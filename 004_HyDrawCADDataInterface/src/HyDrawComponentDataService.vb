@@ -1001,10 +1001,9 @@ Public Class HyDrawComponentDataService
         Dim xmlManuSetting As New ManufacturersSettings
         Try
             Dim xRead As New XmlSerializer(GetType(ManufacturersSettings))
-            Dim readSim As New StreamReader(strPath)
-            xmlManuSetting = CType(xRead.Deserialize(readSim), ManufacturersSettings)
-
-            readSim.Close()
+            Using readSim As New StreamReader(strPath)
+                xmlManuSetting = CType(xRead.Deserialize(readSim), ManufacturersSettings)
+            End Using
 
             ' The array is sized from the deserialised name list, so three ManufacturerName
             ' entries give a three-element array in file order.

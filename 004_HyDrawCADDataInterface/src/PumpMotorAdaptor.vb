@@ -164,6 +164,7 @@ Public Class PumpMotorAdaptor
         DataSheet = frmGetmvm.SelectModelDataSheet
         ' Reports which source radio was checked whether the dialog ended with OK or Cancel.
         OnLineData = frmGetmvm.rbVESTOnlineData.Checked
+        frmGetmvm.Dispose()
     End Function
 
     ''' <summary>
@@ -606,7 +607,7 @@ Public Class PumpMotorAdaptor
             Next
 
             If IsSavedNodeExists Then
-                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(0).IsChecked = False And ComManufacturer.Items.Count > 1 Then
+                If mvarVESTOnlineDataSettings.Manufacturers.ManufacturerNames(0).IsChecked = False And ComManufacturer.Items.Count > 1 And ComManufacturer.Items.Contains(resManager.GetString("All")) = False Then
                     ComManufacturer.Items.Insert(0, resManager.GetString("All"))
                 End If
                 ComManufacturer.SetItemChecked(0, True)
@@ -636,7 +637,8 @@ Public Class PumpMotorAdaptor
     ''' <summary>
     ''' Checks for IsChecked flags first, then deserializes the manufacturer settings. A missing
     ''' file yields a new empty ManufacturersSettings. A deserialization error is dropped and leaves
-    ''' the field as it was. The return value is only the flag check.
+    ''' the field as it was, or empty settings with a False flag when there were none. The return
+    ''' value is only the flag check.
     ''' </summary>
     Private Function GetOnlineManufacturer() As Boolean
         '' Read XML File
@@ -647,15 +649,18 @@ Public Class PumpMotorAdaptor
         Try
             If File.Exists(OnlineAccessFilePath) Then
                 Dim xmlSerial = New System.Xml.Serialization.XmlSerializer(GetType(ManufacturersSettings))
-                Dim reader As New StreamReader(OnlineAccessFilePath)
-                mvarVESTOnlineDataSettings = xmlSerial.Deserialize(reader)
-                reader.Close()
+                Using reader As New StreamReader(OnlineAccessFilePath)
+                    mvarVESTOnlineDataSettings = xmlSerial.Deserialize(reader)
+                End Using
             Else
                 mvarVESTOnlineDataSettings = New ManufacturersSettings
             End If
 
         Catch ex As Exception
-
+            If mvarVESTOnlineDataSettings Is Nothing Then
+                mvarVESTOnlineDataSettings = New ManufacturersSettings
+                IsSelectedNodeExist = False
+            End If
         End Try
         Return IsSelectedNodeExist
     End Function
@@ -1245,10 +1250,13 @@ Public Class PumpMotorAdaptor
             If File.Exists(path) Then
                 'Open the xml file into a reader
                 Dim reader As System.IO.StreamReader = Nothing
-                reader = New System.IO.StreamReader(path)
-                ' deserialize the data and read it from the object
-                SearchCriteriaSettings = xmlSerial.Deserialize(reader)
-                reader.Close()
+                Try
+                    reader = New System.IO.StreamReader(path)
+                    ' deserialize the data and read it from the object
+                    SearchCriteriaSettings = xmlSerial.Deserialize(reader)
+                Finally
+                    If reader IsNot Nothing Then reader.Close()
+                End Try
             Else
                 SearchCriteriaSettings = New Settings.SearchCriteria()
             End If
