@@ -421,6 +421,7 @@ Partial Public Class PropertyManager
                         oCompObject.LinkedData.LinkedGeometries = oLinkedGeometries
                     End If
                 End If
+                objFLinkCADFile.Dispose()
                 ' Runs whether or not the dialog returned OK.
                 oSymbolProperty.SavelinkedData(oSeletedent, oCompObject.LinkedData)
                 otrans.Commit()
@@ -508,6 +509,7 @@ Partial Public Class PropertyManager
                         oSymbolProperty.SavelinkedData(oSeletedent, oCompObject.LinkedData)
                     End If
                 End If
+                objFLinkDocument.Dispose()
             End If
         Catch ex As System.Exception
         End Try
