@@ -79,6 +79,7 @@ Partial Class ConnectionLineSize
         Me.Cancel_Button.Size = New System.Drawing.Size(75, 25)
         Me.Cancel_Button.TabIndex = 1
         Me.Cancel_Button.Text = "Cancel"
+        Me.Cancel_Button.CausesValidation = False
         '
         'OK_Button
         '

@@ -1381,25 +1381,27 @@ Public Class ConnectionLineSize
     End Sub
 
     ''' <summary>
-    ''' Warns about non-numeric flow but does not set e.Cancel, so focus still leaves the box and
-    ''' the text stays as typed.
+    ''' Warns about non-numeric flow and cancels, so focus stays in the box and OK does not write
+    ''' the text.
     ''' </summary>
     Private Sub TxtFlow_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TxtFlow.Validating
         If TxtFlow.Text <> String.Empty Then
             If IsNumeric(TxtFlow.Text) = False Then
                 MsgBox(resManager.GetString("EnterNumericValueForFlow"), MsgBoxStyle.OkOnly, Me.Text)
+                e.Cancel = True
             End If
         End If
 
     End Sub
 
     ''' <summary>
-    ''' Same check for the pressure box; the text is again kept and focus moves on.
+    ''' Same check for the pressure box.
     ''' </summary>
     Private Sub txtPressure_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TxtPressure.Validating
         If TxtPressure.Text <> String.Empty Then
             If IsNumeric(TxtPressure.Text) = False Then
                 MsgBox(resManager.GetString("EnterNumericValueForFlow"), MsgBoxStyle.OkOnly, Me.Text)
+                e.Cancel = True
             End If
         End If
     End Sub
