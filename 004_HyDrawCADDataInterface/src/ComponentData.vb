@@ -90,6 +90,10 @@ Public Class ComponentData : Implements IDisposable
                 clientHyDraw32BitDataService.Open()
                 clientHyDraw32BitDataService.OpenConnection_ComponentData(ProjectPath.DataPath.ToString)
             Catch ex As Exception
+                If clientHyDraw32BitDataService IsNot Nothing Then
+                    clientHyDraw32BitDataService.Abort()
+                    clientHyDraw32BitDataService = Nothing
+                End If
                 ' Exceptions are matched by type name, so a ProtocolException or
                 ' EndpointNotFoundException gets the restart-service message. Any other exception
                 ' shows the generic component-data text followed by the exception message.
@@ -141,6 +145,7 @@ Public Class ComponentData : Implements IDisposable
 
         Catch ex As Exception
             MsgBox(oResManager.GetString("Error") & ex.Message)
+            If Me.clientHyDraw32BitDataService IsNot Nothing Then Me.clientHyDraw32BitDataService.Abort()
         End Try
         ' Reached for every case except an Opened channel or a successful open from Created. The
         ' old reference is dropped, and a freshly configured client takes its place in the field.
@@ -152,6 +157,7 @@ Public Class ComponentData : Implements IDisposable
             clientHyDraw32BitDataService.OpenConnection_ComponentData(oPath.DataPath.ToString)
             oPath = Nothing
         Catch ex As Exception
+            If clientHyDraw32BitDataService IsNot Nothing Then clientHyDraw32BitDataService.Abort()
             If ex.GetType().Name = "ProtocolException" Or ex.GetType().Name = "EndpointNotFoundException" Then
                 MsgBox(oResManager.GetString("ErrorInConnectingToWindowsServiceHyDraw32BitDataServicePleaseRestartService"), MsgBoxStyle.OkOnly, msgCaption)
             Else
@@ -172,7 +178,7 @@ Public Class ComponentData : Implements IDisposable
     ''' <summary>
     ''' Standard dispose pattern. With disposing True in service mode, it ends the session with
     ''' CloseConnection_ComponentData and ignores any error from that call. It then closes the
-    ''' channel only when it is Created or Opened, because Close on a Faulted channel throws.
+    ''' channel when it is Created or Opened and aborts it otherwise, as Close on Faulted throws.
     ''' Finally it clears the field and marks the object disposed. The local manager is released
     ''' outside the disposed check; repeat calls do nothing because the field is set to Nothing
     ''' after the first release.
@@ -194,6 +200,8 @@ Public Class ComponentData : Implements IDisposable
                             If ((Me.clientHyDraw32BitDataService.State = CommunicationState.Created) _
                                         Or (Me.clientHyDraw32BitDataService.State = CommunicationState.Opened)) Then
                                 Me.clientHyDraw32BitDataService.Close()
+                            Else
+                                Me.clientHyDraw32BitDataService.Abort()
                             End If
                         End Try
                     End If
@@ -1562,7 +1570,7 @@ Public Class ComponentData : Implements IDisposable
                     ' The dialog takes its texts from the same resource manager, which must be set
                     ' before the form is created.
                     SelectComponentType.SetResourceManager(oResManager)
-                    Dim oForm As New SelectComponentType(oApplicationID, True)
+                    Using oForm As New SelectComponentType(oApplicationID, True)
                     If oForm.ShowDialog() = DialogResult.OK Then
                         oCompTypeID = GetCompTypeIDFromCompType(oForm.SelectedItem, oApplicationID)
                         ' Custom properties of the type the user chose. They are used only to find
@@ -1641,10 +1649,10 @@ Public Class ComponentData : Implements IDisposable
                         ' The chosen type's name replaces the accessory's component type just
                         ' before the save.
                         oCompType = oForm.SelectedItem
-                        oForm = Nothing
                     Else
                         Exit Sub
                     End If
+                    End Using
                 Else
                     Exit Sub
                 End If
@@ -1688,7 +1696,7 @@ Public Class ComponentData : Implements IDisposable
                 If MsgBox(oResManager.GetString("ComponentType") & " '" & oNewAccessory.ComponentType & "' " & oResManager.GetString("IsNotAvailableInLibraryDoYouWantToAssignAnEquivalentComponentType") & "?", Microsoft.VisualBasic.MsgBoxStyle.YesNo, msgCaption) = MsgBoxResult.Yes Then
                     SelectComponentType.SetResourceManager(oResManager)
 
-                    Dim oForm As New SelectComponentType(oApplicationID, True)
+                    Using oForm As New SelectComponentType(oApplicationID, True)
                     If oForm.ShowDialog() = DialogResult.OK Then
                         oCompTypeID = GetCompTypeIDFromCompType(oForm.SelectedItem, oApplicationID)
 
@@ -1756,10 +1764,10 @@ Public Class ComponentData : Implements IDisposable
                             Exit Sub
                         End If
                         oCompType = oForm.SelectedItem
-                        oForm = Nothing
                     Else
                         Exit Sub
                     End If
+                    End Using
 
                 Else
                     Exit Sub
@@ -2559,7 +2567,7 @@ Public Class ComponentData : Implements IDisposable
         If oCompTypeID = 0 Then 'If Component type does not exists in Comptype table
             If MsgBox(oResManager.GetString("ComponentType") & " " & componentType & " " & oResManager.GetString("IsNotAvailableInLibraryDoYouWantToAssignAnEquivalentComponentType") & "?", Microsoft.VisualBasic.MsgBoxStyle.YesNo, msgCaption) = vbYes Then
                 SelectComponentType.SetResourceManager(oResManager)
-                Dim oForm As New SelectComponentType(ApplicationID, False)
+                Using oForm As New SelectComponentType(ApplicationID, False)
                 If oForm.ShowDialog() = DialogResult.OK Then
                     oCompTypeID = GetCompTypeIDFromCompType(oForm.SelectedItem, ApplicationID)
 
@@ -2607,7 +2615,7 @@ Public Class ComponentData : Implements IDisposable
                 Else
                     Exit Sub
                 End If
-                oForm = Nothing
+                End Using
             Else
                 Exit Sub
             End If
@@ -2672,7 +2680,7 @@ Public Class ComponentData : Implements IDisposable
             If oCompTypeID = 0 Then 'If Component type does not exists in Comptype table
                 If MsgBox(oResManager.GetString("ComponentType") & " " & componentType & " " & oResManager.GetString("IsNotAvailableInLibraryDoYouWantToAssignAnEquivalentComponentType") & "?", Microsoft.VisualBasic.MsgBoxStyle.YesNo, msgCaption) = vbYes Then
                     SelectComponentType.SetResourceManager(oResManager)
-                    Dim oForm As New SelectComponentType(ApplicationID, False)
+                    Using oForm As New SelectComponentType(ApplicationID, False)
                     If oForm.ShowDialog() = DialogResult.OK Then
                         ' Once the user has chosen a type, the lookup uses the public wrapper,
                         ' which also routes to the service.
@@ -2717,7 +2725,7 @@ Public Class ComponentData : Implements IDisposable
                     Else
                         Exit Sub
                     End If
-                    oForm = Nothing
+                    End Using
                 Else
                     Exit Sub
                 End If

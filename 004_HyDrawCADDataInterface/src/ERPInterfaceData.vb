@@ -79,6 +79,7 @@ Public Class ERPInterfaceData
                clientHyDraw32BitDataService.Open()
                clientHyDraw32BitDataService.OpenConnection_ERPInterface(OERPExcelPath)
            Catch ex As Exception
+               If Not clientHyDraw32BitDataService Is Nothing Then clientHyDraw32BitDataService.Abort()
                ' This compares the exact simple type name. These two types get the
                ' restart-service message, and every other type, including subclasses, gets the
                ' generic one.
@@ -106,6 +107,10 @@ Public Class ERPInterfaceData
                    ' Dispose closes the ComponentData one.
                    clientHyDraw32BitDataService.OpenConnection_ComponentData(OERPExcelPath)
                Catch ex As Exception
+                   If Not clientHyDraw32BitDataService Is Nothing Then
+                       clientHyDraw32BitDataService.Abort()
+                       clientHyDraw32BitDataService = Nothing
+                   End If
                    ' Connection errors are shown rather than thrown, so the object is still built
                    ' and the next read goes through returnClientHyDraw32BitDataService.
                    If ex.GetType().Name = "ProtocolException" Or ex.GetType().Name = "EndpointNotFoundException" Then
