@@ -352,13 +352,13 @@ Public Class HyDrawGenData
 
                 Else
                     ' Only this factor path turns a comma decimal separator into a point
-                    ' before CDbl; the temperature formulas parse oValue as given.
+                    ' and parses invariantly; the temperature formulas parse oValue as given.
                     oValue = oValue.Replace(",", ".")
                     ' The factor belongs to the ordered pair, so From and To must not be
                     ' swapped. The value is multiplied by it: for example, 2 with a factor of
                     ' 25.4 gives 50.8 before rounding.
                     cFactor = GetUnitConversionFactor(FromPropId, ToPropID)
-                    Value = Math.Round(CDbl(oValue) * cFactor, unitprecision)
+                    Value = Math.Round(Double.Parse(oValue, System.Globalization.CultureInfo.InvariantCulture) * cFactor, unitprecision)
                 End If
                 ' Second rounding by magnitude on top of the unit precision. Values of 100 or
                 ' more keep no decimals, 10 to under 100 keep one, 1 to under 10 keep two, and
@@ -442,7 +442,7 @@ Public Class HyDrawGenData
                     ' Same comma normalization and factor lookup as the ID-only overload.
                     oValue = oValue.Replace(",", ".")
                     cFactor = GetUnitConversionFactor(FromPropId, ToPropID)
-                    Value = Math.Round(CDbl(oValue) * cFactor, unitprecision)
+                    Value = Math.Round(Double.Parse(oValue, System.Globalization.CultureInfo.InvariantCulture) * cFactor, unitprecision)
                 End If
                 ' Same magnitude rounding as the ID-only overload, so both give identical
                 ' strings for the same value and precision.
@@ -602,7 +602,7 @@ Public Class HyDrawGenData
                 oValue = oValue.Replace(",", ".")
                 cFactor = GetUnitConversionFactor(FromPropId, ToPropID)
 
-                Value = Math.Round(CDbl(oValue) * cFactor, unitprecision)
+                Value = Math.Round(Double.Parse(oValue, System.Globalization.CultureInfo.InvariantCulture) * cFactor, unitprecision)
                 ' As in the core converter: 0, 1, 2 or 3 decimals for values of 100 or more,
                 ' 10 to 100, 1 to 10, and below 1.
                 If Value >= 100 Then
