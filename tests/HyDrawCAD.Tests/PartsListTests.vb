@@ -224,26 +224,59 @@ Public Class PartsListTests
     ''' <summary>
     ''' Grouping by the drawing's item ID settings: identical rows whose numbers share the base
     ''' before the dash (option 2), the dot (option 3), the letters (option 1) or are equal (option
-    ''' 4) become one row of that base, quantity 2; a row of another model stays apart.
+    ''' 4) become one row of that base, quantity 2; a row of another model stays apart. An
+    ''' assembly prefix ("1.") is taken off the front only: 1.1.1 and 1.1.2 become 1.1.
     ''' </summary>
     <Theory>
     <InlineData("NamingFormatOption1", "4A", "4B")>
     <InlineData("NamingFormatOption2", "4-1", "4-2")>
     <InlineData("NamingFormatOption3", "4.1", "4.2")>
     <InlineData("NamingFormatOption4", "4", "4")>
-    Public Sub GroupingMergesIdenticalItemsByTheirBaseNumber(ByVal sOption As String, ByVal sFirst As String, ByVal sSecond As String)
+    <InlineData("NamingFormatOption3", "1.1.1", "1.1.2", "1.")>
+    Public Sub GroupingMergesIdenticalItemsByTheirBaseNumber(ByVal sOption As String, ByVal sFirst As String, ByVal sSecond As String, Optional ByVal sAssembly As String = "")
         FPartsList.SetResourceManager(New VestLocalization.ResManager)
         Using oForm As New FPartsList(New ObjectIdCollection)
             Dim oTable As New Data.DataTable
             For Each sColumn As String In {"ItemID", "Quantity", "ModelCode", "Name", "ComponentType", "AssemblyID"}
                 oTable.Columns.Add(sColumn)
             Next
-            oTable.Rows.Add(sFirst, "1", "DV-10", "", "Valve", "")
+            oTable.Rows.Add(sFirst, "1", "DV-10", "", "Valve", sAssembly)
             oTable.Rows.Add("5", "1", "PU-20", "", "Pump", "")
-            oTable.Rows.Add(sSecond, "1", "DV-10", "", "Valve", "")
+            oTable.Rows.Add(sSecond, "1", "DV-10", "", "Valve", sAssembly)
             GetType(FPartsList).GetField("partsListTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oForm, oTable)
             GetType(FPartsList).GetMethod(sOption).Invoke(oForm, Nothing)
-            Assert.Equal({sFirst.Substring(0, 1) & "|2", "5|1", sSecond & "|NA"}, oTable.Rows.Cast(Of Data.DataRow)().Select(Function(r) r("ItemID") & "|" & r("Quantity")))
+            Assert.Equal({sAssembly & sFirst.Substring(sAssembly.Length, 1) & "|2", "5|1", sSecond & "|NA"}, oTable.Rows.Cast(Of Data.DataRow)().Select(Function(r) r("ItemID") & "|" & r("Quantity")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A grouped row's price (a currency property, data type 5) is multiplied by its quantity in
+    ''' the number's own form whatever the culture: under de-DE, 12.5 times 3 is 37.5 and 12,5
+    ''' times 3 is 37,5.
+    ''' </summary>
+    <Theory>
+    <InlineData("12.5", "37.5")>
+    <InlineData("12,5", "37,5")>
+    Public Sub GroupedPriceIsMultipliedByTheQuantity(ByVal sPrice As String, ByVal sTotal As String)
+        FPartsList.SetResourceManager(New VestLocalization.ResManager)
+        Using oConn As New OdbcConnection("Driver=SQLite3;Database=" & Path.Combine(New HyDrawCAD2022_Utility.CUtility().DataPath, "HyDrawData.db") & ";")
+            oConn.Open()
+            Call New OdbcCommand("INSERT OR IGNORE INTO Property (PropertyID, InternalName, DisplayName, PropertyDataType) VALUES (105, 'ListPrice', 'List Price', 5)", oConn).ExecuteNonQuery()
+        End Using
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Using oForm As New FPartsList(New ObjectIdCollection)
+            Dim oTable As New Data.DataTable
+            oTable.Columns.Add("Quantity")
+            oTable.Columns.Add("ListPrice")
+            oTable.Rows.Add("3", sPrice)
+            GetType(FPartsList).GetField("partsListTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oForm, oTable)
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                GetType(FPartsList).GetMethod("UpdateCurrencyPropsByQauntity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oForm, Nothing)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = oCulture
+            End Try
+            Assert.Equal(sTotal, oTable.Rows(0)("ListPrice"))
         End Using
     End Sub
 
