@@ -102,7 +102,8 @@ Public Class ObjectsManagerTests
     ''' <summary>
     ''' COPY numbers the copy by the drawing's naming style: the next number, or with identical
     ''' models grouped the source's number with counts (the source relabelled too), joined by the
-    ''' component separator (AlphaSequential relabels the source without one).
+    ''' component separator (AlphaSequential relabels the source without one). Numbers below the
+    ''' start take no place: from 2, with 1 and the pump's 4 used, the copy gets the free 2.
     ''' </summary>
     <Theory>
     <InlineData(Settings.EnumNamingStyle.Sequential, False, Settings.EnumItemIDSeparator.Dot, "1", "3")>
@@ -110,8 +111,10 @@ Public Class ObjectsManagerTests
     <InlineData(Settings.EnumNamingStyle.DotBased, False, Settings.EnumItemIDSeparator.Dot, "1", "3")>
     <InlineData(Settings.EnumNamingStyle.HyphenBased, True, Settings.EnumItemIDSeparator.Dash, "1-1", "1-2")>
     <InlineData(Settings.EnumNamingStyle.AlphaSequential, True, Settings.EnumItemIDSeparator.None, "1A", "1B")>
-    Public Sub CopyNumbersTheCopy(ByVal eStyle As Settings.EnumNamingStyle, ByVal bGroup As Boolean, ByVal eSeparator As Settings.EnumItemIDSeparator, ByVal sSource As String, ByVal sCopy As String)
-        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = eStyle, .CompGroupIdenticalItems = bGroup, .ComponentItemIDSeparator = eSeparator, .LastItemIDUsed = "2"})
+    <InlineData(Settings.EnumNamingStyle.DotBased, False, Settings.EnumItemIDSeparator.Dot, "1", "2", "2", "4")>
+    Public Sub CopyNumbersTheCopy(ByVal eStyle As Settings.EnumNamingStyle, ByVal bGroup As Boolean, ByVal eSeparator As Settings.EnumItemIDSeparator, ByVal sSource As String, ByVal sCopy As String, Optional ByVal sStart As String = "1", Optional ByVal sPump As String = Nothing)
+        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = eStyle, .CompGroupIdenticalItems = bGroup, .ComponentItemIDSeparator = eSeparator, .LastItemIDUsed = "2", .CompItemIDStartWith = sStart})
+        If sPump IsNot Nothing Then HyDrawObjectsManager.ActiveHydrawSystem.Components.ItembyNameID("30").Symbol.ItemID.Value = sPump
         Typed("COPY", "1A", "0,0", "50,-40", "")
         Assert.Equal({sSource, sCopy, sCopy}, Labels(oDoc))
     End Sub
