@@ -300,6 +300,26 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' EditAccessories on the valve, its accessory's description edited and OK pressed: the
+    ''' symbol's accessory has it.
+    ''' </summary>
+    <Fact>
+    Public Sub EditedAccessoryIsSavedOnOK()
+        Pick(34)
+        CatalogueFixture.Answering(Sub() Call New PropertyManager().EditAccessories(),
+            Sub(f)
+                Dim oGrid As PropertyGrid = CatalogueFixture.Controls(f).OfType(Of HyDrawSystem.Editproperties)().First(Function(c) c.Name = "EditModelproperties").propgrid
+                Dim oRows As IEnumerable(Of GridItem) = GetType(HyDrawSystem.HyDrawPropertyGrid).GetMethod("AllRows", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {oGrid})
+                Dim oRow As GridItem = oRows.First(Function(r) r.PropertyDescriptor?.Name = "Properties.Description")
+                oRow.GetType().GetMethod("SetValue").Invoke(oRow, {"20 micron element", Nothing})
+                CatalogueFixture.Press("BtnOk")(f)
+            End Sub)
+        Dim oRead As New HyDrawSystem.Component
+        Call New SymbolProperty(oDoc).ReadData(Id(34), oRead)
+        Assert.Equal("20 micron element", oRead.Accessories(0).ModelData.Item("Description").Value)
+    End Sub
+
+    ''' <summary>
     ''' Save of the valve's accessory (given a model code of its own) picked in the lower grid: the
     ''' library has its model.
     ''' </summary>
@@ -379,6 +399,20 @@ Public Class PropertyManagerTests
         oSystem = New HyDrawSystem.HyDSystem
         Call New SymbolProperty(oDoc).ReadSystemAccessory(oSystem)
         Assert.Equal(0, oSystem.Accessories.Count)
+    End Sub
+
+    ''' <summary>
+    ''' The System tab refreshed twice with a system accessory in the drawing: the system lists it once.
+    ''' </summary>
+    <Fact>
+    Public Sub SystemTabRefreshListsEachAccessoryOnce()
+        Tabs().SelectedIndex = 1
+        Dim oAccessories As New HyDrawSystem.Accessories
+        oAccessories.Add(New HyDrawSystem.Accessory With {.ComponentType = "Filter Element"})
+        Call New SymbolProperty(oDoc).SaveSystemAccessory(oAccessories)
+        HyDrawPropertyManager.RefreshHyDrawSystemTab()
+        HyDrawPropertyManager.RefreshHyDrawSystemTab()
+        Assert.Equal(1, CType(Grid(1).SelectedObject, HyDrawSystem.HyDSystem).Accessories.Count)
     End Sub
 
     ''' <summary>
