@@ -87,8 +87,18 @@ Public Class OnlineCatalogueTests
             Assert.Equal({"RV-100"}, Cells(New HyDrawComponentDataService().GetLinkedSymbolData("HD-1", {"Acme Hydraulics"}, "", "", "RELIEF_VALVE", 41, {"Flow", sFlow, ""}, {"="}, EnumUnitType.Imperial, 0, False, ""), "ModelCode"))
         End Using
         Assert.Equal({"RV-200|5076.32082"}, Cells(oTable, "ModelCode", "Pressure"))
+        Dim oGerman As DataTable = oTable.Copy()
         MDataInterface.ChangeTableValuesToCurrentUnitForFPT(oTable, EnumUnitType.Metric)
         Assert.Equal({"RV-200|350"}, Cells(oTable, "ModelCode", "Pressure"))
+        ' The same under a culture that writes a decimal comma.
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            MDataInterface.ChangeTableValuesToCurrentUnitForFPT(oGerman, EnumUnitType.Metric)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+        Assert.Equal({"RV-200|350"}, Cells(oGerman, "ModelCode", "Pressure"))
     End Sub
 
     <Fact>
