@@ -1036,7 +1036,7 @@ Module MDataInterface
 
         If oValue <> "" Then
             ' A comma decimal separator becomes a point before parsing, so "12,5" is read as 12.5.
-            oValue = oValue.Replace(",", ".") ''Fix for issue ID : 4580
+            oValue = oValue.Replace(",", ".")
             ' Example: 12.5 × 25.4 = 317.5.
             oResultValue = Double.Parse(oValue, System.Globalization.CultureInfo.InvariantCulture) * ConversionFactor
             ' At precision 2, 317.5 stays 317.5. The next step then rounds it to 318 because it is
