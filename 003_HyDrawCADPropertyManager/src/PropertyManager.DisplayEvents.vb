@@ -215,7 +215,7 @@ Partial Public Class PropertyManager
 
                         ' Visible = 1 means show. An existing envelope text is toggled, and a
                         ' missing one is created already visible.
-                        If CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1 Then
+                        If e.PropertyChanged.Visible = 1 Then
                             If oSymbolProperty.EnvelopeDisplayTextExist(ent.Id, e.PropertyChanged.InternalName & index1) Then
                                 oSymbolProperty.ShowHideEnvelopeDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, True)
                             Else
@@ -229,21 +229,21 @@ Partial Public Class PropertyManager
                     Else
                         ' For plain symbols an existing text is toggled. A missing one is added
                         ' only when showing.
-                        If CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1 Then
+                        If e.PropertyChanged.Visible = 1 Then
                             If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName & index1) Then
-                                oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
+                                oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, e.PropertyChanged.Visible)
                             Else
                                 oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName & index1, e.PropertyChanged.InternalName & index1, e.ObjectChanged.Accessories.Item(index1).ItemID.Value, FontSize, True, 0.25)
                             End If
                         Else
                             If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName & index1) Then
-                                oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
+                                oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName & index1, e.PropertyChanged.Visible)
                             End If
                         End If
                     End If
                     ' Accessory balloons follow the visibility: drawn in the drawing's
                     ' AccessoryBalloonType when shown, deleted when hidden.
-                    If CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1 Then
+                    If e.PropertyChanged.Visible = 1 Then
                         oSymbolProperty.DrawAccssryBalloon(ent.Id, "AccessoryID" & index1, DrgSetting.AccessoryBalloonType)
                     Else
                         oSymbolProperty.DeleteAccssryBalloon(ent.Id, "AccessoryID" & index1)
@@ -253,12 +253,12 @@ Partial Public Class PropertyManager
             ElseIf e.PropertyChanged.InternalName = "FerruleNumber" Then
                 ' The ferrule text is toggled if it exists. Otherwise it is created from the
                 ' symbol's FerruleID value, shown or hidden as Visible asks.
-                If oSymbolProperty.DisplayTextExist(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName) Then
-                    oSymbolProperty.ShowHideDisplayText(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
+                If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName) Then
+                    oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName, e.PropertyChanged.Visible)
                 Else
                     Dim difference As String = String.Empty
                     difference = e.ObjectChanged.Symbol.FerruleID.Value
-                    oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName, e.PropertyChanged.InternalName, difference, FontSize, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1, 0.2)
+                    oSymbolProperty.AddOtherDisplayPropertyText(ent.Id, e.PropertyChanged.DispalyName, e.PropertyChanged.InternalName, difference, FontSize, e.PropertyChanged.Visible = 1, 0.2)
                 End If
             Else
 
@@ -268,16 +268,16 @@ Partial Public Class PropertyManager
                 If oSymbolProperty.IsHyDrawConnector(ent) Then
                     Dim ChangedProperty As HyDrawSystem.PropertySpec
                     Dim oconnector = TryCast(e.ObjectChanged, HyDrawSystem.Connection)
-                    If oconnector.ModelData.PropertyExists(CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName) Then
-                        ChangedProperty = oconnector.ModelData.Item(CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName)
+                    If oconnector.ModelData.PropertyExists(e.PropertyChanged.InternalName) Then
+                        ChangedProperty = oconnector.ModelData.Item(e.PropertyChanged.InternalName)
                         oConnectionProperty.UpdateDisplayPropertyValue(oconnector, ent.ObjectId, ChangedProperty)
 
 
-                    ElseIf oconnector.DesignData.PropertyExists(CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName) Then
-                        ChangedProperty = oconnector.DesignData.Item(CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName)
+                    ElseIf oconnector.DesignData.PropertyExists(e.PropertyChanged.InternalName) Then
+                        ChangedProperty = oconnector.DesignData.Item(e.PropertyChanged.InternalName)
                         oConnectionProperty.UpdateDisplayPropertyValue(oconnector, ent.ObjectId, ChangedProperty)
                     End If
-                    oConnectionProperty.ShowHideDisplayText(ent, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
+                    oConnectionProperty.ShowHideDisplayText(ent, e.PropertyChanged, e.PropertyChanged.Visible)
                 ElseIf oSymbolProperty.IsEnvelope(ent) Then
                     Dim EnvelopeDimension As Accdb.Polyline
                     ' A child polyline is read through the parent origin only in RefEdit mode.
@@ -287,17 +287,17 @@ Partial Public Class PropertyManager
                         EnvelopeDimension = oSymbolProperty.ReadChildDataUsingParentOrigin(ent, oDocument)
                     End If
 
-                    If CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1 Then
+                    If e.PropertyChanged.Visible = 1 Then
                         If EnvelopeDimension IsNot Nothing Then
-                            oSymbolProperty.ShowHideEnvelopeDisplayTextNew(EnvelopeDimension, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged, True, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName)
+                            oSymbolProperty.ShowHideEnvelopeDisplayTextNew(EnvelopeDimension, e.PropertyChanged, True, e.PropertyChanged.InternalName)
                         Else
-                            oSymbolProperty.ShowHideEnvelopeDisplayText(ent, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged, True)
+                            oSymbolProperty.ShowHideEnvelopeDisplayText(ent, e.PropertyChanged, True)
                         End If
                     Else
                         If EnvelopeDimension IsNot Nothing Then
-                            oSymbolProperty.ShowHideEnvelopeDisplayTextNew(EnvelopeDimension, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged, False, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName)
+                            oSymbolProperty.ShowHideEnvelopeDisplayTextNew(EnvelopeDimension, e.PropertyChanged, False, e.PropertyChanged.InternalName)
                         Else
-                            oSymbolProperty.ShowHideEnvelopeDisplayText(ent, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged, False)
+                            oSymbolProperty.ShowHideEnvelopeDisplayText(ent, e.PropertyChanged, False)
                         End If
                     End If
 
@@ -305,16 +305,16 @@ Partial Public Class PropertyManager
                 Else
                     ' An existing symbol text is refreshed with the current value before it is
                     ' toggled, so a text shown again displays up-to-date data.
-                    If oSymbolProperty.DisplayTextExist(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName) Then
-                        oSymbolProperty.UpdateDisplayPropertyValue(e.ObjectChanged, ent.ObjectId, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName)
-                        oSymbolProperty.ShowHideDisplayText(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible)
+                    If oSymbolProperty.DisplayTextExist(ent.Id, e.PropertyChanged.InternalName) Then
+                        oSymbolProperty.UpdateDisplayPropertyValue(e.ObjectChanged, ent.ObjectId, e.PropertyChanged.InternalName)
+                        oSymbolProperty.ShowHideDisplayText(ent.Id, e.PropertyChanged.InternalName, e.PropertyChanged.Visible)
                     Else
                         ' With no text yet, AddDisplayProperties builds one from the entity's
                         ' component type and application type ID, with an empty value string. The
                         ' text is shown or hidden as Visible asks.
                         Dim ComponentType As String = oSymbolProperty.GetComponentType(ent)
                         Dim ApplicationID As Integer = oSymbolProperty.GetApplicationTypeID(ent)
-                        oSymbolProperty.AddDisplayProperties(ent.Id, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.InternalName, ApplicationID, ComponentType, FontSize, FixedWidth, CType(e, HyDrawSystem.ObjectDiaplayStateChangedEventArgs).PropertyChanged.Visible = 1, difference, False, False, False)
+                        oSymbolProperty.AddDisplayProperties(ent.Id, e.PropertyChanged.InternalName, ApplicationID, ComponentType, FontSize, FixedWidth, e.PropertyChanged.Visible = 1, difference, False, False, False)
                     End If
                 End If
 

@@ -34,7 +34,7 @@ Partial Public Class PropertyManager
 
             ' Although it is named Old, this is the changed property's current Value. It is the ID
             ' that is written to the entity and saved as last used below.
-            Dim OldItemValue As String = CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value
+            Dim OldItemValue As String = e.PropertyChanged.Value
             Dim NewItemValue As New Object
             ' NewItemValue ends up as the edited model object itself, not a string, and is passed
             ' on as such to the accessory update.
@@ -47,10 +47,10 @@ Partial Public Class PropertyManager
                 ' display assembly IDs. Otherwise the typed ID is written directly.
                 If AssyID.Trim <> "" And DrgSetting.DisplayAssemblyID = True Then
                     UpdateDrawingItemIDAsperAssemblyID(oObjectEntity, AssyID, AssyID, OldItemValue)
-                    UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, CType(e, HyDrawSys.PropertyValueChangedEventArgs).OldValue, OldItemValue)
+                    UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, e.OldValue, OldItemValue)
                 Else
                     oSymbolProperty.UpadateItemID(oObjectEntity, OldItemValue)
-                    UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, CType(e, HyDrawSys.PropertyValueChangedEventArgs).OldValue, OldItemValue)
+                    UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, e.OldValue, OldItemValue)
                 End If
                 ' Port symbols and blank IDs are never recorded as the last used ID.
                 If oSymbolProperty.IsPortSymbol(oObjectEntity) = False And Not OldItemValue.Trim = String.Empty Then
@@ -103,48 +103,48 @@ Partial Public Class PropertyManager
             ElseIf TypeOf oObjectEntity Is Polyline Then
                 ' For polylines, the changed property is forced visible before the display text is
                 ' updated.
-                CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Visible = True
+                e.PropertyChanged.Visible = True
                 If oSymbolProperty.IsEnvelope(oObjectEntity) = True Then
                     ' In reference-edit mode, every envelope update targets the child data entity
                     ' instead of the polyline, and it uses the New variant of the display-text
                     ' update.
                     If oSymbolProperty.IsRefEditMode(oDocument) = True Then
                         Dim ochildData As Entity = oSymbolProperty.ReadChildDataUsingParentOrigin(oObjectEntity, oDocument)
-                        oSymbolProperty.UpdateEnvelopeDisplayTextNew(ochildData.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName, _
-                                                            CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value)
+                        oSymbolProperty.UpdateEnvelopeDisplayTextNew(ochildData.ObjectId, e.PropertyChanged.InternalName, _
+                                                            e.PropertyChanged.Value)
                         ' Display text is shown only for a non-empty value. An empty value leaves
                         ' the current visibility as it is, unlike the connection branch below,
                         ' which hides it.
-                        If CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value <> String.Empty Then
-                            oSymbolProperty.ShowHideEnvelopeDisplayText(ochildData, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged, True) 'updateDisplay immediately
+                        If e.PropertyChanged.Value <> String.Empty Then
+                            oSymbolProperty.ShowHideEnvelopeDisplayText(ochildData, e.PropertyChanged, True) 'updateDisplay immediately
                         End If
 
-                        oSymbolProperty.UpadateInternalPropertyValue(ochildData, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oSymbolProperty.UpadateInternalPropertyValue(ochildData, e.PropertyChanged)
 
-                        UpdateAccessoryIDOnItemIDUpdate(ochildData, NewItemValue, CType(e, HyDrawSys.PropertyValueChangedEventArgs).OldValue, OldItemValue)
+                        UpdateAccessoryIDOnItemIDUpdate(ochildData, NewItemValue, e.OldValue, OldItemValue)
                     Else
-                        oSymbolProperty.UpdateEnvelopeDisplayText(oObjectEntity.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value)
-                        If CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value <> String.Empty Then
-                            oSymbolProperty.ShowHideEnvelopeDisplayText(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged, True) 'updateDisplay immediately
+                        oSymbolProperty.UpdateEnvelopeDisplayText(oObjectEntity.ObjectId, e.PropertyChanged.InternalName, e.PropertyChanged.Value)
+                        If e.PropertyChanged.Value <> String.Empty Then
+                            oSymbolProperty.ShowHideEnvelopeDisplayText(oObjectEntity, e.PropertyChanged, True) 'updateDisplay immediately
                         End If
 
-                        oSymbolProperty.UpadateInternalPropertyValue(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oSymbolProperty.UpadateInternalPropertyValue(oObjectEntity, e.PropertyChanged)
 
-                        UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, CType(e, HyDrawSys.PropertyValueChangedEventArgs).OldValue, OldItemValue)
+                        UpdateAccessoryIDOnItemIDUpdate(oObjectEntity, NewItemValue, e.OldValue, OldItemValue)
                     End If
 
                     ' Envelope IDs are saved as last used without the port and blank-value check
                     ' applied to block references.
                     HyDrawCAD2022_Utility.CUtility.SaveLastItemIDUsed(OldItemValue, oDocument)
                 Else
-                    oConnectionProperty.UpadateInternalPropertyValue(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                    oConnectionProperty.UpadateInternalPropertyValue(oObjectEntity, e.PropertyChanged)
 
                     ' Connections show their display text for a non-empty value and hide it when
                     ' the value is empty.
-                    If CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value <> String.Empty Then
-                        oConnectionProperty.ShowHideDisplayText(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged, True) 'updateDisplay immediately
+                    If e.PropertyChanged.Value <> String.Empty Then
+                        oConnectionProperty.ShowHideDisplayText(oObjectEntity, e.PropertyChanged, True) 'updateDisplay immediately
                     Else
-                        oConnectionProperty.ShowHideDisplayText(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged, False)
+                        oConnectionProperty.ShowHideDisplayText(oObjectEntity, e.PropertyChanged, False)
                     End If
                 End If
             End If
@@ -153,7 +153,7 @@ Partial Public Class PropertyManager
             HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdateActiveHyDrawSystem(oObjectEntity.ObjectId)
             ' OldValue is moved up to the value just applied, so the next change on this property
             ' starts from it.
-            CType(e, HyDrawSys.PropertyValueChangedEventArgs).OldValue = CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.Value
+            e.OldValue = e.PropertyChanged.Value
             Try
                 ' The grid is rebound to the edited object except for connections. Any error from
                 ' the rebind is ignored.
@@ -243,7 +243,7 @@ Partial Public Class PropertyManager
                 Dim oObjectEntity As Entity = GetEntityFromHandle(strHandle)
                 ' The value is stored on the entity first, so the display-text refresh below reads
                 ' the updated data.
-                oSymbolProperty.UpadateModelPropertyValue(oObjectEntity, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                oSymbolProperty.UpadateModelPropertyValue(oObjectEntity, e.PropertyChanged)
                 Dim oChildEntity As Entity
                 ' oChildEntity is set only in reference-edit mode. Outside it, it stays Nothing,
                 ' and the envelope branch then targets the entity itself.
@@ -252,17 +252,17 @@ Partial Public Class PropertyManager
                 End If
                 If oSymbolProperty.IsHyDrawConnector(oObjectEntity) Then
                     If Not oChildEntity Is Nothing Then
-                        oConnectionProperty.UpdateDisplayPropertyValue(CType(e.ObjectChanged, HyDrawSystem.Connection), oObjectEntity.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oConnectionProperty.UpdateDisplayPropertyValue(CType(e.ObjectChanged, HyDrawSystem.Connection), oObjectEntity.ObjectId, e.PropertyChanged)
                     Else
-                        oConnectionProperty.UpdateDisplayPropertyValue(CType(e.ObjectChanged, HyDrawSystem.Connection), oObjectEntity.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oConnectionProperty.UpdateDisplayPropertyValue(CType(e.ObjectChanged, HyDrawSystem.Connection), oObjectEntity.ObjectId, e.PropertyChanged)
                     End If
                 ElseIf oSymbolProperty.IsEnvelope(oObjectEntity) Then
                     If Not oChildEntity Is Nothing Then
-                        oSymbolProperty.UpdateEnvelopeDisplayPropertyValue(e.ObjectChanged, oChildEntity.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oSymbolProperty.UpdateEnvelopeDisplayPropertyValue(e.ObjectChanged, oChildEntity.ObjectId, e.PropertyChanged)
                     Else
-                        oSymbolProperty.UpdateEnvelopeDisplayPropertyValue(e.ObjectChanged, oObjectEntity.ObjectId, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                        oSymbolProperty.UpdateEnvelopeDisplayPropertyValue(e.ObjectChanged, oObjectEntity.ObjectId, e.PropertyChanged)
                     End If
-                ElseIf oSymbolProperty.DisplayTextExist(oObjectEntity.Id, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName) = True Then
+                ElseIf oSymbolProperty.DisplayTextExist(oObjectEntity.Id, e.PropertyChanged.InternalName) = True Then
                     oSymbolProperty.UpdateAllDisplayPropertyValue(e.ObjectChanged, oObjectEntity.ObjectId)
                 Else
                     Dim lApplicationTypeID As Int32
@@ -273,16 +273,16 @@ Partial Public Class PropertyManager
                     Dim isVisible As Boolean = False
                     If TypeOf HyDrawPropertyGrid.SelectedObject Is HyDrawSystem.Component Then
                         Dim oComp As HyDrawSystem.Component = HyDrawPropertyGrid.SelectedObject
-                        isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
+                        isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(e.PropertyChanged.InternalName)
                     ElseIf TypeOf HyDrawPropertyGrid.SelectedObject Is HyDrawSystem.Port Then
                         Dim oComp As HyDrawSystem.Port = HyDrawPropertyGrid.SelectedObject
-                        isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
+                        isVisible = oComp.Symbol.DisplayProperties.PropertyVisible(e.PropertyChanged.InternalName)
                     Else
-                        isVisible = e.ObjectChanged.Symbol.DisplayProperties.PropertyVisible(CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName)
+                        isVisible = e.ObjectChanged.Symbol.DisplayProperties.PropertyVisible(e.PropertyChanged.InternalName)
                     End If
                     ' New display text is created with the size and offset computed above and an
                     ' empty text string.
-                    oSymbolProperty.AddDisplayProperties(oObjectEntity.Id, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged.InternalName, lApplicationTypeID, ocompType, dTextSize, dOffset, isVisible, strtext, False, False, False)
+                    oSymbolProperty.AddDisplayProperties(oObjectEntity.Id, e.PropertyChanged.InternalName, lApplicationTypeID, ocompType, dTextSize, dOffset, isVisible, strtext, False, False, False)
                     oSymbolProperty.UpdateAllDisplayPropertyValue(e.ObjectChanged, oObjectEntity.ObjectId)
                 End If
                 oDocument.Editor.UpdateScreen()
@@ -296,12 +296,12 @@ Partial Public Class PropertyManager
         Using oDocument.LockDocument(Autodesk.AutoCAD.ApplicationServices.DocumentLockMode.ProtectedAutoWrite, "EditProperty", "EditProperty", False)
             ' Item ID and model data edits on a system accessory both go through the same save,
             ' keyed by the accessory's NameID.
-            oSymbolProperty.SaveSystemAccessory(e.AccessryChanged.NameID, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+            oSymbolProperty.SaveSystemAccessory(e.AccessryChanged.NameID, e.PropertyChanged)
         End Using
     End Sub
     Private Sub oHydrwSystem_SystemAccesryModelDataChanged(ByVal sender As Object, ByVal e As HyDrawSys.AccesryPropertyChangedEventArgs) Handles oHydrwSystem.SystemAccesryModelDataChanged
         Using oDocument.LockDocument(Autodesk.AutoCAD.ApplicationServices.DocumentLockMode.ProtectedAutoWrite, "EditProperty", "EditProperty", False)
-            oSymbolProperty.SaveSystemAccessory(e.AccessryChanged.NameID, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+            oSymbolProperty.SaveSystemAccessory(e.AccessryChanged.NameID, e.PropertyChanged)
         End Using
     End Sub
     Private Sub oHydrwSystem_ObjectPhysicalConnectionChanged(ByVal sender As Object, ByVal e As HyDrawSys.ObjectPropertyChangedEventArgs) Handles oHydrwSystem.ObjectPhysicalConnectionChanged
@@ -357,7 +357,7 @@ Partial Public Class PropertyManager
             objectID = GetObjectIDFromHandle(e.ObjectChanged.Symbol.ShapeID)
             Try
                 Dim oobjectEntity As Entity = oTransaction.GetObject(objectID, OpenMode.ForRead)
-                oConnectionProperty.ChangeConnectionType(objectID, CType(e, HyDrawSys.PropertyValueChangedEventArgs).PropertyChanged)
+                oConnectionProperty.ChangeConnectionType(objectID, e.PropertyChanged)
                 HyDrawCAD_ObjectsManager.HyDrawObjectsManager.UpdateActiveHyDrawSystem(oobjectEntity.ObjectId)
                 Dim Obj = oHydrwSystem.GetItembyID(oobjectEntity.Handle.Value)
                 HyDrawPropertyGrid.SelectedObject = Obj
