@@ -490,7 +490,7 @@ Public Class FetchPortFromLibrary
             ' UnitFrom.
             UnitTo = oGendata.GetUnitIDByInternalName(UnitInternalName)
             UnitFrom = oGendata.GetUnitID(CurrentControlDataUnitTypeInternal)
-            convertedValue = oGendata.GetConvertedValue(Ovalue1, UnitTo, UnitFrom)  'specifiing UnitType ,to avoid call from Uidata from different Unitype AE-779
+            convertedValue = oGendata.GetConvertedValue(Ovalue1, UnitTo, UnitFrom)  'specifiing UnitType ,to avoid call from Uidata from different Unitype
             Ovalue1 = convertedValue
 
         End If
@@ -511,7 +511,7 @@ Public Class FetchPortFromLibrary
             UnitTo2 = oGendata.GetUnitIDByInternalName(UnitInternalName2)
             UnitFrom2 = oGendata.GetUnitID(CurrentControlDataUnitTypeInternal2)
             Dim convertedValue2 As String
-            convertedValue2 = oGendata.GetConvertedValue(Ovalue2, UnitTo2, UnitFrom2) 'specifiing UnitType ,to avoid call from Uidata from different Unitype AE-779
+            convertedValue2 = oGendata.GetConvertedValue(Ovalue2, UnitTo2, UnitFrom2) 'specifiing UnitType ,to avoid call from Uidata from different Unitype
             Ovalue2 = convertedValue2
         End If
 

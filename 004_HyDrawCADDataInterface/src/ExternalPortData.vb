@@ -639,7 +639,6 @@ Public Class ExternalPortData : Implements IDisposable
 
     End Function
 
-    ''RM #494 : Correczation work
     Public Function GetPropertyInternalName(ByVal DispID As Integer) As String
         If MDataInterface.UseWCFService() Then
             Try
@@ -784,7 +783,6 @@ Public Class ExternalPortData : Implements IDisposable
             Return oPortData.GetDesignPropertyInternalName(DisplayName)
         End If
     End Function
-    'RM #494 : Correczation work
     Public Function GetDesignPropertyInternalName(ByVal PropID As Integer) As String
         If MDataInterface.UseWCFService() Then
             Try

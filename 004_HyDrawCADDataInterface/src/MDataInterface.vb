@@ -1043,7 +1043,7 @@ Module MDataInterface
             ' at least 100.
             oResultValue = Math.Round(oResultValue, UnitPrecision)
             ' The Double result is turned back into a string for the table cell.
-            oConvertedValue = GetRoundOFConvertedValue(oResultValue) ''Bug 3860
+            oConvertedValue = GetRoundOFConvertedValue(oResultValue)
         End If
 
         Return oConvertedValue

@@ -1973,7 +1973,7 @@ Public Class HyDrawEventHandler
             ' queued as modified. Erased valid symbols are recorded for cleanup and restacking.
             ' Erasing a port outside EXPLODE also queues its envelope for regeneration.
             If oDocument.CommandInProgress.ToUpperInvariant = String.Empty Then
-            ElseIf CommandstoHandle.Contains(oDocument.CommandInProgress.ToUpperInvariant) Then 'resolving issue 955
+            ElseIf CommandstoHandle.Contains(oDocument.CommandInProgress.ToUpperInvariant) Then
                 Try
                     If (TypeOf (e.DBObject) Is BlockReference) Then
                         If e.Erased Then
@@ -1996,7 +1996,7 @@ Public Class HyDrawEventHandler
                         End If
                     Else
                         If symbProp.IsEnvelope(e.DBObject) Then
-                            If e.Erased Then 'resolving issue 955
+                            If e.Erased Then
                                 'when envelope is erased the then PropertyManager's subsystem tab will not automatically refresh 
                                 'so update the subsystem tab of prop manager
                                 HyDrawCAD_PropertyManager.HyDrawPropertyManager.DeleteFromHyDrawSystemTab("Envelope", e.DBObject.Handle.Value)
@@ -2087,9 +2087,7 @@ Public Class HyDrawEventHandler
                 ShowHidePropManagerAndIsoAfterEdit(oDocument, False)
                 Dim oRibbonMenu As clsRibbonMenu = New clsRibbonMenu
                 symbProp = New HyDrawCAD_InsertSymbol.SymbolProperty(oDocument)
-                'PAL-2095 STARTS
                 HyDrawCoFunction = New HyDrawCAD_CommonFunction.CCommand(oDocument)
-                'PAL-2095 ENDS
                 Dim checkBedit As Int32 = Application.GetSystemVariable("BLOCKEDITOR") 'This method call reports the value of the named system variable.
                 ' Nothing more is done while the block editor is open.
                 If checkBedit = "1" Then ' It means bedit is open so don't perform any action
@@ -2309,9 +2307,7 @@ Public Class HyDrawEventHandler
             symbProp = New HyDrawCAD_InsertSymbol.SymbolProperty(oDocument)
             Dim oRibbonMenu As clsRibbonMenu = New clsRibbonMenu()
             log("ObjRibbon object created")
-            'PAL-2095 STARTS
             HyDrawCoFunction = New HyDrawCAD_CommonFunction.CCommand(oDocument)
-            'PAL-2095 ENDS
             Dim drgSettimgs As Settings = CUtility.ReadData(oDocument)
             log("ReadData done")
             LoadISOLayers()
