@@ -997,7 +997,7 @@ Public Class ConnectionLineSize
         Dim oUnit As HyDrawCAD2022_Utility.HyDrawUnits
         Dim PresUnit As String
         oUnit = New HyDrawCAD2022_Utility.HyDrawUnits(Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument, False)
-        If CurntUnitType = 1 Then
+        If CurntUnitType = Utilities.EnumUnitType.Imperial Then
             PresUnit = oUnit.Categories.UnitByInternalName("Pressure").PrimaryUnitImperial
         Else
             PresUnit = oUnit.Categories.UnitByInternalName("Pressure").PrimaryUnitMetric
@@ -1360,7 +1360,7 @@ Public Class ConnectionLineSize
         Dim oUnit As HyDrawCAD2022_Utility.HyDrawUnits
         Dim Punit As String
         oUnit = New HyDrawCAD2022_Utility.HyDrawUnits(Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument, False)
-        If CurntUnitType = 1 Then
+        If CurntUnitType = Utilities.EnumUnitType.Imperial Then
             Punit = oUnit.Categories.UnitByInternalName("Pressure").PrimaryUnitImperial
         Else
             Punit = oUnit.Categories.UnitByInternalName("Pressure").PrimaryUnitMetric

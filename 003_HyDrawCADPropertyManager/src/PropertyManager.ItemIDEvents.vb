@@ -63,7 +63,7 @@ Partial Public Class PropertyManager
                     ' Settings are read again after the save rather than reusing the copy read
                     ' earlier, so NamingStyle comes from the current stored state.
                     DrgSetting = HyDrawCAD2022_Utility.CUtility.ReadData(oDocument)
-                    If DrgSetting.NamingStyle = 1 Then
+                    If DrgSetting.NamingStyle = HyDrawCAD2022_Utility.Settings.EnumNamingStyle.ISONaming Then
                         Dim preFix As String = String.Empty
                         ' The prefix is everything before the last dot. For example, "P1.12" gives
                         ' "P1" and "A.B.3" gives "A.B". An ID with no dot, or whose only dot is at

@@ -149,7 +149,7 @@ Partial Public Class HyDrawObjectsManager
                                                             ' A setting of 2 selects "-" as the separator
                                                             ' between assembly and item portions; any other
                                                             ' value keeps ".".
-                                                            If drgSettings.ComponentItemIDSeparator = 2 Then Seperator = "-"
+                                                            If drgSettings.ComponentItemIDSeparator = HyDrawCAD2022_Utility.Settings.EnumItemIDSeparator.Dash Then Seperator = "-"
                                                             Dim TempItemID As String
                                                             Dim TempItemIDAssyID As String
                                                             Dim AssyQty As Integer
