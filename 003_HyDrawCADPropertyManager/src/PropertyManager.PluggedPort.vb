@@ -389,7 +389,7 @@ Partial Public Class PropertyManager
 
 					Dim attPrpjObbExt As Extents3d
 
-					If CStr(symbolAttRef.TextString.Trim) <> String.Empty Then
+					If symbolAttRef.TextString.Trim <> String.Empty Then
 						attPrpjObbExt = symbolAttRef.GeometricExtents
 					Else
 
@@ -438,7 +438,7 @@ Partial Public Class PropertyManager
 						' and keeps Y unchanged. Blank text is padded by two more heights, and
 						' nothing is stacked.
 						displacement = 0
-						If CStr(symbolAttRef.TextString.Trim) = String.Empty Then
+						If symbolAttRef.TextString.Trim = String.Empty Then
 							displacement = symbolAttRef.Height * 2
 						End If
 						Point1 = New Point3d((attPrpjObbExt.MaxPoint.X) + displacement, attPrpjObbExt.MaxPoint.Y, 0)

@@ -1121,7 +1121,7 @@ Public Class FAccessory
             Dim AlreadyAdded As Boolean = False
             For j As Integer = 0 To OverlapCount - 1
                 'it is coming without ModelGroup
-                If DGVSelected.Rows(j).Cells.Item("ModelCode").Value = CType(oAccs.ModelData.Item("ModelCode").Value, String) Then
+                If DGVSelected.Rows(j).Cells.Item("ModelCode").Value = oAccs.ModelData.Item("ModelCode").Value Then
                     DGVSelected.Rows(j).Cells.Item("Quantity").Value = DGVSelected.Rows(j).Cells.Item("Quantity").Value + 1
                     AlreadyAdded = True
                     Exit For
@@ -1130,9 +1130,9 @@ Public Class FAccessory
             Next
             If AlreadyAdded = False Then
                 Dim OdgvRow As New DataGridViewRow
-                OdgvRow.Cells.Item(0).Value = CType(oAccs.ModelData.Item("ModelCode").Value, String)
-                OdgvRow.Cells.Item(0).Value = CType(oAccs.ModelData.Item("Manufacturer").Value, String)
-                OdgvRow.Cells.Item(0).Value = CType(oAccs.ModelData.Item("Description").Value, String)
+                OdgvRow.Cells.Item(0).Value = oAccs.ModelData.Item("ModelCode").Value
+                OdgvRow.Cells.Item(0).Value = oAccs.ModelData.Item("Manufacturer").Value
+                OdgvRow.Cells.Item(0).Value = oAccs.ModelData.Item("Description").Value
                 OdgvRow.Cells.Item(4).Value = 1   'Quantity
                 ' Here the Tag holds the accessory's ComponentType value, not a grid
                 ' ComponentTypeId.
@@ -1775,7 +1775,7 @@ Public Class FAccessory
             Next
             AccessoryAddedCount = 0
             For Each oAccessory As Accessory In oldAccessories
-                If CType(oAccessory.ModelData.Item("ModelCode").Value, String) = tempTable.Rows(i).Item("ModelCode").ToString Then
+                If oAccessory.ModelData.Item("ModelCode").Value = tempTable.Rows(i).Item("ModelCode").ToString Then
                     AccessoryAddedCount += 1
                 End If
             Next
@@ -1785,7 +1785,7 @@ Public Class FAccessory
                 DGVLinked.Rows.Item(intModelCodeRows).Cells.Item("Included").Value = True
                 ' The key is the row index as a string, and the item is the model code. Save looks
                 ' rows up by index.
-                CheckedRowIndex.Add(CType(tempTable.Rows(i).Item("ModelCode").ToString, String), CStr(intModelCodeRows))
+                CheckedRowIndex.Add(tempTable.Rows(i).Item("ModelCode").ToString, CStr(intModelCodeRows))
             Else
                 DGVLinked.Rows.Item(intModelCodeRows).Cells.Item("Included").Value = False
                 matchFound = False
@@ -1838,7 +1838,7 @@ Public Class FAccessory
                         modelData.AddProperty(propSpec)
                     Next
                     acc.ModelData = modelData
-                    acc.LinkedData = GetDataLinkedToModel(CType(modelData.Item("ModelCode").Value, String))
+                    acc.LinkedData = GetDataLinkedToModel(modelData.Item("ModelCode").Value)
                     ' IDs start at AccessoryID0 here; SelectComponent renumbers them when merging.
                     acc.NameID = "AccessoryID" & CStr(ctr - 1)
                     acc.Quantity.Value = CStr(DGVLinked.Rows(Cnt).Cells("Quantity").Value)

@@ -70,7 +70,7 @@ Partial Public Class HyDrawObjectsManager
                                         ' the row counts. If the row lacks that data, or the cast
                                         ' or lookup fails, the exception clears IsOk and the row
                                         ' is skipped.
-                                        oHandleList = TryCast(oTable.Rows(oHoseListRowIndex), CellRange).GetCustomData("Handle")
+                                        oHandleList = oTable.Rows(oHoseListRowIndex).GetCustomData("Handle")
                                     Catch ex As System.Exception
                                         IsOk = False
                                     End Try
@@ -110,7 +110,7 @@ Partial Public Class HyDrawObjectsManager
                                             ' UpdateConnectorListTable reads. That method skips
                                             ' rows carrying "True", so erased rows are no longer
                                             ' updated from symbol changes.
-                                            TryCast(oTable.Rows(oHoseListRowIndex), CellRange).SetCustomData("IsErased", "True")
+                                            oTable.Rows(oHoseListRowIndex).SetCustomData("IsErased", "True")
                                             ' The result depends on how many entries are erased.
                                             ' With 3 handles and all 3 erased, every non-empty
                                             ' cell is recoloured; with only 1 erased, just the
@@ -149,7 +149,7 @@ Partial Public Class HyDrawObjectsManager
                                                     Dim IsOk2 As Boolean = True
                                                     Dim oColumnName As String
                                                     Try
-                                                        oColumnName = TryCast(oTable.Columns(jh), CellRange).GetCustomData("ColumnName")
+                                                        oColumnName = oTable.Columns(jh).GetCustomData("ColumnName")
                                                     Catch ex As System.Exception
                                                         IsOk2 = False
                                                     End Try
@@ -284,7 +284,7 @@ Partial Public Class HyDrawObjectsManager
                                     If oPos <> -1 Then i = oPos
                                     Dim IsOk As Boolean = True
                                     Try
-                                        oHandleList = TryCast(oTable.Rows(i), CellRange).GetCustomData("Handle")
+                                        oHandleList = oTable.Rows(i).GetCustomData("Handle")
                                     Catch ex As System.Exception
                                         IsOk = False
                                     End Try
@@ -294,7 +294,7 @@ Partial Public Class HyDrawObjectsManager
                                             ' A row without "IsErased" data is treated as "False".
                                             ' Rows marked "True" by the erase handler are never
                                             ' rewritten here.
-                                            oIsErased = TryCast(oTable.Rows(i), CellRange).GetCustomData("IsErased")
+                                            oIsErased = oTable.Rows(i).GetCustomData("IsErased")
                                         Catch ex As System.Exception
                                             oIsErased = "False"
                                         End Try
@@ -311,7 +311,7 @@ Partial Public Class HyDrawObjectsManager
                                                     Dim IsOk2 As Boolean = True
                                                     Dim oColumnName As String
                                                     Try
-                                                        oColumnName = TryCast(oTable.Columns(c), CellRange).GetCustomData("ColumnName")
+                                                        oColumnName = oTable.Columns(c).GetCustomData("ColumnName")
                                                     Catch ex As System.Exception
                                                         IsOk2 = False
                                                     End Try
@@ -382,7 +382,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' this table stops. If nothing changed, the scan
                                                 ' moves on to the next row.
                                                 If IsFound Then
-                                                    TryCast(oTable.Rows(i), CellRange).SetCustomData("IsChanged", "True")
+                                                    oTable.Rows(i).SetCustomData("IsChanged", "True")
                                                     Exit For
                                                 End If
                                             Else
@@ -394,7 +394,7 @@ Partial Public Class HyDrawObjectsManager
                                                         Dim IsOk2 As Boolean = True
                                                         Dim oColumnName As String
                                                         Try
-                                                            oColumnName = TryCast(oTable.Columns(c), CellRange).GetCustomData("ColumnName")
+                                                            oColumnName = oTable.Columns(c).GetCustomData("ColumnName")
                                                         Catch ex As System.Exception
                                                             IsOk2 = False
                                                         End Try
@@ -462,7 +462,7 @@ Partial Public Class HyDrawObjectsManager
                                                                             Dim IsOk3 As Boolean = True
                                                                             Dim oSymColumnName As String
                                                                             Try
-                                                                                oSymColumnName = TryCast(oTable.Columns(jwb), CellRange).GetCustomData("ColumnName")
+                                                                                oSymColumnName = oTable.Columns(jwb).GetCustomData("ColumnName")
                                                                                 If oSymColumnName.ToUpperInvariant = "QTY" Or
                                                                                    oSymColumnName.ToUpperInvariant = "QUANTITY" Then
                                                                                     oCompItemQty = Integer.Parse(oTable.Cells(i, jwb).Value)
@@ -642,7 +642,7 @@ Partial Public Class HyDrawObjectsManager
                                                     ' just that row.
                                                     If IsFound Then
                                                         'Mark row as updated
-                                                        TryCast(oTable.Rows(i), CellRange).SetCustomData("IsChanged", "True")
+                                                        oTable.Rows(i).SetCustomData("IsChanged", "True")
 
                                                         ' UserData is not part of the transaction, so the
                                                         ' cached index stays even if the transaction is

@@ -104,7 +104,7 @@ Partial Public Class HyDrawObjectsManager
                             ' A row without "Handle" custom data throws, which is swallowed;
                             ' HandStr stays empty and the row is skipped.
                             Try
-                                HandStr = CType(mtable.Rows(I), CellRange).GetCustomData("Handle")
+                                HandStr = mtable.Rows(I).GetCustomData("Handle")
                             Catch
                             End Try
                             If Not HandStr = "" Then
@@ -134,7 +134,7 @@ Partial Public Class HyDrawObjectsManager
                                             ComponentQTY = 1
                                             For qtyIDX As Integer = 0 To mtable.Columns.Count - 1
                                                 Try
-                                                    ColString = CType(mtable.Columns(qtyIDX), CellRange).GetCustomData("ColumnName")
+                                                    ColString = mtable.Columns(qtyIDX).GetCustomData("ColumnName")
                                                     If ColString.ToUpperInvariant = "QTY" Or ColString.ToUpperInvariant = "QUANTITY" Then
                                                         ComponentQTY = mtable.Cells(I, qtyIDX).Value
                                                         Exit For
@@ -145,7 +145,7 @@ Partial Public Class HyDrawObjectsManager
                                             For J = 0 To mtable.Columns.Count - 1
                                                 ColString = ""
                                                 Try
-                                                    ColString = CType(mtable.Columns(J), CellRange).GetCustomData("ColumnName")
+                                                    ColString = mtable.Columns(J).GetCustomData("ColumnName")
                                                 Catch ex As System.Exception
                                                 End Try
 
@@ -197,7 +197,7 @@ Partial Public Class HyDrawObjectsManager
                                                                     For colIDX = 0 To mtable.Columns.Count - 1
                                                                         Dim Checkdata As Boolean = True
                                                                         Try
-                                                                            ExpValueStr = CType(mtable.Columns(colIDX), CellRange).GetCustomData("ColumnName")
+                                                                            ExpValueStr = mtable.Columns(colIDX).GetCustomData("ColumnName")
                                                                             If ExpValueStr.ToUpperInvariant = "QTY" Or ExpValueStr.ToUpperInvariant = "QUANTITY" Then
                                                                                 ItemQTY = Integer.Parse(mtable.Cells(I, colIDX).Value)
                                                                                 Exit For
@@ -240,7 +240,7 @@ Partial Public Class HyDrawObjectsManager
                                                                 ' the row quantity. For example, "2.5" with
                                                                 ' ComponentQTY 4 gives CompareVal "10", converted
                                                                 ' back to text.
-                                                                If oPropSpecSymbol.Datatype = 3 Then
+                                                                If oPropSpecSymbol.Datatype = PropertySpec.EnumDataType.Integer Then
                                                                     If Not oPropSpecSymbol.Value.Trim = "" Then
                                                                         CompareVal = CType(oPropSpecSymbol.Value, Double) * ComponentQTY
                                                                     End If
@@ -312,7 +312,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' Flags the row under "IsChanged" whenever
                                                 ' UpdatedProp is true at the end of the row, per the
                                                 ' reset rule above.
-                                                CType(mtable.Rows(I), CellRange).SetCustomData("IsChanged", "True")
+                                                mtable.Rows(I).SetCustomData("IsChanged", "True")
                                                 TableUpdated = True
                                             End If
                                         End If
@@ -405,7 +405,7 @@ Partial Public Class HyDrawObjectsManager
                             ' Rows whose "Handle" custom data cannot be read are skipped rather
                             ' than aborting the table.
                             Try
-                                HandStr = CType(mtable.Rows(I), CellRange).GetCustomData("Handle")
+                                HandStr = mtable.Rows(I).GetCustomData("Handle")
                             Catch ex As System.Exception
                                 ReadDataOk = False
                             End Try
@@ -416,8 +416,8 @@ Partial Public Class HyDrawObjectsManager
                                     If Not mtable.IsWriteEnabled Then mtable.UpgradeOpen()
                                     ' A matching row is marked erased and its changed flag is
                                     ' cleared, whatever state earlier updates left.
-                                    CType(mtable.Rows(I), CellRange).SetCustomData("IsErased", "True")
-                                    CType(mtable.Rows(I), CellRange).SetCustomData("IsChanged", "False")
+                                    mtable.Rows(I).SetCustomData("IsErased", "True")
+                                    mtable.Rows(I).SetCustomData("IsChanged", "False")
 
                                     For J = 0 To mtable.Columns.Count - 1
                                         ' Only cells holding a value are recoloured. Each cell's
@@ -516,7 +516,7 @@ Partial Public Class HyDrawObjectsManager
                                 ' When a handle is given, rows whose stored text does not contain
                                 ' it are skipped. A row without "Handle" data throws and is
                                 ' skipped through ReadDataOk.
-                                HandStr = CType(mtable.Rows(I), CellRange).GetCustomData("Handle")
+                                HandStr = mtable.Rows(I).GetCustomData("Handle")
                                 If HandStr.Contains(DeletedHandle.ToString) = False Then
                                     Continue For
                                 End If
@@ -551,7 +551,7 @@ Partial Public Class HyDrawObjectsManager
                                     If Not mtable.IsWriteEnabled Then mtable.UpgradeOpen()
                                     ' Only "IsErased" is set here; the row's "IsChanged" flag is
                                     ' left as it was.
-                                    CType(mtable.Rows(I), CellRange).SetCustomData("IsErased", "True")
+                                    mtable.Rows(I).SetCustomData("IsErased", "True")
 
                                     For J = 0 To mtable.Columns.Count - 1
                                         If Not mtable.Cells(I, J).Value Is Nothing Then

@@ -103,7 +103,7 @@ Partial Public Class HyDrawObjectsManager
                                     Try
                                         ' Rows without "Handle" custom data, such as header or
                                         ' title rows, throw here and are passed over.
-                                        oHandle = DirectCast(mPartListTable.Rows(rowIndex), CellRange).GetCustomData("Handle")
+                                        oHandle = mPartListTable.Rows(rowIndex).GetCustomData("Handle")
                                     Catch ex As Exception
                                         cssOK = False
                                     End Try
@@ -116,7 +116,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' A row with no "IsErased" data counts as not
                                                 ' erased; rows marked erased by
                                                 ' UpdatePartListTableForReplace are left untouched.
-                                                IsErased = DirectCast(mPartListTable.Rows(rowIndex), CellRange).GetCustomData("IsErased")
+                                                IsErased = mPartListTable.Rows(rowIndex).GetCustomData("IsErased")
                                             Catch ex As Exception
                                                 IsErased = "False"
                                             End Try
@@ -129,7 +129,7 @@ Partial Public Class HyDrawObjectsManager
                                                         Dim css As Boolean = True
                                                         Dim oColumnName As String
                                                         Try
-                                                            oColumnName = DirectCast(mPartListTable.Columns(clmIndex), CellRange).GetCustomData("ColumnName")
+                                                            oColumnName = mPartListTable.Columns(clmIndex).GetCustomData("ColumnName")
                                                         Catch ex As Exception
                                                             css = False
                                                         End Try
@@ -199,7 +199,7 @@ Partial Public Class HyDrawObjectsManager
                                                     ' loop stops, so the system path alters at most one
                                                     ' row per table per call.
                                                     If cssVerify Then
-                                                        CType(mPartListTable.Rows(rowIndex), CellRange).SetCustomData("IsChanged", "True")
+                                                        mPartListTable.Rows(rowIndex).SetCustomData("IsChanged", "True")
                                                         ChangedRowIndex = rowIndex
                                                         Exit For
                                                     End If
@@ -213,7 +213,7 @@ Partial Public Class HyDrawObjectsManager
                                                             Dim css As Boolean = True
                                                             Dim oColumnName As String
                                                             Try
-                                                                oColumnName = DirectCast(mPartListTable.Columns(clmIndex), CellRange).GetCustomData("ColumnName")
+                                                                oColumnName = mPartListTable.Columns(clmIndex).GetCustomData("ColumnName")
                                                             Catch ex As Exception
                                                                 css = False
                                                             End Try
@@ -285,7 +285,7 @@ Partial Public Class HyDrawObjectsManager
                                                                                 Dim cssAss As Boolean = True
                                                                                 Try
                                                                                     Dim zoQuantity As String
-                                                                                    zoQuantity = DirectCast(mPartListTable.Columns(clmIdx), CellRange).GetCustomData("ColumnName")
+                                                                                    zoQuantity = mPartListTable.Columns(clmIdx).GetCustomData("ColumnName")
                                                                                     If zoQuantity.ToUpperInvariant = "QTY" Or zoQuantity.ToUpperInvariant = "QUANTITY" Then
                                                                                         ColumnAssemblyID = Integer.Parse(mPartListTable.Cells(rowIndex, clmIdx).Value)
                                                                                         Exit For
@@ -440,7 +440,7 @@ Partial Public Class HyDrawObjectsManager
                                                         ' call for the same symbol, item and table starts
                                                         ' its scan at this row.
                                                         If cssVerify Then
-                                                            CType(mPartListTable.Rows(rowIndex), CellRange).SetCustomData("IsChanged", "True")
+                                                            mPartListTable.Rows(rowIndex).SetCustomData("IsChanged", "True")
                                                             Try
                                                                 ' UserData is a Hashtable, so the old entry is
                                                                 ' removed first because Add throws on a duplicate
@@ -533,7 +533,7 @@ Partial Public Class HyDrawObjectsManager
                                     Dim cssOK As Boolean = True
                                     Dim oHandle As String
                                     Try
-                                        oHandle = DirectCast(mPartListTable.Rows(rowIndex), CellRange).GetCustomData("Handle")
+                                        oHandle = mPartListTable.Rows(rowIndex).GetCustomData("Handle")
                                     Catch ex As Exception
                                         cssOK = False
                                     End Try
@@ -546,12 +546,12 @@ Partial Public Class HyDrawObjectsManager
                                                 ' in the row's "Handle" text, keeping any other keys
                                                 ' stored there.
                                                 Dim replacedHandle As String = oHandle.Replace(OldSymbolHandle, NewSymbolHandle)
-                                                DirectCast(mPartListTable.Rows(rowIndex), CellRange).SetCustomData("Handle", replacedHandle)
+                                                mPartListTable.Rows(rowIndex).SetCustomData("Handle", replacedHandle)
                                             Else
                                                 Try
                                                     ' Accessory rows are flagged so UpdatePartListTable
                                                     ' passes over them from now on.
-                                                    DirectCast(mPartListTable.Rows(rowIndex), CellRange).SetCustomData("IsErased", "True")
+                                                    mPartListTable.Rows(rowIndex).SetCustomData("IsErased", "True")
                                                     For clmIndex = 0 To mPartListTable.Columns.Count - 1
                                                         ' Empty cells are left as they are; only cells with
                                                         ' a value are recoloured.

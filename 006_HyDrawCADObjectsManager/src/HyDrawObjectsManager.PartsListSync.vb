@@ -75,7 +75,7 @@ Partial Public Class HyDrawObjectsManager
                         isAccessoriesCount = False
                         Dim strValue As String = ""
                         Try
-                            strValue = DirectCast(acTable.Rows(i), CellRange).GetCustomData("Handle")
+                            strValue = acTable.Rows(i).GetCustomData("Handle")
                         Catch
                         End Try
                         If Not strValue = "" Then
@@ -120,7 +120,7 @@ Partial Public Class HyDrawObjectsManager
                                             intSymbolCount = 1
                                             For q As Integer = 0 To acTable.Columns.Count - 1
                                                 Try
-                                                    Dim qtyKey As String = DirectCast(acTable.Columns(q), CellRange).GetCustomData("ColumnName")
+                                                    Dim qtyKey As String = acTable.Columns(q).GetCustomData("ColumnName")
                                                     If qtyKey.ToUpperInvariant = "QTY" Or qtyKey.ToUpperInvariant = "QUANTITY" Then
                                                         intSymbolCount = CInt(acTable.Cells(i, q).Value)
                                                         Exit For
@@ -135,7 +135,7 @@ Partial Public Class HyDrawObjectsManager
                                                     ' property key for every cell in that column.
                                                     ' Columns without it throw or yield "", and both
                                                     ' cases are skipped.
-                                                    strDictKey = DirectCast(acTable.Columns(j), CellRange).GetCustomData("ColumnName")
+                                                    strDictKey = acTable.Columns(j).GetCustomData("ColumnName")
                                                 Catch ex As Exception
                                                 End Try
                                                 If Not strDictKey = "" Then
@@ -245,7 +245,7 @@ Partial Public Class HyDrawObjectsManager
                                                                     For k = 0 To acTable.Columns.Count - 1
                                                                         Dim isColVisible As Boolean = True
                                                                         Try
-                                                                            colValue = DirectCast(acTable.Columns(k), CellRange).GetCustomData("ColumnName")
+                                                                            colValue = acTable.Columns(k).GetCustomData("ColumnName")
                                                                             If colValue.ToUpperInvariant = "QTY" Or colValue.ToUpperInvariant = "QUANTITY" Then
                                                                                 celMenge = Integer.Parse(acTable.Cells(i, k).Value)
                                                                                 Exit For
@@ -396,7 +396,7 @@ Partial Public Class HyDrawObjectsManager
                                             ' back into the table flag afterwards, so only rows with
                                             ' a changed cell are marked "IsChanged".
                                             If wIsChanged Then
-                                                DirectCast(acTable.Rows(i), CellRange).SetCustomData("IsChanged", "True")
+                                                acTable.Rows(i).SetCustomData("IsChanged", "True")
                                             End If
                                             wIsChanged = wIsChanged Or wTableChanged
 
