@@ -344,8 +344,7 @@ Partial Public Class PropertyManager
                     ElseIf oSymbolProperty.IsHyDrawConnector(oEntity) Then
                         Return AddConnection(oEntity)
                     Else
-                        Dim oComponent As HyDrawSystem.Component = AddComponent(oEntity)
-                        Return oComponent
+                        Return AddComponent(oEntity)
                     End If
                 End If
             Else

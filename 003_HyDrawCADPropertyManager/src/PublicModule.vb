@@ -318,8 +318,7 @@ Module PublicModule
         Dim objDB As Database = oDocument.Database
 
         'Gets symbol's object id from handle.
-        Dim Id As ObjectId = objDB.GetObjectId(False, New Handle(CLng(EntityHandleValue)), Nothing)
-        Return Id
+        Return objDB.GetObjectId(False, New Handle(CLng(EntityHandleValue)), Nothing)
     End Function
     ''' <summary>
     ''' Builds a LinkedDocument from a row whose columns 1 to 5 hold file name, description, path,

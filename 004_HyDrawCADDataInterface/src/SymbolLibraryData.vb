@@ -250,8 +250,7 @@ Public Class SymbolLibraryData
     Public Function GetMenuData() As DataTable
         If UseWCFService() Then
             Try
-                Dim oDT1 As DataTable = returnClientHyDraw32BitDataService().GetMenuData()
-                Return oDT1
+                Return returnClientHyDraw32BitDataService().GetMenuData()
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
                 Return Nothing

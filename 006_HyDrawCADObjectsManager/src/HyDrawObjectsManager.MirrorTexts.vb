@@ -404,8 +404,7 @@ Partial Public Class HyDrawObjectsManager
         Dim xDataKey As String = "HyDrawRotation"
         Dim data As ResultBuffer
         data = oEntity.GetXDataForApplication(xDataKey)
-        Dim propStr As String = GetStrFromBuffer(data)
-        Return propStr
+        Return GetStrFromBuffer(data)
     End Function
 
 
