@@ -429,16 +429,16 @@ Partial Public Class FPartsList
                             For indexer As Integer = 0 To TempStr.Length - 1
                                 Dim Token As String = TempStr(indexer).Replace("KEY", "")
                                 Dim tempKey() As String = Token.Split("_"c)
-                                Dim ObjId As String = tempKey(0)
+                                Dim sHandle As String = tempKey(0)
                                 Dim ComponentType As String = tempKey(1)
-                                Dim Objectld As ObjectId = ObjectId.Null
+                                Dim oSymbolId As ObjectId = ObjectId.Null
                                 Dim MainObj As Entity = Nothing
-                                If ObjId.Trim <> "" Then
+                                If sHandle.Trim <> "" Then
                                     ' The handle text is read with CLng and looked up without
                                     ' asking for a new id to be created. The entity is opened,
                                     ' read-only, only when the id is not null.
-                                    Objectld = doc.Database.GetObjectId(False, New Handle(CLng(ObjId)), tempIndex)
-                                    If Objectld.IsNull = False Then MainObj = tr.GetObject(Objectld, OpenMode.ForRead)
+                                    oSymbolId = doc.Database.GetObjectId(False, New Handle(CLng(sHandle)), tempIndex)
+                                    If oSymbolId.IsNull = False Then MainObj = tr.GetObject(oSymbolId, OpenMode.ForRead)
                                 End If
                                 ' The loop stops before the last two grid columns, so they are
                                 ' never written back. ItemID and Quantity are skipped as well.
@@ -514,8 +514,8 @@ Partial Public Class FPartsList
                                 Next
                                 ' Each touched object is collected once for the refresh calls
                                 ' below, however many keys or cells referred to it.
-                                If Objectld.IsNull = False Then
-                                    If ObjIdColl.Contains(Objectld) = False Then ObjIdColl.Add(Objectld)
+                                If oSymbolId.IsNull = False Then
+                                    If ObjIdColl.Contains(oSymbolId) = False Then ObjIdColl.Add(oSymbolId)
                                 End If
                             Next
                             ' ColIndex holds the last tagged column written in this row, and only

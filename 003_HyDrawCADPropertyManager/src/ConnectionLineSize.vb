@@ -55,7 +55,7 @@ Public Class ConnectionLineSize
     Dim Application As String = String.Empty
     ''' <summary>
     ''' Holds the line kind the constructor chose, which may be a localized caption; once the combo
-    ''' selection changes, GetLineTypeFromIndex replaces it with the key Pipe, Tube or Hose.
+    ''' selection changes, SetLineTypeFromIndex replaces it with the key Pipe, Tube or Hose.
     ''' </summary>
     Dim oLineType As String = String.Empty
     ''' <summary>
@@ -225,7 +225,7 @@ Public Class ConnectionLineSize
         Try
 
             ' Replaces the designer items with localized captions in the order pipe, tube, hose;
-            ' GetLineTypeFromIndex relies on that order to map the selected index back to a
+            ' SetLineTypeFromIndex relies on that order to map the selected index back to a
             ' library key.
             Me.cmbLineType.Items.Clear()
             Me.cmbLineType.Items.Add(resManager.GetString(mvarPipe))
@@ -778,7 +778,7 @@ Public Class ConnectionLineSize
     ''' Maps the combo index to the library key: 0 is pipe, 1 is tube, and any other index,
     ''' including -1 for no selection, is hose.
     ''' </summary>
-    Private Sub GetLineTypeFromIndex(ByVal Index As Integer)
+    Private Sub SetLineTypeFromIndex(ByVal Index As Integer)
         If Index = 0 Then
             oLineType = mvarPipe
         ElseIf Index = 1 Then
@@ -814,7 +814,7 @@ Public Class ConnectionLineSize
         ' The caption is the localized name followed by an s, so Hose becomes Hoses.
         GroupLine2.Caption = cmbLineType.Text & "s"
         lblResultStatus.Text = resManager.GetString("ThereIsNo") & " " & cmbLineType.Text & " " & resManager.GetString("DataInLibraryToDisplay")
-        GetLineTypeFromIndex(cmbLineType.SelectedIndex)
+        SetLineTypeFromIndex(cmbLineType.SelectedIndex)
         Try
             If oLineType <> "" Then
                 Me.DGVSearchResults.Columns.Clear()
@@ -1369,13 +1369,13 @@ Public Class ConnectionLineSize
 
 
         Dim cuCateg As Integer = DataObject.GetPropertyUnitCategoryID(Prop1)
-        Dim intCounter As HyDrawCAD_DataInterface.HyDrawGenData
+        Dim oGenData As HyDrawCAD_DataInterface.HyDrawGenData
 
-        intCounter = New HyDrawCAD_DataInterface.HyDrawGenData
-        Ovalue1 = intCounter.GetConvertedValueFromDBUnit(Ovalue1, Punit, cuCateg)
-        If IsNothing(intCounter) = False Then
-            intCounter.Dispose()
-            intCounter = Nothing
+        oGenData = New HyDrawCAD_DataInterface.HyDrawGenData
+        Ovalue1 = oGenData.GetConvertedValueFromDBUnit(Ovalue1, Punit, cuCateg)
+        If IsNothing(oGenData) = False Then
+            oGenData.Dispose()
+            oGenData = Nothing
         End If
 
     End Sub

@@ -189,8 +189,8 @@ Public Class FManageAccessories
     ''' False, so no id is created for an unknown handle.
     ''' </summary>
     Private Function GetObjectIDFromHandle(ByVal EntityHandleValue As String) As Autodesk.AutoCAD.DatabaseServices.ObjectId
-        Dim blnSuccess As New Integer
-        GetObjectIDFromHandle = oDocument.Database.GetObjectId(False, New Handle(EntityHandleValue), blnSuccess)
+        Dim iIdentifier As New Integer
+        GetObjectIDFromHandle = oDocument.Database.GetObjectId(False, New Handle(EntityHandleValue), iIdentifier)
     End Function
 
     ''' <summary>

@@ -32,8 +32,8 @@ Partial Public Class PropertyManager
         oRectanglepoly.AddVertexAt(3, New Point2d(MinPoint.X, MaxPoint.Y), 0, 0, 0)
         oRectanglepoly.AddVertexAt(4, New Point2d(MinPoint.X, MinPoint.Y), 0, 0, 0)
         Dim colPts As New Point3dCollection
-        Dim empty7 As System.IntPtr = 0
-        Dim gsMark2 As System.IntPtr = 0
+        Dim otherGsMarker As System.IntPtr = 0
+        Dim thisGsMarker As System.IntPtr = 0
         Dim PumpBlkref As Entity = Nothing
         Dim MotorBlkref As Entity = Nothing
 
@@ -92,7 +92,7 @@ Partial Public Class PropertyManager
                                         ' (18,4), the pump's bottom edge crosses x=10 at (10,1),
                                         ' so one point is found. A box wholly inside the other
                                         ' yields no crossing and is not matched.
-                                        acLine3d.IntersectWith(oRectanglepoly, Intersect.OnBothOperands, colPts, gsMark2, empty7)
+                                        acLine3d.IntersectWith(oRectanglepoly, Intersect.OnBothOperands, colPts, thisGsMarker, otherGsMarker)
                                         If colPts.Count > 0 Then
                                             ' One crossing is enough, so the edge loop stops; if
                                             ' several pumps or motors touch, the one enumerated

@@ -387,27 +387,27 @@ Partial Public Class PropertyManager
 
 				If symbolAttRef.Invisible = False Then
 
-					Dim attPrpjObbExt As Extents3d
+					Dim attExtents As Extents3d
 
 					If symbolAttRef.TextString.Trim <> String.Empty Then
-						attPrpjObbExt = symbolAttRef.GeometricExtents
+						attExtents = symbolAttRef.GeometricExtents
 					Else
 
 						' Blank text has no extents, so a box six heights wide and one height
 						' tall, starting at Position, is used instead.
-						attPrpjObbExt = New Extents3d(symbolAttRef.Position, New Point3d(symbolAttRef.Position.X + symbolAttRef.Height * 6, symbolAttRef.Position.Y + symbolAttRef.Height, 0))
+						attExtents = New Extents3d(symbolAttRef.Position, New Point3d(symbolAttRef.Position.X + symbolAttRef.Height * 6, symbolAttRef.Position.Y + symbolAttRef.Height, 0))
 
 					End If
 
-					Dim vDisand2 As Double = (symbolAttRef.Height / 2)
+					Dim dHalfHeight As Double = (symbolAttRef.Height / 2)
 
 					' Code 0 stacks attributes upward. With height 2.5 the step is 1.25, so
 					' the first box's bottom sits at top + 1.25 and the next at top + 1.25 +
 					' 3.75.
 					If Alignment = 0 Then ' Text is align to left
 
-						Point1 = attPrpjObbExt.MinPoint
-						Point2 = New Point3d(Point1.X, pt1.Y + vDisand2 + symbolAttExtHeight, 0)
+						Point1 = attExtents.MinPoint
+						Point2 = New Point3d(Point1.X, pt1.Y + dHalfHeight + symbolAttExtHeight, 0)
 						Try
 							' If setting AlignmentPoint throws, the same shift is applied to
 							' Position instead.
@@ -416,22 +416,22 @@ Partial Public Class PropertyManager
 							symbolAttRef.Position = symbolAttRef.Position.TransformBy(Matrix3d.Displacement(Point1.GetVectorTo(Point2)))
 						End Try
 
-						symbolAttExtHeight = symbolAttExtHeight + symbolAttRef.Height + vDisand2
+						symbolAttExtHeight = symbolAttExtHeight + symbolAttRef.Height + dHalfHeight
 
 					ElseIf Alignment = 1 Then 'Text is align to right
 
 						' Code 1 stacks attributes downward, placing each box's max corner
 						' below the symbol's min Y by half a height plus the accumulated
 						' offset.
-						Point1 = attPrpjObbExt.MaxPoint
-						Point2 = New Point3d(Point1.X, pt2.Y - vDisand2 - symbolAttExtHeight, 0)
+						Point1 = attExtents.MaxPoint
+						Point2 = New Point3d(Point1.X, pt2.Y - dHalfHeight - symbolAttExtHeight, 0)
 						Try
 							symbolAttRef.AlignmentPoint = symbolAttRef.AlignmentPoint.TransformBy(Matrix3d.Displacement(Point1.GetVectorTo(Point2)))
 						Catch ex As Exception
 							symbolAttRef.Position = symbolAttRef.Position.TransformBy(Matrix3d.Displacement(Point1.GetVectorTo(Point2)))
 						End Try
 
-						symbolAttExtHeight = symbolAttExtHeight + symbolAttRef.Height + vDisand2
+						symbolAttExtHeight = symbolAttExtHeight + symbolAttRef.Height + dHalfHeight
 					ElseIf Alignment = 2 Then 'Text is align to Top
 
 						' Code 2 puts the text's right edge half a height left of the symbol
@@ -441,8 +441,8 @@ Partial Public Class PropertyManager
 						If symbolAttRef.TextString.Trim = String.Empty Then
 							displacement = symbolAttRef.Height * 2
 						End If
-						Point1 = New Point3d((attPrpjObbExt.MaxPoint.X) + displacement, attPrpjObbExt.MaxPoint.Y, 0)
-						Point2 = New Point3d(pt2.X - vDisand2, Point1.Y, 0)
+						Point1 = New Point3d((attExtents.MaxPoint.X) + displacement, attExtents.MaxPoint.Y, 0)
+						Point2 = New Point3d(pt2.X - dHalfHeight, Point1.Y, 0)
 						Try
 							symbolAttRef.AlignmentPoint = symbolAttRef.AlignmentPoint.TransformBy(Matrix3d.Displacement(Point1.GetVectorTo(Point2)))
 						Catch ex As Exception
@@ -453,8 +453,8 @@ Partial Public Class PropertyManager
 
 						' Code 4 puts the text's left edge half a height right of the symbol
 						' and keeps its Y.
-						Point1 = attPrpjObbExt.MinPoint
-						Point2 = New Point3d(pt1.X + vDisand2, Point1.Y, 0)
+						Point1 = attExtents.MinPoint
+						Point2 = New Point3d(pt1.X + dHalfHeight, Point1.Y, 0)
 						Try
 							symbolAttRef.AlignmentPoint = symbolAttRef.AlignmentPoint.TransformBy(Matrix3d.Displacement(Point1.GetVectorTo(Point2)))
 						Catch ex As Exception

@@ -85,11 +85,11 @@ Partial Public Class HyDrawObjectsManager
         Dim HyDrawSystem As New HyDSystem
         Try
             ' Throws, and so yields Nothing, if SubSystemObjectID is not a block reference.
-            Dim IDsBlksd As BlockReference = CType(acTrans.GetObject(SubSystemObjectID, OpenMode.ForRead), BlockReference)
-            Dim IDsBlkd As BlockTableRecord = CType(acTrans.GetObject(IDsBlksd.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+            Dim oSubSystemRef As BlockReference = CType(acTrans.GetObject(SubSystemObjectID, OpenMode.ForRead), BlockReference)
+            Dim oSubSystemDef As BlockTableRecord = CType(acTrans.GetObject(oSubSystemRef.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
             ' Walks the definition's entity IDs, not the reference, so every entity inside the
             ' sub-system is visited once.
-            Dim btrIter As BlockTableRecordEnumerator = IDsBlkd.GetEnumerator
+            Dim btrIter As BlockTableRecordEnumerator = oSubSystemDef.GetEnumerator
             Dim acSymProp As New SymbolProperty(ActiveDWGDocument)
             Dim acConnProp As New ConnectionProperties(ActiveDWGDocument)
 

@@ -83,36 +83,36 @@ Partial Public Class HyDrawObjectsManager
                         End Try
 
                         If cellOK = True Then
-                            ' Despite the name, this counts how many of the row's keys match, and
+                            ' This counts how many of the row's keys match, and
                             ' the count is later compared with the total number of keys. Example:
                             ' Handle "KEY1A_P;KEY2B_P" with oHandle "1A" and AccNameID "p" gives a
                             ' count of 1 of 2, which is a partial match, so only the quantity cell
                             ' changes colour.
-                            Dim blnFoundIt As Integer = 0
+                            Dim iMatchedKeys As Integer = 0
                             For Each oArray As String In oArrayHandles.Split(";")
                                 ' A Nothing handle selects the system-key form, which holds only
                                 ' the AccNameID.
                                 If oHandle Is Nothing = True Then
                                     If oArray.ToUpperInvariant = "KEY_SYS" & AccNameID.ToUpperInvariant Then
-                                        blnFoundIt += 1
+                                        iMatchedKeys += 1
                                     End If
                                 Else
                                     ' The key is upper-cased before the compare, and AccNameID is
                                     ' upper-cased too, but the handle part is used exactly as
                                     ' passed in.
                                     If oArray.ToUpperInvariant = "KEY" & oHandle & "_" & AccNameID.ToUpperInvariant Then
-                                        blnFoundIt += 1
+                                        iMatchedKeys += 1
                                     End If
                                 End If
                             Next
 
-                            If blnFoundIt > 0 Then
+                            If iMatchedKeys > 0 Then
                                 ' Must come before the first SetCustomData, because the table was
                                 ' opened for read.
                                 oTable.UpgradeOpen()
                                 oTable.Rows(i).SetCustomData("IsErased", "True")
                                 'Color Red
-                                If blnFoundIt = oArrayHandles.Split(";").Length Then
+                                If iMatchedKeys = oArrayHandles.Split(";").Length Then
                                     For j As Integer = 0 To oTable.Columns.Count - 1
                                         ' Empty cells, and cells that never received CellColor
                                         ' custom data, keep their colour.

@@ -1983,8 +1983,8 @@ Class ItemIDUtility
     ''' ObjectId. False means no id is created for a handle that is not found.
     ''' </summary>
     Private Function GetObjectIDFromHandle(ByVal EntityHandleValue As String, ByVal oDocument As Autodesk.AutoCAD.ApplicationServices.Document) As ObjectId
-        Dim bFromSpace As Integer
-        Return oDocument.Database.GetObjectId(False, New Handle(EntityHandleValue), bFromSpace)
+        Dim iIdentifier As Integer
+        Return oDocument.Database.GetObjectId(False, New Handle(EntityHandleValue), iIdentifier)
     End Function
 
     ''' <summary>

@@ -762,7 +762,7 @@ Public Class HyDrawEventHandler
                                     Stackedfirstobjid = StackedobjId
                                     StackedObjectIDs.Remove(Stackedfirstobjid)
                                 Next
-                                GetStackRotation(acTrans)
+                                AdjustStackedOptionForRotation(acTrans)
                                 HyDrawCAD_AutoStack.AutoStack.StackSymAfterErase(StackedObjectIDs, StackedOption)
                             End If
                         End If
@@ -1063,7 +1063,7 @@ Public Class HyDrawEventHandler
         End Try
     End Sub
 
-    Private Sub GetStackRotation(acTrans As Transaction)
+    Private Sub AdjustStackedOptionForRotation(acTrans As Transaction)
         Dim StckedRot As Integer = 0
         Try
             ' The rotation comes from the first 16-bit integer item (group 1070) in the

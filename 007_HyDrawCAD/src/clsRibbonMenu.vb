@@ -73,7 +73,7 @@ Public Class clsRibbonMenu
     Private Const BalloonXdataAppName As String = "HyDrawBalloon"
     Private oResManager As New ResManager
     ''' <summary>
-    ''' Culture-specific IDs of the block-editor contextual tabs. GetButtonID clears and refills
+    ''' Culture-specific IDs of the block-editor contextual tabs. FillEditorTabIds clears and refills
     ''' this on every ribbon layout update, so it always holds exactly two entries.
     ''' </summary>
     Private blockEditorTabId As New List(Of String)
@@ -1470,7 +1470,7 @@ Public Class clsRibbonMenu
     ''' and every other culture uses another. Clearing first keeps each list at two entries,
     ''' although the layout handler calls this on every update.
     ''' </summary>
-    Private Sub GetButtonID()
+    Private Sub FillEditorTabIds()
         Try
             blockEditorTabId.Clear()
             SymbolEditorTabId.Clear()
@@ -1500,7 +1500,7 @@ Public Class clsRibbonMenu
     <DebuggerStepThrough()>
     Private Sub rbnctrl_LayoutUpdated(ByVal sender As Object, ByVal e As System.EventArgs) Handles ribCntrl.LayoutUpdated
         Try
-            GetButtonID()
+            FillEditorTabIds()
             If (IsOpenINBE() = True) Then
 
                 ' The XData is used by position: index 0 is the parent symbol Id, 1 the edit type,

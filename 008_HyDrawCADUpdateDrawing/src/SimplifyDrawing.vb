@@ -27,7 +27,7 @@ Public Class SimplifyDrawing
     ''' CopyReqObjectstoNewSheet and addTextToDWG read its Item1 path and Item2 filter index by late
     ''' binding.
     ''' </summary>
-    Dim DFN1
+    Dim oSaveTarget
     Private FilDiaVar As Integer
     ''' <summary>
     ''' The active document at construction time. SimplifyDWG reads it again on every run.
@@ -162,15 +162,15 @@ Public Class SimplifyDrawing
 
             End If
             My.Settings.Save()
-            DFN1 = SaveDrawingPath() ' result of function must be stored in a variable
+            oSaveTarget = SaveDrawingPath() ' result of function must be stored in a variable
             ' SaveDrawingPath returns Nothing when the file prompt is not confirmed, so no file is
             ' created.
-            If DFN1 Is Nothing Then
+            If oSaveTarget Is Nothing Then
                 Exit Sub
             End If
             ' This writes the file once with the cloned objects. addTextToDWG then reads that same
             ' file back, simplifies it, and saves it again to the same path.
-            CopyReqObjectstoNewSheet(myCollection, DFN1)
+            CopyReqObjectstoNewSheet(myCollection, oSaveTarget)
 
             'Check whether default unit is metric or imperial
             Dim unitSetting As Settings = New Settings
@@ -179,9 +179,9 @@ Public Class SimplifyDrawing
             ' This unit check only decides whether addTextToDWG writes an imperial Settings object
             ' at the end; text height scaling uses OSetting instead.
             If unitSetting.DrawingUnit = Settings.EnumUnitType.Imperial Then
-                addTextToDWG(DFN1, True)
+                addTextToDWG(oSaveTarget, True)
             Else
-                addTextToDWG(DFN1, False)
+                addTextToDWG(oSaveTarget, False)
             End If
         Catch ex As System.Exception
         Finally
@@ -927,8 +927,8 @@ Public Class SimplifyDrawing
                     SortedIDColl.Add(SortedPortList(Numbers(indx)))
                 Next
             Else
-                For Each nba As Double In Numbers
-                    SortedIDColl.Add(SortedPortList(nba))
+                For Each dPortX As Double In Numbers
+                    SortedIDColl.Add(SortedPortList(dPortX))
                 Next
             End If
             ' SymbolIDs is ByRef, so the caller's field now refers to the sorted collection.
@@ -1070,8 +1070,8 @@ Public Class SimplifyDrawing
         Try
             Dim minextent() As Double = {0, 0}
             Dim maxextent() As Double = {0, 0}
-            Dim Symbtrd As BlockTableRecord = acTrans.GetObject(oPort.BlockTableRecord, OpenMode.ForRead)
-            Dim blkEnum As BlockTableRecordEnumerator = Symbtrd.GetEnumerator
+            Dim oPortDef As BlockTableRecord = acTrans.GetObject(oPort.BlockTableRecord, OpenMode.ForRead)
+            Dim blkEnum As BlockTableRecordEnumerator = oPortDef.GetEnumerator
             Dim Isfirst As Boolean = True
             While (blkEnum.MoveNext())
                 Dim oEnt As Entity = acTrans.GetObject(blkEnum.Current, OpenMode.ForRead)

@@ -48,7 +48,7 @@ Partial Public Class SymbolProperty
 
     Public Function ReadAccessory(ByVal oEntity As Entity) As Accessories
         Dim oAccessories As New Accessories
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() ReadAccessories(ReadXml(t, e)?.Element("Accessories"), oAccessories)))
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() ReadAccessories(ReadXml(t, e)?.Element("Accessories"), oAccessories)))
         Return oAccessories
     End Function
 
@@ -146,7 +146,7 @@ Partial Public Class SymbolProperty
     End Sub
 
     Public Sub UpadateAssemblyID(ByVal oEntity As Entity, ByVal AssemblyID As String, ByVal oProperty As PropertySpec)
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() UpdateXml(t, e, Sub(x) SetValue(x, "InternalProperties", "AssemblyID", AssemblyID))))
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() UpdateXml(t, e, Sub(x) SetValue(x, "InternalProperties", "AssemblyID", AssemblyID))))
     End Sub
 
     Public Sub UpadateEnvelopeAssemblyID(ByVal oEntity As Entity, ByVal AssemblyID As String, ByVal oProperty As PropertySpec)
@@ -157,7 +157,7 @@ Partial Public Class SymbolProperty
     ''' Replaces a whole section of the symbol.
     ''' </summary>
     Public Sub SaveSymbolProperties(ByVal oEntity As Entity, ByVal oProperties As Properties, ByVal SectionName As String)
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() UpdateXml(t, e,
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() UpdateXml(t, e,
             Sub(x)
                 x.Element(SectionName)?.Remove()
                 x.Add(WriteSection(SectionName, oProperties))
@@ -165,14 +165,14 @@ Partial Public Class SymbolProperty
     End Sub
 
     Public Sub SaveDesignNote(ByVal SymbolID As ObjectId, ByVal Note As String)
-        WithEntity(SymbolID, Function(t, e) Do1(Sub() UpdateXml(t, e, Sub(x) x.SetElementValue("DesignNote", Note))))
+        WithEntity(SymbolID, Function(t, e) RunStep(Sub() UpdateXml(t, e, Sub(x) x.SetElementValue("DesignNote", Note))))
     End Sub
 
     ''' <summary>
     ''' Sets a property of a section, adding it (with its name, order and type) when missing.
     ''' </summary>
     Private Sub SetProperty(ByVal SymbolID As ObjectId, ByVal SectionName As String, ByVal oProperty As PropertySpec)
-        WithEntity(SymbolID, Function(t, e) Do1(Sub() UpdateXml(t, e,
+        WithEntity(SymbolID, Function(t, e) RunStep(Sub() UpdateXml(t, e,
             Sub(x)
                 SetValue(x, SectionName, oProperty.InternalName, oProperty.Value)
                 Dim oNode As XElement = x.Element(SectionName).Elements("Property").First(Function(p) String.Equals(CStr(p.Attribute("InternalName")), oProperty.InternalName, StringComparison.OrdinalIgnoreCase))
@@ -197,7 +197,7 @@ Partial Public Class SymbolProperty
     ''' Sets a model property of the symbol's accessory of that NameID.
     ''' </summary>
     Public Sub SaveAccessoryProperty(ByVal oEntity As Entity, ByVal NameID As String, ByVal oProperty As PropertySpec)
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() UpdateXml(t, e, Sub(x) SetAccessoryValue(x, NameID, oProperty))))
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() UpdateXml(t, e, Sub(x) SetAccessoryValue(x, NameID, oProperty))))
     End Sub
 
     Public Sub SaveEnvelopeAccessoryProperty(ByVal oEntity As Entity, ByVal NameID As String, ByVal oProperty As PropertySpec)
@@ -208,7 +208,7 @@ Partial Public Class SymbolProperty
     ''' Stores the drawing's system accessories (read by ReadSystemAccessory).
     ''' </summary>
     Public Sub SaveSystemAccessory(ByVal oAccessories As Accessories)
-        WithEntity(acDocument.Database.NamedObjectsDictionaryId, Function(t, e) Do1(Sub() UpdateXml(t, e,
+        WithEntity(acDocument.Database.NamedObjectsDictionaryId, Function(t, e) RunStep(Sub() UpdateXml(t, e,
             Sub(x)
                 x.Element("Accessories")?.Remove()
                 x.Add(WriteAccessories(oAccessories))
@@ -219,7 +219,7 @@ Partial Public Class SymbolProperty
     ''' Stores one edit of a system accessory: its item ID (ItemID) or a model property.
     ''' </summary>
     Public Sub SaveSystemAccessory(ByVal NameID As String, ByVal oProperty As PropertySpec)
-        WithEntity(acDocument.Database.NamedObjectsDictionaryId, Function(t, e) Do1(Sub() UpdateXml(t, e, Sub(x) SetAccessoryValue(x, NameID, oProperty))))
+        WithEntity(acDocument.Database.NamedObjectsDictionaryId, Function(t, e) RunStep(Sub() UpdateXml(t, e, Sub(x) SetAccessoryValue(x, NameID, oProperty))))
     End Sub
 
     Private Shared Sub SetAccessoryValue(ByVal oXml As XElement, ByVal NameID As String, ByVal oProperty As PropertySpec)
@@ -283,7 +283,7 @@ Partial Public Class SymbolProperty
     ''' Stores the documents and CAD files linked to the symbol.
     ''' </summary>
     Public Sub SavelinkedData(ByVal oEntity As Entity, ByVal oLinkedData As LinkedData)
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() UpdateXml(t, e,
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() UpdateXml(t, e,
             Sub(x)
                 Dim sModelCode As String = CStr(x.Element("LinkedData")?.Attribute("ModelCode"))
                 x.Element("LinkedData")?.Remove()
@@ -302,7 +302,7 @@ Partial Public Class SymbolProperty
     ''' no files yet).
     ''' </summary>
     Public Sub SavelinkedData(ByVal oEntity As Entity, ByVal ModelCode As String)
-        WithEntity(oEntity.ObjectId, Function(t, e) Do1(Sub() UpdateXml(t, e,
+        WithEntity(oEntity.ObjectId, Function(t, e) RunStep(Sub() UpdateXml(t, e,
             Sub(x)
                 x.Element("LinkedData")?.Remove()
                 x.Add(New XElement("LinkedData", New XAttribute("ModelCode", If(ModelCode, String.Empty))))
@@ -660,7 +660,7 @@ Partial Public Class SymbolProperty
     End Sub
 
     Private Sub EraseObject(ByVal oID As ObjectId)
-        WithEntity(oID, Function(t, e) Do1(Sub() e.UpgradeOpen()) AndAlso Do1(Sub() e.Erase()))
+        WithEntity(oID, Function(t, e) RunStep(Sub() e.UpgradeOpen()) AndAlso RunStep(Sub() e.Erase()))
     End Sub
 
 #End Region
@@ -668,7 +668,7 @@ Partial Public Class SymbolProperty
     ''' <summary>
     ''' Runs a step where WithEntity wants a result.
     ''' </summary>
-    Private Shared Function Do1(ByVal oStep As Action) As Boolean
+    Private Shared Function RunStep(ByVal oStep As Action) As Boolean
         oStep()
         Return True
     End Function
