@@ -261,7 +261,6 @@ Partial Public Class FPartsList
     ''' whose Quantity is exactly "NA" are removed.
     ''' </summary>
     Private Sub RemoveDublicateRow()
-        If Not partsListTable.Columns.Contains("Quantity") Then Return
         For i As Integer = partsListTable.Rows.Count - 1 To 0 Step -1
             If partsListTable.Rows(i).Item("Quantity") = "NA" Then
                 partsListTable.Rows.RemoveAt(i)
