@@ -111,15 +111,17 @@ Partial Public Class HyDrawObjectsManager
 #Region "Handlers"
 
     ''' <summary>
-    ''' On cancel, only COPY, _COPY and GRIP_STRETCH are handled. Symbols already appended
-    ''' before the cancel, and not erased, are still added to the model as pasted items
-    ''' (isPasteClip True). Pending collections are then cleared so they do not leak into the
-    ''' next command.
+    ''' On cancel, the database handlers that a slow command detached at its start are
+    ''' attached again, as at command end. Only COPY, _COPY and GRIP_STRETCH are handled
+    ''' further: symbols already appended before the cancel, and not erased, are still added to
+    ''' the model as pasted items (isPasteClip True). Pending collections are then cleared so
+    ''' they do not leak into the next command.
     ''' </summary>
     Private Sub CommandCancelledHandler(sender As Object, e As CommandEventArgs)
         Try
             If ActiveDWGDocument Is Nothing Then Exit Sub
             IsCommandActive = False
+            AttachHandlesBack(e.GlobalCommandName)
             If e.GlobalCommandName.ToUpperInvariant = "COPY" Or e.GlobalCommandName.ToUpperInvariant = "_COPY" Or e.GlobalCommandName.ToUpperInvariant = "GRIP_STRETCH" Then
                 If NewSymbols.Count > 0 Then
                     Dim isPasteClip As Boolean = True

@@ -120,6 +120,19 @@ Public Class ObjectsManagerTests
     End Sub
 
     ''' <summary>
+    ''' A slow command (its database handlers are detached while it runs) that is cancelled gives
+    ''' them back: a COPY after it is still numbered.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelledSlowCommandLeavesEditsTracked()
+        Dim oDoc As Document = OpenSample()
+        oDoc.RaiseCommandWillStart("REFRESHPROPS")
+        oDoc.RaiseCommandCancelled("REFRESHPROPS")
+        Typed("COPY", "1A", "0,0", "50,-40", "")
+        Assert.Equal({"1.1", "1.2", "1.2"}, Labels(oDoc))
+    End Sub
+
+    ''' <summary>
     ''' INSERT of a symbol drawing file exploded ("*file") brings the symbol in with its data, and
     ''' it is numbered as a copy; the parts-list row of the relabelled source is marked changed.
     ''' </summary>
