@@ -292,16 +292,16 @@ Partial Public Class HyDrawObjectsManager
 
     ''' <summary>
     ''' Runs only when the port list table exists and the object is a Port. It sends each model and
-    ''' design property under the "Comp" tag to UpdateHoseListTable.
+    ''' design property under the "Comp" tag to UpdatePortListTable.
     ''' </summary>
     Private Shared Sub UpdateforObjectManager_Port(ByVal SymbolID As ObjectId, ByVal HydrwComp As Object)
         If IsPortListTableAvailable() = True Then
             If TypeOf (HydrwComp) Is Port = True Then
                 For Each prop As PropertySpec In HydrwComp.ModelData
-                    UpdateHoseListTable(SymbolID.Handle.Value, prop, "Comp")
+                    UpdatePortListTable(SymbolID.Handle.Value, prop, "Comp")
                 Next
                 For Each DesignDataprop As PropertySpec In HydrwComp.DesignData()
-                    UpdateHoseListTable(SymbolID.Handle.Value, DesignDataprop, "Comp")
+                    UpdatePortListTable(SymbolID.Handle.Value, DesignDataprop, "Comp")
                 Next
             End If
 
