@@ -121,10 +121,15 @@ Public Class HyDrawEventHandler
     Dim oContx As HyDrawContextMenu = New HyDrawContextMenu()
     ''' <summary>
     ''' Position of the last block reference opened for write during the command.
-    ''' Db_ObjectOpenedForModify captures it before the edit applies, and it serves as the pre-move
-    ''' point for moved symbols.
+    ''' Db_ObjectOpenedForModify captures it before the edit applies; at command end each moved
+    ''' symbol's own pre-move point is put here from PreviousBlkRefPosDict.
     ''' </summary>
     Dim PreviousBlkRefPosition As Point3d = New Point3d()
+    ''' <summary>
+    ''' Position of each block reference at the moment it was first opened for write during the
+    ''' command, so that every symbol of a multiple move keeps its own pre-move point.
+    ''' </summary>
+    Dim PreviousBlkRefPosDict As New Dictionary(Of ObjectId, Point3d)
     ''' <summary>
     ''' Start point of each connection polyline at the moment it was first opened for write. At
     ''' command end this gives the displacement of that connection; the dictionary is replaced after
@@ -326,6 +331,7 @@ Public Class HyDrawEventHandler
                     ' changes them. CommandEndedModeifiedConnection, CommandEndedModeifiedSymbols
                     ' or OnCommandEndedExtended removes it again, and each RemoveHandler drops one
                     ' attachment.
+                    PreviousBlkRefPosDict = New Dictionary(Of ObjectId, Point3d)
                     AddHandler oDocument.Database.ObjectOpenedForModify, AddressOf Db_ObjectOpenedForModify
                 End If
                 ' These handlers stay detached until OnCommandEnded reattaches them for the same
@@ -360,8 +366,9 @@ Public Class HyDrawEventHandler
         If Not oDocument.IsActive Then Exit Sub
         Try
             ' This event fires before the object changes, so positions read here are pre-edit
-            ' values. For block references only the last one opened is kept. For polylines the
-            ' first start point seen per id is kept, and later opens of the same line are ignored.
+            ' values. For block references the first position seen per id is kept, and the last
+            ' one opened is also held on its own. For polylines the first start point seen per id
+            ' is kept, and later opens of the same line are ignored.
             If TypeOf (e.DBObject) Is BlockReference Then
                 Dim blkRef As BlockReference = e.DBObject
                 Dim CurrntCmd As String = oDocument.CommandInProgress.ToUpperInvariant
@@ -374,6 +381,9 @@ Public Class HyDrawEventHandler
                     End If
                 End If
                 PreviousBlkRefPosition = blkRef.Position
+                If Not PreviousBlkRefPosDict.ContainsKey(blkRef.ObjectId) Then
+                    PreviousBlkRefPosDict.Add(blkRef.ObjectId, blkRef.Position)
+                End If
             ElseIf TypeOf (e.DBObject) Is Polyline Then
                 Dim Conline As Polyline = DirectCast(e.DBObject, Polyline)
                 If Not PreviousPolyLinePosDict.ContainsKey(Conline.ObjectId) Then
@@ -949,6 +959,7 @@ Public Class HyDrawEventHandler
                             ' Detached so that opening blocks for write below does not replace
                             ' PreviousBlkRefPosition with post-move positions.
                             RemoveHandler oDocument.Database.ObjectOpenedForModify, AddressOf Db_ObjectOpenedForModify
+                            If PreviousBlkRefPosDict.ContainsKey(acObjId) Then PreviousBlkRefPosition = PreviousBlkRefPosDict(acObjId)
                             Dim matrix3dobj As New Matrix3d()
                             matrix3dobj = symbProp.GetItemIDBalloonDisplacement(acTrans, blkref)
                             ' These are the identity matrix and the all-zero matrix. When the

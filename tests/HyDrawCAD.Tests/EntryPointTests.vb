@@ -282,6 +282,37 @@ Public Class EntryPointTests
         Assert.Empty(Balloons(oDoc))
     End Sub
 
+    ''' <summary>
+    ''' MOVE of the valve and the pump together: the design-note icon of each (linked by the xdata
+    ''' DesignNoteIconToEntity) follows its own symbol's move.
+    ''' </summary>
+    <Fact>
+    Public Sub MovingTwoSymbolsTakesEachDesignNoteAlong()
+        Dim oDoc As Document = OpenSample()
+        Dim aIcons(1) As ObjectId
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oApps As RegAppTable = oTr.GetObject(oDoc.Database.RegAppTableId, OpenMode.ForWrite)
+            Dim oApp As New RegAppTableRecord With {.Name = HyDrawCAD_DesignNote.HelperClass.IconLinkAppName}
+            oApps.Add(oApp)
+            oTr.AddNewlyCreatedDBObject(oApp, True)
+            Dim oSpace As BlockTableRecord = oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite)
+            For i As Integer = 0 To 1
+                Dim oIcon As New Circle With {.Center = New Point3d(100, 100 * i, 0), .Radius = 1}
+                aIcons(i) = oSpace.AppendEntity(oIcon)
+                oTr.AddNewlyCreatedDBObject(oIcon, True)
+                oTr.GetObject(Id(oDoc, {&H1A, &H1E}(i)), OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, HyDrawCAD_DesignNote.HelperClass.IconLinkAppName), New TypedValue(DxfCode.ExtendedDataAsciiString, oIcon.Handle.Value.ToString()))
+            Next
+            oTr.Commit()
+        End Using
+        RunCommand(oDoc, "MOVE", Sub()
+                                     Transform(oDoc, Id(oDoc, &H1A), Matrix3d.Displacement(New Vector3d(5, 10, 0)))
+                                     Transform(oDoc, Id(oDoc, &H1E), Matrix3d.Displacement(New Vector3d(5, 10, 0)))
+                                 End Sub)
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.Equal({New Point3d(105, 10, 0), New Point3d(105, 110, 0)}, aIcons.Select(Function(i) CType(oTr.GetObject(i, OpenMode.ForRead), Circle).Center))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ExplodeRestoresMirrText()
         Dim oDoc As Document = OpenSample()
