@@ -324,11 +324,9 @@ Public Class SimplifyDrawing
                                 If TypeOf obj Is Polyline Then
                                     Dim EnvHandle As String = oSymProp.oEntOriginalHandle(obj)
                                     Dim ValHand As String = GetEntityMappingForEnvelope(DestDB, Mapp.Value, EnvHandle)
-                                    ' Dictionary.Add throws on a key already present. That error
-                                    ' is not an AutoCAD Runtime.Exception, so it leaves this
-                                    ' method, and CopyReqObjectstoNewSheet's handler then skips
-                                    ' the save.
-                                    EntityPair.Add(EnvHandle, ValHand)
+                                    ' Set by key, as a second reference of the same sub-system
+                                    ' finds the same polylines of its definition again.
+                                    EntityPair(EnvHandle) = ValHand
                                 End If
                             End While
                         Else

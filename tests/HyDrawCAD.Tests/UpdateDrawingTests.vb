@@ -111,6 +111,26 @@ Public Class UpdateDrawingTests
     End Sub
 
     ''' <summary>
+    ''' SimplifyDrawingTemp of a drawing with two references of one sub-system (the valve made a
+    ''' sub-system, and a copy of it): the simplified drawing is written.
+    ''' </summary>
+    <Fact>
+    Public Sub SimplifyDrawingWithTwoReferencesOfOneSubSystemIsWritten()
+        Dim oDoc As Document = OpenSample()
+        Dim oValveId As ObjectId = oDoc.Database.GetObjectId(False, New Handle(&H2D), 0)
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oSubSystem As New HyDrawSystem.PropertySpec With {.InternalName = "ComponentType", .Value = "SubSystem"}
+            Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).UpadatePropertyValueByInternalName(oTrans.GetObject(oValveId, OpenMode.ForWrite), oSubSystem, "InternalProperties")
+            oTrans.Commit()
+        End Using
+        oDoc.Database.DeepCloneObjects(New ObjectIdCollection({oValveId}), oDoc.Database.CurrentSpaceId, New IdMapping, False)
+        Dim sOut As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
+        Console.SetIn(New StringReader("ALL" & vbLf & "Yes" & vbLf & sOut & vbLf))
+        Call New SimplifyDrawing().SimplifyDrawingTemp()
+        Assert.True(File.Exists(sOut))
+    End Sub
+
+    ''' <summary>
     ''' The file version each save choice writes (by its position in the save dialog's list).
     ''' </summary>
     <Theory>
