@@ -278,16 +278,21 @@ Partial Public Class HyDrawObjectsManager
             Exit Sub
         End If
         Dim HydSettings As Settings = CUtility.ReadData(ActiveDWGDocument)
-        ' Strips the assembly ID and one joining "." or "-" from the reused ID, and only when
-        ' assembly IDs are displayed. For example, with assembly "A1", "A1.12" becomes ".12" and
-        ' then "12"; "12-A1" becomes "12". Only one separator is removed at each end.
+        ' Strips the assembly ID from the front, or else the end, of the reused ID and one joining
+        ' "." or "-", only when assembly IDs are displayed. For example, with assembly "A1",
+        ' "A1.12" becomes ".12" and then "12"; "12-A1" becomes "12"; with assembly "1", "1.11"
+        ' becomes "11". Only one separator is removed at each end.
         If RepalcedItemID <> "" Then
             Dim acAsmSymProp As New SymbolProperty(ActiveDWGDocument)
             If HydSettings.DisplayAssemblyID = True Then
                 Dim strAsmID As String = acAsmSymProp.GetAssemblyID(SymbolID)
                 If strAsmID <> "" Then
                     If RepalcedItemID.Contains(strAsmID) = True Then
-                        RepalcedItemID = RepalcedItemID.Replace(strAsmID, "")
+                        If RepalcedItemID.StartsWith(strAsmID) = True Then
+                            RepalcedItemID = RepalcedItemID.Remove(0, strAsmID.Length)
+                        ElseIf RepalcedItemID.EndsWith(strAsmID) = True Then
+                            RepalcedItemID = RepalcedItemID.Remove(RepalcedItemID.Length - strAsmID.Length)
+                        End If
                         If RepalcedItemID.StartsWith(".") = True Or RepalcedItemID.StartsWith("-") = True Then
                             RepalcedItemID = RepalcedItemID.Remove(0, 1)
                         End If
@@ -450,7 +455,11 @@ Partial Public Class HyDrawObjectsManager
             Dim strAsmID As String = acSymProp.GetAssemblyID(SymbolID)
             If strAsmID <> "" Then
                 If RepalcedItemID.Contains(strAsmID) = True Then
-                    RepalcedItemID = RepalcedItemID.Replace(strAsmID, "")
+                    If RepalcedItemID.StartsWith(strAsmID) = True Then
+                        RepalcedItemID = RepalcedItemID.Remove(0, strAsmID.Length)
+                    ElseIf RepalcedItemID.EndsWith(strAsmID) = True Then
+                        RepalcedItemID = RepalcedItemID.Remove(RepalcedItemID.Length - strAsmID.Length)
+                    End If
                     If RepalcedItemID.StartsWith(".") = True Or RepalcedItemID.StartsWith("-") = True Then
                         RepalcedItemID = RepalcedItemID.Remove(0, 1)
                     End If

@@ -174,4 +174,23 @@ Public Class ObjectsManagerTests
         Assert.Equal({"3", "3", "True", "3"}, {ItemLabel(oDoc, 30), HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(30).Symbol.ItemID.Value, Mark(oDoc, 2, -1, "IsChanged"), Mark(oDoc, 2, 0, "ITEMID")})
     End Sub
 
+    ''' <summary>
+    ''' AssignItemID of a symbol that replaces another reuses the replaced ID, taken without its
+    ''' assembly ID: with assembly IDs shown and the pump in assembly 1, the replaced 1.11 numbers
+    ''' it 11, shown as 1.11 again.
+    ''' </summary>
+    <Fact>
+    Public Sub ReplacingSymbolReusesTheReplacedIDWithoutItsAssembly()
+        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = Settings.EnumNamingStyle.DotBased, .ItemIDSeparator = Settings.EnumItemIDSeparator.Dash, .LastItemIDUsed = "2", .DisplayAssemblyID = True})
+        Dim oPump As ObjectId = oDoc.Database.GetObjectId(False, New Handle(30), 0)
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oAssembly As New HyDrawSystem.PropertySpec With {.InternalName = "AssemblyID", .Value = "1"}
+            Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).UpadatePropertyValueByInternalName(oTrans.GetObject(oPump, OpenMode.ForWrite), oAssembly, "InternalProperties")
+            oTrans.Commit()
+        End Using
+        HyDrawObjectsManager.AssignItemID(oPump, "1.11")
+        HyDrawObjectsManager.UpdateActiveHyDrawSystem(New ObjectIdCollection({oPump}), False)
+        Assert.Equal("1.11", HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(30).Symbol.ItemID.Value)
+    End Sub
+
 End Class
