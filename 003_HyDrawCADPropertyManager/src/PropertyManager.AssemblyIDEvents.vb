@@ -440,7 +440,7 @@ Partial Public Class PropertyManager
                 If NewItemID = OldValue Then
                     Exit Sub
                 End If
-                ' Example: old "10", new "12", accessory "10-1". The ID contains "10", so its
+                ' Example: old "10", new "12", accessory "10-1". The ID starts with "10", so its
                 ' first two characters are removed, leaving "-1", and the result is "12-1". If the
                 ' new ID is empty, the result starts with "-", which is removed, giving "1".
                 For accIndex As Object = 0 To oComp.Accessories.Count - 1
@@ -450,14 +450,14 @@ Partial Public Class PropertyManager
                     ' with separator "-".
                     If OldValue = String.Empty Then
                         str = NewItemID & ItemIDSeparator & str
-                    ElseIf OldValue <> str And str.Contains(OldValue) Then
+                    ElseIf OldValue <> str And str.StartsWith(OldValue) Then
                         str = str.Remove(0, leng)
                         str = NewItemID & str
                         If str.StartsWith(".") Or str.StartsWith("-") Then
                             str = str.Remove(0, 1)
                         End If
                     Else
-                        ' An accessory ID equal to the old value, or not containing it, is
+                        ' An accessory ID equal to the old value, or not starting with it, is
                         ' prefixed with the new ID. An empty new ID leaves it unchanged.
                         If NewItemID <> "" Then
                             str = NewItemID & ItemIDSeparator & str

@@ -124,6 +124,28 @@ Public Class PropertyManagerTests
     End Sub
 
     ''' <summary>
+    ''' With accessory IDs following the component's, the valve's accessory is renumbered when its
+    ''' item ID 3 becomes 7: 3.1 becomes 7.1, and 2.3, which holds the 3 but does not start with
+    ''' it, keeps all of its own ID.
+    ''' </summary>
+    <Theory>
+    <InlineData("3.1", "7.1")>
+    <InlineData("2.3", "7-2.3")>
+    Public Sub EditedItemIDRenumbersTheAccessories(ByVal sAccessory As String, ByVal sRenumbered As String)
+        Pick(34)
+        Edit("General.ItemID", "3")
+        Dim oRow As PropertyDescriptor = Row("Accessories.AccessoryID0")
+        oRow.Converter.GetProperties(oRow.GetValue(Nothing))("ItemID").SetValue(Nothing, sAccessory)
+        Dim oSettings As HyDrawCAD2022_Utility.Settings = HyDrawCAD2022_Utility.CUtility.ReadData(oDoc)
+        oSettings.DisplayAccessoryItemIDAsPerComponent = True
+        HyDrawCAD2022_Utility.CUtility.SaveData(oSettings, oDoc)
+        Edit("General.ItemID", "7")
+        Dim oRead As New HyDrawSystem.Component
+        Call New SymbolProperty(oDoc).ReadData(Id(34), oRead)
+        Assert.Equal(sRenumbered, oRead.Accessories.Item(0).ItemID.Value)
+    End Sub
+
+    ''' <summary>
     ''' Display texts: shown, the text of the property appears beside the symbol; an accessory's
     ''' item ID edited goes to its label.
     ''' </summary>
