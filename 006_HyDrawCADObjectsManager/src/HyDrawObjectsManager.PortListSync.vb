@@ -85,15 +85,24 @@ Partial Public Class HyDrawObjectsManager
                                         ' unknown ID, only surfaces as an exception caught by the
                                         ' outer handler, which aborts everything.
                                         Dim ent As Object = ActiveHydrawSystem.GetItembyID(CompID)
-                                        ' Qty is filled only when the column loop reaches a QTY or
-                                        ' QUANTITY column. DOUBLE values in columns to its left
-                                        ' are therefore scaled by whatever Qty holds at that
-                                        ' moment, so column order matters.
-                                        Dim Qty As Integer
+                                        ' Qty is read from the row's QTY or QUANTITY column before
+                                        ' the columns are compared, so DOUBLE values on either
+                                        ' side of it are scaled by it; 1 when there is none.
+                                        Dim Qty As Integer = 1
                                         ' Components that are not in the caller's collection are
                                         ' skipped. Their rows stay untouched and their row flag is
                                         ' not set.
                                         If oSymbolCol.Contains(objID) Then
+                                            For j As Integer = 0 To oTable.Columns.Count - 1
+                                                Try
+                                                    Dim QtyName As String = CType(oTable.Columns.Item(j), CellRange).GetCustomData("ColumnName")
+                                                    If QtyName.ToUpperInvariant() = "QTY" Or QtyName.ToUpperInvariant() = "QUANTITY" Then
+                                                        Qty = CType(oTable.Cells(i, j).Value, Integer)
+                                                        Exit For
+                                                    End If
+                                                Catch ex As Exception
+                                                End Try
+                                            Next
                                             For j As Integer = 0 To oTable.Columns.Count - 1
                                                 Dim ColName As String = ""
                                                 Try
@@ -124,8 +133,8 @@ Partial Public Class HyDrawObjectsManager
                                                             Else
                                                                 If ColName.ToUpperInvariant() = "QTY" Or ColName.ToUpperInvariant() = "QUANTITY" Then
                                                                     ' A quantity column is never rewritten. It is only
-                                                                    ' read, to scale later DOUBLE values, and then
-                                                                    ' skipped like any other unknown column.
+                                                                    ' read, as before the columns, and then skipped
+                                                                    ' like any other unknown column.
                                                                     Qty = CType(oTable.Cells(i, j).Value, Integer)
                                                                 End If
                                                                 ' Columns that have no matching property are left

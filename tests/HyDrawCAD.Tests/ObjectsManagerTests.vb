@@ -175,6 +175,35 @@ Public Class ObjectsManagerTests
     End Sub
 
     ''' <summary>
+    ''' The port list's refresh compares a DOUBLE value scaled by its row's quantity wherever the
+    ''' quantity column stands: the valve's flow 10 in a row of 2 shows 20, and the row stays unmarked.
+    ''' </summary>
+    <Fact>
+    Public Sub PortListRefreshScalesByTheRowsQuantity()
+        Dim oDoc As Document = OpenSample()
+        Dim oValve As ObjectId = oDoc.Database.GetObjectId(False, New Handle(26), 0)
+        HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(26).ModelData.AddProperty(New HyDrawSystem.PropertySpec With {.InternalName = "Flow", .Name = "Flow", .Value = "10", .Datatype = HyDrawSystem.PropertySpec.EnumDataType.Double})
+        Dim oTable As New Table
+        oTable.InsertRows(1, 0.3, 1)
+        oTable.InsertColumns(1, 2.5, 1)
+        oTable.Rows(1).SetCustomData("Handle", "KEY26")
+        oTable.Columns(0).SetCustomData("ColumnName", "Flow")
+        oTable.Columns(1).SetCustomData("ColumnName", "QTY")
+        oTable.Cells(1, 0).Value = "20"
+        oTable.Cells(1, 1).Value = "2"
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            CType(oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord).AppendEntity(oTable)
+            oTrans.AddNewlyCreatedDBObject(oTable, True)
+            oTable.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawPortsList"), New TypedValue(DxfCode.ExtendedDataReal, 0.0))
+            oTrans.Commit()
+        End Using
+        HyDrawObjectsManager.UpdatePortsListTableforActiveSystem(New ObjectIdCollection({oValve}), False)
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.Throws(Of Autodesk.AutoCAD.Runtime.Exception)(Function() CType(oTrans.GetObject(oTable.ObjectId, OpenMode.ForRead), Table).Rows(1).GetCustomData("IsChanged"))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' AssignItemID of a symbol that replaces another reuses the replaced ID, taken without its
     ''' assembly ID: with assembly IDs shown and the pump in assembly 1, the replaced 1.11 numbers
     ''' it 11, shown as 1.11 again.
