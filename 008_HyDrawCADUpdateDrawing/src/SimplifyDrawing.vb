@@ -1567,7 +1567,9 @@ Public Class SimplifyDrawing
                     ' they were.
                     Continue For
                 End If
-                obj.UpgradeOpen()
+                If Not obj.IsWriteEnabled Then
+                    obj.UpgradeOpen()
+                End If
                 obj.Erase()
             Next
         Catch ex As System.Exception
