@@ -519,9 +519,9 @@ Public Class PumpMotorAdaptor
                 If outtable.Columns.Contains("DataSheet") Then
                     Dim selectedRow As DataRow = outtable.Rows(iSelIndex)
                     ' The path comes from the DataSheet column that was kept in outtable but
-                    ' removed from the grid. A blank path or a GetDocInfo exception leaves
-                    ' SelectModelDataSheet as Nothing.
-                    Dim DatasheetPath As String = selectedRow("DataSheet")
+                    ' removed from the grid. A null or blank path or a GetDocInfo exception
+                    ' leaves SelectModelDataSheet as Nothing.
+                    Dim DatasheetPath As String = selectedRow("DataSheet").ToString
                     If Not DatasheetPath.Trim = String.Empty Then
                         Try
                             GetDocInfo(DatasheetPath)
