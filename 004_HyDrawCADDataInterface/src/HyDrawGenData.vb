@@ -962,9 +962,6 @@ Public Class HyDrawGenData
         End If
     End Function
     Public Function GetUnitCatIDByUnitDisplayname(ByVal unitDisplayName As String) As Integer
-        ' The display name is resolved through the local manager before the mode check, so
-        ' this method needs the locally created manager in either mode.
-        Dim UnitID As Integer = oHyDrawData.GetUnitID(unitDisplayName)
         If MDataInterface.UseWCFService Then
             Try
 
@@ -973,8 +970,9 @@ Public Class HyDrawGenData
                 Return Nothing
             End Try
         Else
-            ' Second step of a two-step lookup: display name to unit ID, then unit ID to its
-            ' category ID.
+            ' A two-step lookup through the local manager: display name to unit ID, then unit ID
+            ' to its category ID.
+            Dim UnitID As Integer = oHyDrawData.GetUnitID(unitDisplayName)
             Return oHyDrawData.GetUnitCatIDByUnitID(UnitID)
         End If
     End Function
