@@ -407,7 +407,7 @@ Public Class ConnectionLineSize
             ' needs along with the type itself.
             Dim internalname As String = mvarConnectionLineData.GetConnectionInternalName(oConnectionType)
             ' Every drawing change below happens inside this one transaction. Any exception aborts
-            ' all of it, and the catch swallows the error, so nothing is reported to the user.
+            ' all of it; the error is shown and the dialog stays open.
             Dim oDBTransaction As Autodesk.AutoCAD.DatabaseServices.Transaction = acDoc.Database.TransactionManager.StartTransaction
             Try
 
@@ -502,6 +502,8 @@ Public Class ConnectionLineSize
                 oDBTransaction.Commit()
             Catch ex As Exception
                 oDBTransaction.Abort()
+                MsgBox(ex.Message, MsgBoxStyle.OkOnly, Me.Text)
+                Exit Sub
             Finally
                 oDBTransaction.Dispose()
                 oCompProp = Nothing
@@ -509,8 +511,8 @@ Public Class ConnectionLineSize
 
             End Try
 
-            ' Runs whatever happened in the transaction, so the last-used line and connector type
-            ' are saved and the dialog closes with OK even when the drawing update was aborted.
+            ' Runs once the drawing is updated: the last-used line and connector type are saved and
+            ' the dialog closes with OK.
             If RadPressureLine.Checked = True Then
                 My.Settings.LastUsedPressureLine = True
             Else
