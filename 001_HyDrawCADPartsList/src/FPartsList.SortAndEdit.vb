@@ -407,7 +407,7 @@ Partial Public Class FPartsList
     ''' <summary>
     ''' Writes every marked cell back to the drawing under one document lock and one transaction. It
     ''' then refreshes the system and the parts list table for the touched objects before
-    ''' committing.
+    ''' committing. A host error rolls all of it back and is shown.
     ''' </summary>
     Private Sub UpdateDrawing()
         Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
@@ -532,6 +532,7 @@ Partial Public Class FPartsList
                     tr.Commit()
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     tr.Abort()
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly, Me.Text)
                 End Try
             End Using
         End Using

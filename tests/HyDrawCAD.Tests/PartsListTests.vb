@@ -281,6 +281,35 @@ Public Class PartsListTests
     End Sub
 
     ''' <summary>
+    ''' Update after the pump was erased from the drawing behind the window: the host's refusal is
+    ''' shown after the question, instead of nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateOfAnErasedSymbolShowsTheError()
+        Dim oForm As FPartsList = ListOf(&H29)
+        Dim SetErased = Sub(bErased As Boolean)
+                            Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+                                oTrans.GetObject(Ids(&H29)(0), OpenMode.ForWrite, True).Erase(bErased)
+                                oTrans.Commit()
+                            End Using
+                        End Sub
+        Try
+            Dim oGrid As DataGridView = oForm.DataGridPartsList
+            oGrid.CurrentCell = oGrid.Rows(0).Cells("Description")
+            oGrid.BeginEdit(True)
+            oGrid.EditingControl.Text = "Vane pump"
+            oGrid.EndEdit()
+            SetErased(True)
+            Dim oShown As List(Of String) = CatalogueFixture.Answering(Sub() oForm.BtnUpdate.PerformClick(), CatalogueFixture.Press("Yes"))
+            Assert.Equal(2, oShown.Count)
+            Assert.StartsWith("MessageBoxForm|" & oForm.Text & "|", oShown(1))
+        Finally
+            SetErased(False)
+            oForm.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The list's item order: numbers by value within each run, so 2.9 before 2.10 and 9 before 10.
     ''' </summary>
     <Fact>
