@@ -222,6 +222,7 @@ Public Class Lists
     Public Property Formats(ByVal oListName As String) As ListFormats
         Get
             Dim i As Integer
+            If itemsLists Is Nothing Then Return Nothing
             For i = 0 To itemsLists.Length - 1
                 If itemsLists(i).ListName.ToUpperInvariant = oListName.ToUpperInvariant Then
                     Return itemsLists(i)
@@ -451,12 +452,17 @@ Public Class Formats
     End Property
 
     ''' <summary>
-    ''' Grows the column array by one and stores oCol in the new last slot. i is read before ReDim,
-    ''' so it holds the old length, which is the new last index. Example: with 5 columns, i = 5, the
-    ''' array grows to 6 and oCol lands at index 5.
+    ''' Grows the column array by one and stores oCol in the new last slot; the first call creates a
+    ''' one-slot array. i is read before ReDim, so it holds the old length, which is the new last
+    ''' index. Example: with 5 columns, i = 5, the array grows to 6 and oCol lands at index 5.
     ''' </summary>
     Public Sub AddColumn(ByVal oCol As Columns)
         Dim i As Integer
+        If columnsField Is Nothing Then
+            ReDim Preserve columnsField(0)
+            columnsField(0) = oCol
+            Exit Sub
+        End If
         i = columnsField.Length
         ReDim Preserve columnsField(columnsField.Length)
         columnsField(i) = oCol
