@@ -538,14 +538,15 @@ Partial Public Class HyDrawObjectsManager
                                         cssOK = False
                                     End Try
                                     If cssOK Then
-                                        ' A case-sensitive substring match, so every row whose
-                                        ' "Handle" text contains the old handle is affected.
-                                        If oHandle.Contains(OldSymbolHandle) Then
+                                        ' The old handle must stand whole in the row's "Handle"
+                                        ' text, not inside a longer number: 26 matches KEY26 but
+                                        ' not KEY126.
+                                        If System.Text.RegularExpressions.Regex.IsMatch(oHandle, "(?<![0-9])" & OldSymbolHandle & "(?![0-9])") Then
                                             If oHandle.ToUpper.Contains("ACCESSORYID") = False Then
-                                                ' Replace swaps every occurrence of the old handle
-                                                ' in the row's "Handle" text, keeping any other keys
-                                                ' stored there.
-                                                Dim replacedHandle As String = oHandle.Replace(OldSymbolHandle, NewSymbolHandle)
+                                                ' Replace swaps every whole occurrence of the old
+                                                ' handle in the row's "Handle" text, keeping any
+                                                ' other keys stored there.
+                                                Dim replacedHandle As String = System.Text.RegularExpressions.Regex.Replace(oHandle, "(?<![0-9])" & OldSymbolHandle & "(?![0-9])", NewSymbolHandle)
                                                 mPartListTable.Rows(rowIndex).SetCustomData("Handle", replacedHandle)
                                             Else
                                                 Try

@@ -475,7 +475,8 @@ Public Class PropertyManagerTests
 
     ''' <summary>
     ''' Plugged on the open port (00148CIRCLE): the library's plugged symbol (00148CIRCLE1) takes its
-    ''' place, with its item ID and model data, and the open one is erased.
+    ''' place, with its item ID and model data, and the open one is erased; a port list's row of it
+    ''' is keyed by the new symbol, and the row of a port 140 is left as it is.
     ''' </summary>
     <Fact>
     Public Sub PluggedSwapsThePortSymbol()
@@ -491,10 +492,21 @@ Public Class PropertyManagerTests
             End Using
             oDb.SaveAs(Path.Combine(sFolder, "00148CIRCLE1.dwg"), DwgVersion.AC1032)
         End Using
+        Dim oList As New Table
+        oList.InsertRows(1, 0.3, 2)
+        oList.Rows(1).SetCustomData("Handle", "KEY40")
+        oList.Rows(2).SetCustomData("Handle", "KEY140")
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            CType(oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord).AppendEntity(oList)
+            oTrans.AddNewlyCreatedDBObject(oList, True)
+            oList.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawPortsList"), New TypedValue(DxfCode.ExtendedDataReal, 0.0))
+            oTrans.Commit()
+        End Using
         Pick(40)
         Click("Plugged")
         Dim oPort As ObjectId = oDoc.Editor.SelectImplied().Value.GetObjectIds().Single()
         Assert.True(Id(40).IsErased)
+        Assert.Equal({"KEY" & oPort.Handle.Value, "KEY140"}, {oList.Rows(1).GetCustomData("Handle"), oList.Rows(2).GetCustomData("Handle")})
         Dim oRead As New HyDrawSystem.Port
         Call New SymbolProperty(oDoc).ReadData(oPort, oRead)
         Assert.Equal({"00148CIRCLE1", "P1", "1/2"}, {oRead.InternalProperties.Item("SymbolName").Value, oRead.Symbol.ItemID.Value, oRead.ModelData.Item("PortSize").Value})
