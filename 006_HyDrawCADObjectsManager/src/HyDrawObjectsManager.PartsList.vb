@@ -526,6 +526,9 @@ Partial Public Class HyDrawObjectsManager
                                 Dim mPartListTable As Table = oEnt
                                 mPartListTable.UpgradeOpen()
                                 Dim cssVerify As Boolean = False
+                                ' The old handle must stand whole in a row's "Handle" text, not
+                                ' inside a longer number: 26 matches KEY26 but not KEY126.
+                                Dim WholeOldHandle As New System.Text.RegularExpressions.Regex("(?<![0-9])" & OldSymbolHandle & "(?![0-9])")
                                 ' Every row is visited. Unlike UpdatePartListTable, nothing is
                                 ' remembered between calls and the scan does not stop at the first
                                 ' match.
@@ -538,15 +541,12 @@ Partial Public Class HyDrawObjectsManager
                                         cssOK = False
                                     End Try
                                     If cssOK Then
-                                        ' The old handle must stand whole in the row's "Handle"
-                                        ' text, not inside a longer number: 26 matches KEY26 but
-                                        ' not KEY126.
-                                        If System.Text.RegularExpressions.Regex.IsMatch(oHandle, "(?<![0-9])" & OldSymbolHandle & "(?![0-9])") Then
+                                        If WholeOldHandle.IsMatch(oHandle) Then
                                             If oHandle.ToUpper.Contains("ACCESSORYID") = False Then
                                                 ' Replace swaps every whole occurrence of the old
                                                 ' handle in the row's "Handle" text, keeping any
                                                 ' other keys stored there.
-                                                Dim replacedHandle As String = System.Text.RegularExpressions.Regex.Replace(oHandle, "(?<![0-9])" & OldSymbolHandle & "(?![0-9])", NewSymbolHandle)
+                                                Dim replacedHandle As String = WholeOldHandle.Replace(oHandle, NewSymbolHandle)
                                                 mPartListTable.Rows(rowIndex).SetCustomData("Handle", replacedHandle)
                                             Else
                                                 Try
