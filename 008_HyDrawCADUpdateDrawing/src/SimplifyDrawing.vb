@@ -444,7 +444,7 @@ Public Class SimplifyDrawing
                         ProcessSymbol(myTrans, ent, db, IsSubSystem)
                         oSymProp = Nothing
                     End If
-                    If My.Settings.BlackAndWhite Then
+                    If My.Settings.BlackAndWhite AndAlso Not ent.IsErased Then
                         ' Colour index 256 means ByLayer. ChangeColorToBlackAndWhite later sets
                         ' every layer to colour 7, so these entities all draw in that colour.
                         ent.ColorIndex = 256
