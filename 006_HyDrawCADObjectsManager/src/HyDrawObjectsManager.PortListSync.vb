@@ -54,10 +54,9 @@ Partial Public Class HyDrawObjectsManager
                             ' The table was opened for read, so it is promoted to write here
                             ' before any cell or XData is changed.
                             oTable.UpgradeOpen()
-                            ' gotErr is scoped to the table, not to the row, and is never reset
-                            ' between rows. Once any row sets it, every later row that holds a
-                            ' selected component is flagged IsChanged too, and the table's XData
-                            ' is rewritten.
+                            ' gotErr is reset for each selected component's row and merged back
+                            ' afterwards, so only rows with a change are flagged IsChanged, and
+                            ' the table's XData is rewritten when any row changed.
                             Dim gotErr As Boolean = False
                             For i = 0 To oTable.Rows.Count - 1
                                 Dim IDS As String = ""
@@ -93,6 +92,8 @@ Partial Public Class HyDrawObjectsManager
                                         ' skipped. Their rows stay untouched and their row flag is
                                         ' not set.
                                         If oSymbolCol.Contains(objID) Then
+                                            Dim wTableChanged As Boolean = gotErr
+                                            gotErr = False
                                             For j As Integer = 0 To oTable.Columns.Count - 1
                                                 Try
                                                     Dim QtyName As String = CType(oTable.Columns.Item(j), CellRange).GetCustomData("ColumnName")
@@ -182,7 +183,7 @@ Partial Public Class HyDrawObjectsManager
                                                                 TempItemID = oTable.Cells(i, j).Value.ToString.Replace(TempItemIDAssyID & Seperator, "")
                                                             Else
                                                                 'just set the value as is, no splitting needed
-                                                                TempItemID = oTable.Cells(i, j).Value
+                                                                TempItemID = If(oTable.Cells(i, j).Value, "")
                                                             End If
                                                             ' The property found is the component's own assembly
                                                             ' ID, so only the prefix is compared. The item
@@ -401,6 +402,7 @@ Partial Public Class HyDrawObjectsManager
                                                 ' individual cells again.
                                                 CType(oTable.Rows.Item(i), CellRange).SetCustomData("IsChanged", "True")
                                             End If
+                                            gotErr = gotErr Or wTableChanged
                                         End If
                                     Next
                                 End If

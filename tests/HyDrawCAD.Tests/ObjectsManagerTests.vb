@@ -176,30 +176,45 @@ Public Class ObjectsManagerTests
 
     ''' <summary>
     ''' The port list's refresh compares a DOUBLE value scaled by its row's quantity wherever the
-    ''' quantity column stands: the valve's flow 10 in a row of 2 shows 20, and the row stays unmarked.
+    ''' quantity column stands: the valve's flow 10 in a row of 2 shows 20, and the row stays unmarked,
+    ''' though the pump's row above it changed. An empty item ID cell is given the valve's item ID.
     ''' </summary>
     <Fact>
     Public Sub PortListRefreshScalesByTheRowsQuantity()
         Dim oDoc As Document = OpenSample()
         Dim oValve As ObjectId = oDoc.Database.GetObjectId(False, New Handle(26), 0)
-        HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(26).ModelData.AddProperty(New HyDrawSystem.PropertySpec With {.InternalName = "Flow", .Name = "Flow", .Value = "10", .Datatype = HyDrawSystem.PropertySpec.EnumDataType.Double})
-        Dim oTable As New Table
-        oTable.InsertRows(1, 0.3, 1)
+        Dim oPump As ObjectId = oDoc.Database.GetObjectId(False, New Handle(30), 0)
+        For Each lHandle As Long In {26, 30}
+            HyDrawObjectsManager.ActiveHydrawSystem.GetItembyID(lHandle).ModelData.AddProperty(New HyDrawSystem.PropertySpec With {.InternalName = "Flow", .Name = "Flow", .Value = "10", .Datatype = HyDrawSystem.PropertySpec.EnumDataType.Double})
+        Next
+        Dim oTable As New Table, oIDs As New Table
+        oTable.InsertRows(1, 0.3, 2)
         oTable.InsertColumns(1, 2.5, 1)
-        oTable.Rows(1).SetCustomData("Handle", "KEY26")
+        oTable.Rows(1).SetCustomData("Handle", "KEY30")
+        oTable.Rows(2).SetCustomData("Handle", "KEY26")
         oTable.Columns(0).SetCustomData("ColumnName", "Flow")
         oTable.Columns(1).SetCustomData("ColumnName", "QTY")
-        oTable.Cells(1, 0).Value = "20"
-        oTable.Cells(1, 1).Value = "2"
+        oTable.Cells(1, 0).Value = "5"
+        oTable.Cells(1, 1).Value = "1"
+        oTable.Cells(2, 0).Value = "20"
+        oTable.Cells(2, 1).Value = "2"
+        oIDs.InsertRows(1, 0.3, 1)
+        oIDs.Rows(1).SetCustomData("Handle", "KEY26")
+        oIDs.Columns(0).SetCustomData("ColumnName", "ItemID")
         Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
-            CType(oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord).AppendEntity(oTable)
-            oTrans.AddNewlyCreatedDBObject(oTable, True)
-            oTable.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawPortsList"), New TypedValue(DxfCode.ExtendedDataReal, 0.0))
+            For Each oList As Table In {oTable, oIDs}
+                CType(oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord).AppendEntity(oList)
+                oTrans.AddNewlyCreatedDBObject(oList, True)
+                oList.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawPortsList"), New TypedValue(DxfCode.ExtendedDataReal, 0.0))
+            Next
             oTrans.Commit()
         End Using
-        HyDrawObjectsManager.UpdatePortsListTableforActiveSystem(New ObjectIdCollection({oValve}), False)
+        HyDrawObjectsManager.UpdatePortsListTableforActiveSystem(New ObjectIdCollection({oValve, oPump}), False)
         Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
-            Assert.Throws(Of Autodesk.AutoCAD.Runtime.Exception)(Function() CType(oTrans.GetObject(oTable.ObjectId, OpenMode.ForRead), Table).Rows(1).GetCustomData("IsChanged"))
+            Dim oList As Table = oTrans.GetObject(oTable.ObjectId, OpenMode.ForRead)
+            Assert.Equal("True", oList.Rows(1).GetCustomData("IsChanged"))
+            Assert.Throws(Of Autodesk.AutoCAD.Runtime.Exception)(Function() oList.Rows(2).GetCustomData("IsChanged"))
+            Assert.Equal("1", CType(oTrans.GetObject(oIDs.ObjectId, OpenMode.ForRead), Table).Cells(1, 0).GetCustomData("ITEMID"))
         End Using
     End Sub
 
