@@ -1704,13 +1704,25 @@ Public Class HyDrawEventHandler
 
         ' Texts copied with the envelope are handled first. Item-id and accessory-id texts are
         ' erased once their text and position have been kept; other texts are bound to the new
-        ' envelope by internal name.
+        ' envelope by internal name. The texts copied with this envelope name the envelope that
+        ' its own display texts belong to, and each internal name is taken once, so each of
+        ' several copies made in one command takes its own texts.
+        Dim SourceEnvHandle As String = ""
+        For Each TextHandle As String In symbProp.GetEnvDisplayTextHandles(oEntity)
+            Dim TextObjId As ObjectId = GetObjectIDFromHandle(TextHandle)
+            If TextObjId.IsNull Then Continue For
+            Dim SourceText As DBText = TryCast(acTrans.GetObject(TextObjId, OpenMode.ForRead, True), DBText)
+            If Not SourceText Is Nothing Then SourceEnvHandle = symbProp.GetEnvHandleOfDisplayText(SourceText)
+        Next
+        Dim TakenNames As New List(Of String)
         If Not oNewSymbolsAttr Is Nothing Then
             If oNewSymbolsAttr.Count > 0 Then
                 For i As Integer = 0 To oNewSymbolsAttr.Count - 1
-                    oBrsOA = CType(acTrans.GetObject(oNewSymbolsAttr(i), OpenMode.ForWrite), DBText)
+                    oBrsOA = CType(acTrans.GetObject(oNewSymbolsAttr(i), OpenMode.ForWrite, True), DBText)
                     If oBrsOA.IsErased Then Continue For
                     Dim PropName As String = symbProp.GetInternalNameofDBText(oBrsOA)
+                    If (SourceEnvHandle <> "" And symbProp.GetEnvHandleOfDisplayText(oBrsOA) <> SourceEnvHandle) Or TakenNames.Contains(PropName) Then Continue For
+                    TakenNames.Add(PropName)
                     If PropName.ToUpperInvariant() = "ITEMID" Or PropName.ToUpperInvariant.StartsWith("ACCESSORYID") Then
                         oItemID = oBrsOA.TextString
                         ptItemidText = oBrsOA.Position

@@ -313,6 +313,45 @@ Public Class EntryPointTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' COPY of two envelopes with their item ID texts, moved down by 100: each copy gets its new item
+    ''' ID text where its own copied text went.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyOfTwoEnvelopesPlacesEachNewItemIDAtItsOwnCopiedText()
+        Dim oDoc As Document = OpenSample()
+        Dim oProps As New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc)
+        oProps.UpdateDrawing()
+        Dim oPicked As New ObjectIdCollection
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oSpace As BlockTableRecord = oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite)
+            For i As Integer = 0 To 1
+                Dim oEnv As New Polyline
+                oEnv.AddVertexAt(0, New Point2d(100 * i, 0), 0, 0, 0)
+                oEnv.AddVertexAt(1, New Point2d(100 * i + 50, 30), 0, 0, 0)
+                oSpace.AppendEntity(oEnv)
+                oTr.AddNewlyCreatedDBObject(oEnv, True)
+                oEnv.XData = New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, "VESTHyDrawEnv"))
+                Dim sText As String = oProps.AddEnvelopeOtherDisplayText(oTr, oEnv, New HyDrawSystem.PropertySpec("ItemID", "Item ID") With {.Value = CStr(5 + i), .Visible = True}, 2.5)
+                oProps.AddEnvelopeDisplayTextHandle(oEnv, "ItemID", sText)
+                CType(oTr.GetObject(Id(oDoc, CLng(sText)), OpenMode.ForWrite), DBText).Position = New Point3d(100 * i + 10, 40, 0)
+                oPicked.Add(oEnv.ObjectId)
+                oPicked.Add(Id(oDoc, CLng(sText)))
+            Next
+            oTr.Commit()
+        End Using
+        Dim oMap As New IdMapping
+        RunCommand(oDoc, "COPY", Sub()
+                                     oDoc.Database.DeepCloneObjects(oPicked, oDoc.Database.CurrentSpaceId, oMap, False)
+                                     For Each oId As ObjectId In oPicked
+                                         Transform(oDoc, oMap(oId).Value, Matrix3d.Displacement(New Vector3d(0, -100, 0)))
+                                     Next
+                                 End Sub)
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.Equal({New Point3d(10, -60, 0), New Point3d(110, -60, 0)}, {0, 2}.Select(Function(i) CType(oTr.GetObject(Id(oDoc, CLng(oProps.GetEnvDisplayTextHandles(oTr.GetObject(oMap(oPicked(i)).Value, OpenMode.ForRead))(1))), OpenMode.ForRead), DBText).Position))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ExplodeRestoresMirrText()
         Dim oDoc As Document = OpenSample()
