@@ -291,6 +291,9 @@ Public Class SimplifyDrawing
 
             End Using
         Catch ex As System.Exception
+            ' The error is shown, and the command stops before the second pass reads the path.
+            Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbLf & ex.Message)
+            Throw
         End Try
     End Sub
 

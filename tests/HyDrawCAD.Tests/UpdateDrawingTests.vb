@@ -111,6 +111,26 @@ Public Class UpdateDrawingTests
     End Sub
 
     ''' <summary>
+    ''' SimplifyDrawingTemp to a folder that does not exist: the save's error is shown, and the
+    ''' second pass does not go on to read the file that was not written.
+    ''' </summary>
+    <Fact>
+    Public Sub SimplifyDrawingThatCannotBeSavedShowsTheError()
+        OpenSample()
+        Dim sOut As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "out.dwg")
+        Console.SetIn(New StringReader("ALL" & vbLf & "No" & vbLf & sOut & vbLf))
+        Dim oOld As TextWriter = Console.Out, oShown As New StringWriter
+        Console.SetOut(oShown)
+        Try
+            Call New SimplifyDrawing().SimplifyDrawingTemp()
+        Finally
+            Console.SetOut(oOld)
+        End Try
+        Assert.Contains("Could not find a part of the path", oShown.ToString())
+        Assert.DoesNotContain("Unable to open", oShown.ToString())
+    End Sub
+
+    ''' <summary>
     ''' SimplifyDrawingTemp of a drawing with two references of one sub-system (the valve made a
     ''' sub-system, and a copy of it): the simplified drawing is written.
     ''' </summary>
