@@ -476,7 +476,7 @@ Public Class SimplifyDrawing
         If IsImperial Then
             Dim tempSet As New Settings
             tempSet.DrawingUnit = Settings.EnumUnitType.Imperial
-            CUtility.SaveData(tempSet, mDoc)
+            CUtility.SaveData(tempSet, db)
         End If
         ' Uses the same index-to-format table as CopyReqObjectstoNewSheet. This second save
         ' overwrites the file written there with the simplified content.

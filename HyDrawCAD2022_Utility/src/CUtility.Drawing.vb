@@ -44,6 +44,13 @@ Partial Public Class CUtility
     ''' Stores the settings in the drawing, replacing those kept before.
     ''' </summary>
     Public Shared Sub SaveData(ByVal oSettings As Settings, ByVal oDocument As Document)
+        SaveData(oSettings, oDocument.Database)
+    End Sub
+
+    ''' <summary>
+    ''' Stores the settings in a drawing database (one with no document too).
+    ''' </summary>
+    Public Shared Sub SaveData(ByVal oSettings As Settings, ByVal oDatabase As Database)
         Dim sXml As New StringBuilder
         Using oWriter As New StringWriter(sXml)
             Call New XmlSerializer(GetType(Settings)).Serialize(oWriter, oSettings)
@@ -55,8 +62,8 @@ Partial Public Class CUtility
             Array.Copy(oBytes, iStart, oChunk, 0, oChunk.Length)
             oBuffer.Add(New TypedValue(DxfCode.BinaryChunk, oChunk))
         Next
-        Using acTrans As Transaction = oDocument.Database.TransactionManager.StartTransaction()
-            Dim oNod As DBDictionary = acTrans.GetObject(oDocument.Database.NamedObjectsDictionaryId, OpenMode.ForWrite)
+        Using acTrans As Transaction = oDatabase.TransactionManager.StartTransaction()
+            Dim oNod As DBDictionary = acTrans.GetObject(oDatabase.NamedObjectsDictionaryId, OpenMode.ForWrite)
             If oNod.Contains(SettingsRecordName) Then
                 Dim oRecord As Xrecord = acTrans.GetObject(oNod.GetAt(SettingsRecordName), OpenMode.ForWrite)
                 oRecord.Data = oBuffer

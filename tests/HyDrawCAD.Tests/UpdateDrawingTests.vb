@@ -111,6 +111,21 @@ Public Class UpdateDrawingTests
     End Sub
 
     ''' <summary>
+    ''' SimplifyDrawingTemp of an imperial drawing: the written drawing is imperial, and the source
+    ''' keeps its own settings.
+    ''' </summary>
+    <Fact>
+    Public Sub SimplifyDrawingOfAnImperialDrawingWritesTheUnitToTheNewFile()
+        Dim oDoc As Document = OpenSample()
+        HyDrawCAD2022_Utility.CUtility.SaveData(New HyDrawCAD2022_Utility.Settings With {.DrawingUnit = HyDrawCAD2022_Utility.Settings.EnumUnitType.Imperial, .ISOPrefix = "K"}, oDoc)
+        Dim sOut As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".dwg")
+        Console.SetIn(New StringReader("ALL" & vbLf & "No" & vbLf & sOut & vbLf))
+        Call New SimplifyDrawing().SimplifyDrawingTemp()
+        Assert.Equal("K", HyDrawCAD2022_Utility.CUtility.ReadData(oDoc).ISOPrefix)
+        Assert.Equal(HyDrawCAD2022_Utility.Settings.EnumUnitType.Imperial, HyDrawCAD2022_Utility.CUtility.ReadData(Acad.DocumentManager.Open(sOut, True)).DrawingUnit)
+    End Sub
+
+    ''' <summary>
     ''' SimplifyDrawingTemp to a folder that does not exist: the save's error is shown, and the
     ''' second pass does not go on to read the file that was not written.
     ''' </summary>
