@@ -1345,8 +1345,9 @@ Public Class SimplifyDrawing
 
 #Region "Convert Attributes To Text Entities"
     ''' <summary>
-    ''' Turns the attributes of blkRef into DBText entities inside its definition btr, copying their
-    ''' appearance and converting each position into block coordinates, then erases the attribute.
+    ''' Turns the attributes of blkRef into DBText entities beside it, in its owner, copying their
+    ''' appearance: each text is built in block coordinates and placed by the reference's transform,
+    ''' since the definition btr is shared by every reference of the block. The attribute is erased.
     ''' Empty or invisible attributes are left alone. ITEM# attributes are converted only for a
     ''' subsystem whose ConnectionDotCount, the number of hatches ProcessSymbol created, is above
     ''' zero.
@@ -1397,8 +1398,9 @@ Public Class SimplifyDrawing
                                 End If
                                 MyText.TextString = AttRef.TextString
 
-                                btr.AppendEntity(MyText)
+                                CType(myTrans.GetObject(blkRef.OwnerId, OpenMode.ForWrite), BlockTableRecord).AppendEntity(MyText)
                                 myTrans.AddNewlyCreatedDBObject(MyText, True)
+                                MyText.TransformBy(blkRef.BlockTransform)
                                 AttRef.Erase()
                             End If
 

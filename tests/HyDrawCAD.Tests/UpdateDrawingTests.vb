@@ -72,14 +72,27 @@ Public Class UpdateDrawingTests
     End Sub
 
     ''' <summary>
-    ''' SimplifyDrawingTemp with typed answers (all objects, black and white or not, a file): the
-    ''' written drawing holds the simplified entities, the source drawing keeps its own.
+    ''' SimplifyDrawingTemp with typed answers (all objects, black and white or not, a file) of the
+    ''' sample and a copy of the valve with the model DV-20: the written drawing holds the simplified
+    ''' entities, each valve's model text beside it, the source drawing keeps its own.
     ''' </summary>
     <Theory>
     <InlineData("Yes", ".dwg")>
     <InlineData("No", ".dxf")>
     Public Sub SimplifyDrawingWritesTheSimplifiedDrawing(ByVal sBlackAndWhite As String, ByVal sExtension As String)
         Dim oDoc As Document = OpenSample()
+        Dim oValveId As ObjectId = oDoc.Database.GetObjectId(False, New Handle(&H2D), 0)
+        Dim oMap As New IdMapping
+        oDoc.Database.DeepCloneObjects(New ObjectIdCollection({oValveId}), oDoc.Database.CurrentSpaceId, oMap, False)
+        Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oCopy As BlockReference = oTrans.GetObject(oMap(oValveId).Value, OpenMode.ForWrite)
+            oCopy.TransformBy(Autodesk.AutoCAD.Geometry.Matrix3d.Displacement(New Autodesk.AutoCAD.Geometry.Vector3d(0, 200, 0)))
+            For Each oAttId As ObjectId In oCopy.AttributeCollection
+                Dim oAtt As AttributeReference = oTrans.GetObject(oAttId, OpenMode.ForWrite)
+                If oAtt.Tag = "MODEL" Then oAtt.TextString = "DV-20"
+            Next
+            oTrans.Commit()
+        End Using
         Dim sOut As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & sExtension)
         Console.SetIn(New StringReader("ALL" & vbLf & sBlackAndWhite & vbLf & sOut & vbLf))
         Call New SimplifyDrawing().SimplifyDrawingTemp()
@@ -96,7 +109,8 @@ Public Class UpdateDrawingTests
             Assert.DoesNotContain("10,10 90,10 90,50 10,50", oLines)
             Assert.Single(oSpace.OfType(Of Hatch)())
             Dim oValve As List(Of Entity) = Entities("Valve")
-            Assert.Equal({"A", "B", "DV-10"}, oValve.OfType(Of DBText)().Where(Function(t) Not TypeOf t Is AttributeDefinition).Select(Function(t) t.TextString).OrderBy(Function(s) s))
+            Assert.Equal({"A", "B"}, oValve.OfType(Of DBText)().Where(Function(t) Not TypeOf t Is AttributeDefinition).Select(Function(t) t.TextString).OrderBy(Function(s) s))
+            Assert.Equal({"DV-10", "DV-20"}, oSpace.OfType(Of DBText)().Select(Function(t) t.TextString).Where(Function(s) s.StartsWith("DV-")).OrderBy(Function(s) s))
             Assert.Equal({"SOLID", "SOLID"}, oValve.OfType(Of Hatch)().Select(Function(h) h.PatternName))
             Assert.Empty(oValve.OfType(Of BlockReference)())
             ' The arrow head's hatch (red): white in black and white.
@@ -106,7 +120,7 @@ Public Class UpdateDrawingTests
         End Using
         Using oTrans As Transaction = oDoc.Database.TransactionManager.StartTransaction()
             Dim oSource As BlockTableRecord = oTrans.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForRead)
-            Assert.Equal(9, oSource.Cast(Of ObjectId)().Count(Function(i) CType(oTrans.GetObject(i, OpenMode.ForRead), Entity).XData IsNot Nothing))
+            Assert.Equal(10, oSource.Cast(Of ObjectId)().Count(Function(i) CType(oTrans.GetObject(i, OpenMode.ForRead), Entity).XData IsNot Nothing))
         End Using
     End Sub
 
