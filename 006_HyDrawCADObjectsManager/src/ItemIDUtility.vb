@@ -1143,16 +1143,16 @@ Class ItemIDUtility
                             itemString = String.Empty
                         End If
                     End If
-                ' ISOPrefixFree with per-component accessory IDs and No1 keeps only the component
-                ' part. "12A" is cut at the first non-digit after the first character; "12-3" or
-                ' "12.3" is cut at the first separator. Both give 12.
+                ' ISOPrefixFree with No1 (a component with accessories shown as its first sub-item)
+                ' keeps only the component part. "12A" is cut at the first non-digit after the first
+                ' character; "12-3" or "12.3" is cut at the first separator. Both give 12.
                 Case Settings.EnumNamingStyle.ISOPrefixFree
                     'If the Accessory ID option is seleectd as per component 
                     'and the SEQ num option is having the componets ID in it then we need 
                     'to get the compID only without the Acc part of the ID.
                     'The Order of the acc as per componets ID will be independant of 
                     'the ISO prefix that is present in the comp ID.
-                    If DRGSetting.DisplayAccessoryItemIDAsPerComponent And DRGSetting.DisplayItemIDAsNo1 Then
+                    If DRGSetting.DisplayItemIDAsNo1 Then
                         'Get the Acc part from the comp IDif present and remove to get only 
                         'the comp id
 

@@ -120,6 +120,18 @@ Public Class ObjectsManagerTests
     End Sub
 
     ''' <summary>
+    ''' Without a prefix, a component shown as its first sub-item (the pump's 2.1, No1 with a dot)
+    ''' holds its number 2: a COPY of the valve gets 3.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyPassesOverTheNumberOfAComponentShownAsItsFirstSubItem()
+        Dim oDoc As Document = OpenSample(New Settings With {.NamingStyle = Settings.EnumNamingStyle.ISOPrefixFree, .DisplayItemIDAsNo1 = True, .LastItemIDUsed = "2"})
+        HyDrawObjectsManager.ActiveHydrawSystem.Components.ItembyNameID("30").Symbol.ItemID.Value = "2.1"
+        Typed("COPY", "1A", "0,0", "50,-40", "")
+        Assert.Equal("3", Labels(oDoc)(2))
+    End Sub
+
+    ''' <summary>
     ''' A slow command (its database handlers are detached while it runs) that is cancelled gives
     ''' them back: a COPY after it is still numbered.
     ''' </summary>
