@@ -1275,8 +1275,7 @@ Public Class SimplifyDrawing
                                                                                                          Return item.Value.Equals(Index)
                                                                                                      End Function)
                 ' Points are ordered by X along rightward segments and by descending X along
-                ' leftward ones. Points on segments whose ends share an X are not taken into
-                ' TempData.
+                ' leftward ones, and by Y in its direction along a segment whose ends share an X.
                 If (NewPoints.Count > 0 And acLine.GetPoint2dAt(Index + 1).X > acLine.GetPoint2dAt(Index).X) Then
                     Dim PointVal1 = From pair As KeyValuePair(Of Point2d, Integer) In NewPoints Order By pair.Key.X
                     Dim ModObjData As Dictionary(Of Point2d, Integer) = PointVal1.ToDictionary(Function(p) p.Key, Function(p) p.Value)
@@ -1289,6 +1288,11 @@ Public Class SimplifyDrawing
                     Dim PointVal1 = From pair As KeyValuePair(Of Point2d, Integer) In NewPoints Order By pair.Key.X Descending
                     Dim ModObjData As Dictionary(Of Point2d, Integer) = PointVal1.ToDictionary(Function(p) p.Key, Function(p) p.Value)
                     For Each ModData As KeyValuePair(Of Point2d, Integer) In ModObjData
+                        TempData.Add(ModData.Key, ModData.Value)
+                    Next
+                ElseIf NewPoints.Count > 0 Then
+                    Dim YDirection As Integer = Math.Sign(acLine.GetPoint2dAt(Index + 1).Y - acLine.GetPoint2dAt(Index).Y)
+                    For Each ModData As KeyValuePair(Of Point2d, Integer) In NewPoints.OrderBy(Function(p) p.Key.Y * YDirection)
                         TempData.Add(ModData.Key, ModData.Value)
                     Next
                 End If
