@@ -2650,8 +2650,7 @@ Public Class ComponentData : Implements IDisposable
     ''' <summary>
     ''' Service-mode version of SaveCompData, with the same prompts and the same order of steps. It
     ''' opens the general-data connection on the service so that the application and library lookups
-    ''' can run there, and closes it at the end. Any exception is swallowed by the empty catch, so
-    ''' the caller gets no message and no result.
+    ''' can run there, and closes it at the end. Any exception is shown to the user as an error.
     ''' </summary>
     Public Sub SaveCompDataWCF(ByVal SymbolName As String, ByVal compData As Properties, ByVal componentType As String, ByVal LibraryName As String, ByVal ApplicationType As String, ByVal UnitType As EnumUnitType)
 
@@ -2744,13 +2743,13 @@ Public Class ComponentData : Implements IDisposable
 
             oModelCodeID = returnClientHyDraw32BitDataService.getModelCodeIDbyModelCode(modelCode)
             ' The service returns the library ID as text. CInt throws if it is not numeric, and
-            ' the empty catch hides that.
+            ' the catch shows that, as any service error.
             Dim oLibraryID As String = returnClientHyDraw32BitDataService.GetParentLibraryID(LibraryName)
             LinkComponentToSymbol(SymbolName, oModelCodeID, CInt(oLibraryID))
             ' Closes the general-data connection opened at the start of the method.
             returnClientHyDraw32BitDataService.CloseConnection_HyDrawGenData()
         Catch ex As Exception
-
+            MsgBox(oResManager.GetString("Error") & ex.Message)
         End Try
 
     End Sub
