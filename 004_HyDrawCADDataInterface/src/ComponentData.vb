@@ -2314,7 +2314,8 @@ Public Class ComponentData : Implements IDisposable
 
     ''' <summary>
     ''' Same as the internal-name overload, but keyed by property ID. The unit category comes from
-    ''' the Integer overload of GetPropertyUnitCategoryID, which reads oDataComponent directly.
+    ''' the Integer overload of GetPropertyUnitCategoryID, which reads oDataComponent directly; in
+    ''' service mode, which has no local manager, from the service by the property's internal name.
     ''' </summary>
     Public Function GetPropertyDisplayname(ByVal propertyID As Integer, ByVal UnitType As EnumUnitType) As String
 
@@ -2335,7 +2336,7 @@ Public Class ComponentData : Implements IDisposable
         End If
 
 
-        Dim CatID As Integer = GetPropertyUnitCategoryID(propertyID)
+        Dim CatID As Integer = If(UseWCFService(), GetPropertyUnitCategoryID(GetPropertyInternalName(propertyID)), GetPropertyUnitCategoryID(propertyID))
         If CatID = 0 Then
             Return oPropertyDisplayName
         Else
