@@ -3077,15 +3077,15 @@ Public Class ComponentData : Implements IDisposable
 
 
     ''' <summary>
-    ''' In service mode the ID is sent as text to the same operation the display-name overload uses.
-    ''' Locally the manager's Integer overload is called.
+    ''' In service mode the ID's display name is read from the service and sent to the same
+    ''' operation the display-name overload uses. Locally the manager's Integer overload is called.
     ''' </summary>
     Public Function GetDesignPropertyInternalName(ByVal PropID As Integer) As String
 
         If UseWCFService() = True Then
 
             Try
-                Return returnClientHyDraw32BitDataService.GetDesignPropertyInternalName_displayName(CStr(PropID))
+                Return returnClientHyDraw32BitDataService.GetDesignPropertyInternalName_displayName(returnClientHyDraw32BitDataService.GetDesignPropertyDisplayName(PropID))
             Catch ex As Exception
                 MsgBox(oResManager.GetString("Error") & ex.Message)
                 Return Nothing
