@@ -493,8 +493,8 @@ Public Class PumpMotorAdaptor
             Dim message As String = resManager.GetString("SelectAAdaptor")
             MsgBox(message, , Text)
         Else
-            ' This same index is used into outtable below, so grid row order is expected to match
-            ' the bound table's row order.
+            ' The grid's own row index reads its cells; the table row behind it, which the
+            ' auto-filter headers' sorting and filtering move, is taken from the row itself below.
             Dim iSelIndex = DGVSearchResults.CurrentRow.Index
             For i As Integer = 0 To DGVSearchResults.ColumnCount - 1
                 ' Only grid columns whose Name is a property of oModelData are copied. The target
@@ -517,7 +517,7 @@ Public Class PumpMotorAdaptor
             SelectModelDataSheet = Nothing
             If rbVESTOnlineData.Checked Then
                 If outtable.Columns.Contains("DataSheet") Then
-                    Dim selectedRow As DataRow = outtable.Rows(iSelIndex)
+                    Dim selectedRow As DataRow = CType(DGVSearchResults.CurrentRow.DataBoundItem, DataRowView).Row
                     ' The path comes from the DataSheet column that was kept in outtable but
                     ' removed from the grid. A null or blank path or a GetDocInfo exception
                     ' leaves SelectModelDataSheet as Nothing.
