@@ -539,14 +539,14 @@ Public Class Columns
 
     ''' <summary>
     ''' Turns the alignment text into a code, ignoring case: LEFT gives "0", CENTER "1" and RIGHT
-    ''' "2", and any other text also gives "0". Because the property type is String, the integer
+    ''' "2", and any other text, or none, also gives "0". Because the property type is String, the integer
     ''' codes come back as text.
     ''' </summary>
     Public ReadOnly Property IntColAlignment() As String
         Get
             Dim culture As CultureInfo
             culture = New CultureInfo("en-US")
-            If (mvrcolAlignment.ToUpper(culture) = "LEFT") Then
+            If (mvrcolAlignment Is Nothing OrElse mvrcolAlignment.ToUpper(culture) = "LEFT") Then
                 Return CInt(0)
             ElseIf (mvrcolAlignment.ToUpper(culture) = "CENTER") Then
                 Return CInt(1)
