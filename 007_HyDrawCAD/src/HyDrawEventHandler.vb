@@ -268,9 +268,11 @@ Public Class HyDrawEventHandler
     Private Sub CommandFailedOrCanceledHandler _
     (ByVal sender As Object, ByVal e As Autodesk.AutoCAD.ApplicationServices.CommandEventArgs)
         ' A COPY or GRIP_STRETCH ended by cancel still leaves ids gathered by the object handlers.
-        ' Routing it through OnCommandEnded processes those ids and resets the per-command state;
-        ' other cancelled commands get neither step.
-        If e.GlobalCommandName.ToUpperInvariant = "COPY" Or e.GlobalCommandName.ToUpperInvariant = "_COPY" Or e.GlobalCommandName.ToUpperInvariant = "GRIP_STRETCH" Then
+        ' Routing it through OnCommandEnded processes those ids and resets the per-command state,
+        ' and a slow command gets its database handlers back there; other cancelled commands get
+        ' neither step. The open-for-modify handler of a cancelled command is detached.
+        If Not oDocument Is Nothing Then RemoveHandler oDocument.Database.ObjectOpenedForModify, AddressOf Db_ObjectOpenedForModify
+        If e.GlobalCommandName.ToUpperInvariant = "COPY" Or e.GlobalCommandName.ToUpperInvariant = "_COPY" Or e.GlobalCommandName.ToUpperInvariant = "GRIP_STRETCH" Or CommandsToExcludeForSlowness.Contains(e.GlobalCommandName.ToUpperInvariant()) Then
             OnCommandEnded(sender, e)
         End If
     End Sub
@@ -330,7 +332,7 @@ Public Class HyDrawEventHandler
                     ' The open-for-modify handler records pre-edit positions before the command
                     ' changes them. CommandEndedModeifiedConnection, CommandEndedModeifiedSymbols
                     ' or OnCommandEndedExtended removes it again, and each RemoveHandler drops one
-                    ' attachment.
+                    ' attachment; OnCommandEnded, or the cancel, removes it when none of them ran.
                     PreviousBlkRefPosDict = New Dictionary(Of ObjectId, Point3d)
                     AddHandler oDocument.Database.ObjectOpenedForModify, AddressOf Db_ObjectOpenedForModify
                 End If
@@ -676,6 +678,7 @@ Public Class HyDrawEventHandler
                     AddHandler oDocument.Database.ObjectErased, AddressOf OnObjectErased
                 End If
             End If
+            RemoveHandler oDocument.Database.ObjectOpenedForModify, AddressOf Db_ObjectOpenedForModify
             ' Resets all per-command state so the next command starts empty; the ids collected
             ' here are meaningful only for the command that gathered them.
             StackDropGeomeAlreadyMoved = False

@@ -283,6 +283,28 @@ Public Class EntryPointTests
     End Sub
 
     ''' <summary>
+    ''' REFRESHPROPS (which detaches the database handlers while it runs) and MOVE, both cancelled:
+    ''' a MOVE after them still takes the balloon along, and leaves no open-for-modify handler behind.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelledCommandsLeaveTheEditsTrackedAndNoHandlerBehind()
+        Dim oDoc As Document = OpenSample()
+        Call New HyDrawCAD_InsertSymbol.SymbolProperty(oDoc).DrawBalloon(Id(oDoc, &H1E), Settings.EnumBalloonType.Circle, False)
+        Dim aCentre = Balloons(oDoc).Single().Split("@"c)(1).Split(","c).Select(Function(s) CDbl(s)).ToArray()
+        For Each sName As String In {"REFRESHPROPS", "MOVE"}
+            oDoc.msCommand = sName
+            oDoc.RaiseCommandWillStart(sName)
+            CommandInput.TakeCancels()
+            oDoc.RaiseCommandCancelled(sName)
+            oDoc.msCommand = ""
+        Next
+        RunCommand(oDoc, "MOVE", Sub() Transform(oDoc, Id(oDoc, &H1E), Matrix3d.Displacement(New Vector3d(5, 10, 0))))
+        Assert.Equal({"30@" & (aCentre(0) + 5) & "," & (aCentre(1) + 10)}, Balloons(oDoc))
+        Dim oEvent = CType(GetType(Database).GetField("ObjectOpenedForModifyEvent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oDoc.Database), [Delegate])
+        Assert.DoesNotContain(If(oEvent?.GetInvocationList(), {}), Function(d) TypeOf d.Target Is HyDrawEventHandler)
+    End Sub
+
+    ''' <summary>
     ''' MOVE of the valve and the pump together: the design-note icon of each (linked by the xdata
     ''' DesignNoteIconToEntity) follows its own symbol's move.
     ''' </summary>
