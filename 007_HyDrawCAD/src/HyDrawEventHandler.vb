@@ -820,6 +820,8 @@ Public Class HyDrawEventHandler
                 For Each oConTextId As ObjectId In ModifiedConText
                     Dim oConText As Autodesk.AutoCAD.DatabaseServices.MText = acTrans.GetObject(oConTextId, OpenMode.ForWrite)
                     Dim lineID As ObjectId = GetObjectIDFromHandle(symblProp.GetLineHandleOfDispText(oConText))
+                    ' A plain MText moved along has no line and is left as it is.
+                    If lineID.IsNull Then Continue For
                     Dim oConLine As Polyline = acTrans.GetObject(lineID, OpenMode.ForRead)
                     Dim pPtrCollection As Point3dCollection = New Point3dCollection()
                     oConLine.IntersectWith(oConText, Intersect.OnBothOperands, pPtrCollection, nValue, nGSMARKValue)

@@ -305,6 +305,39 @@ Public Class EntryPointTests
     End Sub
 
     ''' <summary>
+    ''' MOVE of a plain MText together with a connection line's display text that lies across the
+    ''' line: the display text gets its mask.
+    ''' </summary>
+    <Fact>
+    Public Sub MovingAPlainTextWithADisplayTextMasksTheDisplayText()
+        Dim oDoc As Document = OpenSample()
+        Dim aTexts(1) As ObjectId
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Dim oSpace As BlockTableRecord = oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite)
+            Dim oLine As New Polyline
+            oLine.AddVertexAt(0, New Point2d(300, 0), 0, 0, 0)
+            oLine.AddVertexAt(1, New Point2d(300, 100), 0, 0, 0)
+            oSpace.AppendEntity(oLine)
+            oTr.AddNewlyCreatedDBObject(oLine, True)
+            For i As Integer = 0 To 1
+                Dim oText As New MText With {.Contents = "P" & i, .Location = New Point3d(290 + 100 * (1 - i), 50, 0), .TextHeight = 2.5, .Width = 20}
+                aTexts(i) = oSpace.AppendEntity(oText)
+                oTr.AddNewlyCreatedDBObject(oText, True)
+            Next
+            Call New HyDrawCAD_Connections.ConnectionProperties(oDoc).AddConXdataToDisplayText(oTr, oTr.GetObject(aTexts(1), OpenMode.ForWrite), oLine)
+            oTr.Commit()
+        End Using
+        RunCommand(oDoc, "MOVE", Sub()
+                                     For Each oId As ObjectId In aTexts
+                                         Transform(oDoc, oId, Matrix3d.Displacement(New Vector3d(1, 0, 0)))
+                                     Next
+                                 End Sub)
+        Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+            Assert.True(CType(oTr.GetObject(aTexts(1), OpenMode.ForRead), MText).BackgroundFill)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' MOVE of the valve and the pump together: the design-note icon of each (linked by the xdata
     ''' DesignNoteIconToEntity) follows its own symbol's move.
     ''' </summary>
