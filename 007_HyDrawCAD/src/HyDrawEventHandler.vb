@@ -176,7 +176,7 @@ Public Class HyDrawEventHandler
     Private CopiedEntities As ObjectIdCollection = New ObjectIdCollection()
     ''' <summary>
     ''' Appended DBText and MText ids from entity-creation commands that may be copied connection
-    ''' display texts. It is emptied only when COPY or COPYCLIP starts, not at command end.
+    ''' display texts. It is emptied when COPY or COPYCLIP starts and at every command end.
     ''' CopyConDispTextOtherDrawing removes the texts it claims, and DeleteCopiedDisplayTextConLine
     ''' erases the remaining ones that carry HyDrawConText xdata.
     ''' </summary>
@@ -316,7 +316,7 @@ Public Class HyDrawEventHandler
                 End If
                 If e.GlobalCommandName.ToUpperInvariant.Equals("COPYCLIP") Or e.GlobalCommandName.ToUpperInvariant.Equals("COPY") Then
                     ' A new copy starts fresh lists of selected ids and of candidate copied
-                    ' display texts. These lists are not cleared at command end.
+                    ' display texts. OnCommandEnded clears the texts' list again.
                     CopiedEntities = New ObjectIdCollection()
                     oNewSymbolsAttrConLine = New ObjectIdCollection()
                 End If
@@ -702,6 +702,7 @@ Public Class HyDrawEventHandler
             StackedObjectIDs = New ObjectIdCollection
             ErasedSymbolsCollection = New ObjectIdCollection
             ModifiedConText = New ObjectIdCollection
+            oNewSymbolsAttrConLine = New ObjectIdCollection()
             StackedOption = 0
             log("on ended Ended")
         Catch ex As Exception

@@ -338,6 +338,32 @@ Public Class EntryPointTests
     End Sub
 
     ''' <summary>
+    ''' A MIRROR that leaves a display text of a connection line, then a PASTECLIP of the valve: the
+    ''' paste keeps that text.
+    ''' </summary>
+    <Fact>
+    Public Sub PasteKeepsTheDisplayTextOfAnEarlierMirror()
+        Dim oDoc As Document = OpenSample()
+        Dim oText As New MText With {.Contents = "P1", .Location = New Point3d(300, 50, 0), .TextHeight = 2.5}
+        RunCommand(oDoc, "MIRROR", Sub()
+                                       Using oTr As Transaction = oDoc.Database.TransactionManager.StartTransaction()
+                                           Dim oSpace As BlockTableRecord = oTr.GetObject(oDoc.Database.CurrentSpaceId, OpenMode.ForWrite)
+                                           Dim oLine As New Polyline
+                                           oLine.AddVertexAt(0, New Point2d(300, 0), 0, 0, 0)
+                                           oLine.AddVertexAt(1, New Point2d(300, 100), 0, 0, 0)
+                                           For Each oEntity As Entity In {oLine, oText}
+                                               oSpace.AppendEntity(oEntity)
+                                               oTr.AddNewlyCreatedDBObject(oEntity, True)
+                                           Next
+                                           Call New HyDrawCAD_Connections.ConnectionProperties(oDoc).AddConXdataToDisplayText(oTr, oText, oLine)
+                                           oTr.Commit()
+                                       End Using
+                                   End Sub)
+        RunCommand(oDoc, "PASTECLIP", Sub() oDoc.Database.DeepCloneObjects(New ObjectIdCollection({Id(oDoc, &H1A)}), oDoc.Database.CurrentSpaceId, New IdMapping, False))
+        Assert.False(oText.ObjectId.IsErased)
+    End Sub
+
+    ''' <summary>
     ''' MOVE of the valve and the pump together: the design-note icon of each (linked by the xdata
     ''' DesignNoteIconToEntity) follows its own symbol's move.
     ''' </summary>
