@@ -1878,6 +1878,8 @@ Public Class HyDrawEventHandler
                             ' The SymbolID read here was written by an earlier
                             ' AddXDataToChildComponent call. After UpdateXdataforEachChildEntity
                             ' has used it, the xdata is rewritten with the child's current handle.
+                            ' A child without it has none.
+                            SymbID = Nothing
                             Dim reBuf As ResultBuffer = ObjComp.GetXDataForApplication("ComponentHandleStr")
                             ' Begin
                             If Not reBuf Is Nothing Then
