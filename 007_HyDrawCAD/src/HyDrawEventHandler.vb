@@ -2373,11 +2373,11 @@ Public Class HyDrawEventHandler
     Private Sub RegisterQMXDataApp()
         If oDocument Is Nothing Then Exit Sub
         If oDocument.IsActive = False Then Exit Sub
-        Using trans As OpenCloseTransaction = oDocument.Database.TransactionManager.StartOpenCloseTransaction()
+        Using docLock As DocumentLock = oDocument.LockDocument(DocumentLockMode.ProtectedAutoWrite, Nothing, Nothing, False), trans As OpenCloseTransaction = oDocument.Database.TransactionManager.StartOpenCloseTransaction()
             Try
                 ' Registers QuickManifoldsProperties so xdata under that name can be attached; an
                 ' existing registration is left alone.
-                Dim rat As RegAppTable = CType(oDocument.Database.RegAppTableId.GetObject(OpenMode.ForWrite), RegAppTable)
+                Dim rat As RegAppTable = CType(trans.GetObject(oDocument.Database.RegAppTableId, OpenMode.ForWrite), RegAppTable)
                 If Not rat.Has("QuickManifoldsProperties") Then
                     Dim QMappTblRec As RegAppTableRecord = New RegAppTableRecord()
                     QMappTblRec.Name = "QuickManifoldsProperties"
@@ -2394,7 +2394,7 @@ Public Class HyDrawEventHandler
     Private Sub SetTextStyleForTableStyle()
         If oDocument Is Nothing Then Exit Sub
         If oDocument.IsActive = False Then Exit Sub
-        Using acTrans As OpenCloseTransaction = oDocument.Database.TransactionManager.StartOpenCloseTransaction()
+        Using docLock As DocumentLock = oDocument.LockDocument(DocumentLockMode.ProtectedAutoWrite, Nothing, Nothing, False), acTrans As OpenCloseTransaction = oDocument.Database.TransactionManager.StartOpenCloseTransaction()
             Try
                 Dim TableStyleDictionary As DBDictionary = CType(acTrans.GetObject(oDocument.Database.TableStyleDictionaryId, _
                 OpenMode.ForRead), DBDictionary)
