@@ -539,8 +539,8 @@ Public Class Columns
 
     ''' <summary>
     ''' Turns the alignment text into a code, ignoring case: LEFT gives "0", CENTER "1" and RIGHT
-    ''' "2", and any other text, or none, also gives "0". Because the property type is String, the integer
-    ''' codes come back as text.
+    ''' "2", and any other text, or none, also gives "0". Because the property type is String, the
+    ''' integer codes come back as text.
     ''' </summary>
     Public ReadOnly Property IntColAlignment() As String
         Get
